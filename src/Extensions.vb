@@ -5,6 +5,7 @@ Public Module Extensions
     ''' </summary>
     ''' <param name="columnName">Name of column</param>
     ''' <param name="value">Default value</param>
+    <System.Runtime.CompilerServices.Extension>
     Public Sub AddColumn(Of T)(ByRef dt As DataTable, columnName As String, value As T)
         dt.Columns.Add(columnName, GetType(T))
         ' Committing first drops rows marked as deleted. Otherwise SetValue would hit them, and

@@ -1,0 +1,62 @@
+Imports System.IO
+Imports MySqlConnector
+
+''' <summary>
+''' Creates a fresh copy of the databases from db/ on the MariaDB that .ci/run (or the README's start step) runs
+''' at 127.0.0.1, then gives the tests short helpers to set up rows and read them back.
+''' </summary>
+Public Class Database
+    Public Const Port As Integer = 3316
+    Public Shared ReadOnly Servidor As String = "Server=127.0.0.1;Port=" & Port & ";User ID=root;Password=;AllowUserVariables=true"
+
+    Public Sub New()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-PT")
+        Dim pasta = AppDomain.CurrentDomain.BaseDirectory
+        Do Until Directory.Exists(Path.Combine(pasta, "db"))
+            pasta = Path.GetDirectoryName(pasta)
+        Loop
+        Using conn As New MySqlConnection(Servidor)
+            conn.Open()
+            Run(conn, "DROP DATABASE IF EXISTS dbo; DROP DATABASE IF EXISTS basico; CREATE DATABASE dbo; CREATE DATABASE basico; USE dbo;")
+            For Each ficheiro In Directory.GetFiles(Path.Combine(pasta, "db"), "*.sql").OrderBy(Function(f) f)
+                Run(conn, File.ReadAllText(ficheiro))
+                Run(conn, "USE dbo;")
+            Next
+        End Using
+    End Sub
+
+    Private Shared Sub Run(conn As MySqlConnection, sql As String)
+        Using cmd As New MySqlCommand(sql, conn)
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    ''' <summary>Runs SQL on the dbo database; values are passed as @p0, @p1 ...</summary>
+    Public Shared Function Exec(sql As String, ParamArray valores() As Object) As Long
+        Using conn As New MySqlConnection(Servidor & ";Database=dbo"), cmd As New MySqlCommand(sql, conn)
+            conn.Open()
+            For i = 0 To valores.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, valores(i))
+            Next
+            cmd.ExecuteNonQuery()
+            Return cmd.LastInsertedId
+        End Using
+    End Function
+
+    Public Shared Function Query(sql As String, ParamArray valores() As Object) As DataTable
+        Using conn As New MySqlConnection(Servidor & ";Database=dbo"), cmd As New MySqlCommand(sql, conn)
+            conn.Open()
+            For i = 0 To valores.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, valores(i))
+            Next
+            Dim dt As New DataTable()
+            dt.Load(cmd.ExecuteReader())
+            Return dt
+        End Using
+    End Function
+End Class
+
+<CollectionDefinition("db")>
+Public Class DatabaseCollection
+    Implements ICollectionFixture(Of Database)
+End Class
