@@ -1,5 +1,5 @@
 Imports SubSonic
-Imports MilaLia.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Data
 Imports InovarRecorrenteDAL.DAL
 
 Public Class ConfigHabilitacaoService

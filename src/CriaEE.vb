@@ -23,7 +23,7 @@ Public Class CriaEE
         sql &= "WHERE (M_Turma.AnoLectivo = " & anoLetivo & ") AND ((M_Matricula.EncarregadoEducacao = 0) OR (M_Matricula.EncarregadoEducacao IS NULL)) "
         sql &= "GROUP BY M_Matricula.PK_Matricula, M_Matricula.FK_Aluno"
 
-        Dim t As DataTable = GalmelioMais.Core.SQL.Q(GalmelioMais.Core.Shared.BdItem.GALMELIO_MAIS, sql)
+        Dim t As DataTable = InovarMais.Core.SQL.Q(InovarMais.Core.Shared.BdItem.GALMELIO_MAIS, sql)
         Dim x As Integer = 0
 
         For Each Linha As DataRow In t.Rows
@@ -66,8 +66,8 @@ Public Class CriaEE
 
     Private Sub CriaEEProprio(ByVal IDMatricula As Integer, ByVal IDAluno As Integer)
 
-        Dim Ident As GalmelioRecorrenteDAL.DALIDENT.IdentAluno = ServicoAluno.LerIdentificacao(IDAluno)
-        Dim NovoEE As New GalmelioRecorrenteDAL.DAL.EncarregadoEducacao
+        Dim Ident As InovarRecorrenteDAL.DALIDENT.IdentAluno = ServicoAluno.LerIdentificacao(IDAluno)
+        Dim NovoEE As New InovarRecorrenteDAL.DAL.EncarregadoEducacao
         NovoEE.Tipo = 9
         NovoEE.Nome = Ident.Nome
         NovoEE.Residencia = Ident.Residencia
@@ -91,7 +91,7 @@ Public Class CriaEE
         NovoEE.Fk_SituacaoEmprego = 5
         NovoEE.Save()
 
-        Dim Matricula As New GalmelioRecorrenteDAL.DAL.Matricula(IDMatricula)
+        Dim Matricula As New InovarRecorrenteDAL.DAL.Matricula(IDMatricula)
         Matricula.EncarregadoEducacao = NovoEE.Pk_EncarregadoEducacao
         Matricula.Save()
 
@@ -105,7 +105,7 @@ Public Class CriaEE
         sql &= "FROM I_IdentAluno "
         sql &= "WHERE (PK_IdentAluno = " & IDAluno & ")"
 
-        Dim t As DataTable = GalmelioMais.Core.SQL.Q(GalmelioMais.Core.Shared.BdItem.GALMELIO_RECORRENTE, sql)
+        Dim t As DataTable = InovarMais.Core.SQL.Q(InovarMais.Core.Shared.BdItem.GALMELIO_RECORRENTE, sql)
         Dim Parentesco As Integer = 2
         Dim Nome As String = ""
         Dim Residencia As String = ""
@@ -241,11 +241,11 @@ Public Class CriaEE
         sql &= "VALUES (" & Parentesco & ", '" & Replace(Nome, "'", " ") & "', '" & Residencia & "', " & id_residencia & ", '" & Telefone & "', '" & Replace(Telemovel, "'", "''") & "', '" & Fax & "', '" & Replace(EMAIL, "'", "''") & "', " & CC & ", " & ID_Nacionalidade & ", " & ID_Naturalidade & ", " & ID_Distrito & " "
         sql &= ", " & ID_Concelho & ", " & ID_Freguesia & ", " & ID_FormacaoProfissional & ", " & ID_Profissao & ", " & ID_SituacaoProfissional & ")"
 
-        GalmelioMais.Core.SQL.X(GalmelioMais.Core.Shared.BdItem.GALMELIO_MAIS, sql)
+        InovarMais.Core.SQL.X(InovarMais.Core.Shared.BdItem.GALMELIO_MAIS, sql)
 
         sql = "SELECT MAX(PK_EncarregadoEducacao) AS Ultimo FROM D_EncarregadoEducacao"
 
-        Dim TabelaUltimo As DataTable = GalmelioMais.Core.SQL.Q(GalmelioMais.Core.Shared.BdItem.GALMELIO_MAIS, sql)
+        Dim TabelaUltimo As DataTable = InovarMais.Core.SQL.Q(InovarMais.Core.Shared.BdItem.GALMELIO_MAIS, sql)
 
         If TabelaUltimo.Rows.Count <> 0 Then
 
@@ -253,7 +253,7 @@ Public Class CriaEE
 
 
                 sql = "UPDATE M_Matricula SET EncarregadoEducacao = " & CStr(TabelaUltimo.Rows(0)(0)) & " WHERE (PK_Matricula = " & IDMatricula & ")"
-                GalmelioMais.Core.SQL.Q(GalmelioMais.Core.Shared.BdItem.GALMELIO_MAIS, sql)
+                InovarMais.Core.SQL.Q(InovarMais.Core.Shared.BdItem.GALMELIO_MAIS, sql)
             End If
         End If
 
@@ -264,7 +264,7 @@ Public Class CriaEE
 
         sql = "SELECT CodFreg FROM Freguesias_MISI WHERE (PK_FreguesiasMISI = " & IDFreguesia & ") GROUP BY CodFreg"
 
-        Dim t As DataTable = GalmelioMais.Core.SQL.Q(GalmelioMais.Core.Shared.BdItem.MISI, sql)
+        Dim t As DataTable = InovarMais.Core.SQL.Q(InovarMais.Core.Shared.BdItem.MISI, sql)
 
         If t.Rows.Count <> 0 Then
             If t.Rows(0)(0) IsNot DBNull.Value Then
@@ -281,7 +281,7 @@ Public Class CriaEE
 
         sql = "SELECT PK_ConcelhosMISI FROM Concelhos_MISI WHERE (CodConc = '" & Replace(CodFreg, "'", "''") & "') GROUP BY PK_ConcelhosMISI"
 
-        Dim t As DataTable = GalmelioMais.Core.SQL.Q(GalmelioMais.Core.Shared.BdItem.MISI, sql)
+        Dim t As DataTable = InovarMais.Core.SQL.Q(InovarMais.Core.Shared.BdItem.MISI, sql)
 
         If t.Rows.Count <> 0 Then
             If t.Rows(0)(0) IsNot DBNull.Value Then
@@ -297,7 +297,7 @@ Public Class CriaEE
 
         sql = "SELECT  PK_DistritosMISI FROM Distritos_MISI WHERE (CodDist = '" & Replace(CodFreg, "'", "''") & "') GROUP BY PK_DistritosMISI"
 
-        Dim t As DataTable = GalmelioMais.Core.SQL.Q(GalmelioMais.Core.Shared.BdItem.MISI, sql)
+        Dim t As DataTable = InovarMais.Core.SQL.Q(InovarMais.Core.Shared.BdItem.MISI, sql)
 
         If t.Rows.Count <> 0 Then
             If t.Rows(0)(0) IsNot DBNull.Value Then

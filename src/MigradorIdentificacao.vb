@@ -3,8 +3,8 @@ Imports InovarServices
 Imports InovarMais.Core
 Imports InovarMais.Core.Extensions.Data
 Imports InovarMais.Core.Extensions.Collections
-Imports InovarDal.DALMISI
-Imports InovarDal.DALIDENT
+Imports InovarRecorrenteDAL.DALMISI
+Imports InovarRecorrenteDAL.DALIDENT
 
 ''' <summary>
 ''' One-time migration from the recurring-enrolment database into the identity database; Run decides

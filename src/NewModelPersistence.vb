@@ -1,8 +1,8 @@
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.[Shared]
-Imports GalmelioMais.Core.Extensions
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioRecorrenteDAL
+Imports InovarMais.Core
+Imports InovarMais.Core.[Shared]
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Data
+Imports InovarRecorrenteDAL
 Imports ServiceStack.Text
 
 Public Class NewModelPersistence

@@ -1,9 +1,9 @@
 Imports System.Security.Cryptography
 Imports System.Web.Security
-Imports MilaLia.Core
-Imports MilaLia.Core.Extensions
-Imports MilaLia.Core.Extensions.Collections
-Imports MilaLia.Core.Extensions.Data
+Imports InovarMais.Core
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Collections
+Imports InovarMais.Core.Extensions.Data
 Imports InovarRecorrenteDAL
 Imports InovarRecorrenteDAL.DAL
 Imports RecorrenteService.DALDTOs
@@ -25,7 +25,7 @@ Public Class UtilizadorService
 
     Private Function CheckProfessorJaTemPerfilDocente(ByVal pkProfessor As Integer) As Boolean
         Dim lup = New DALIDENT.LigacaoUtilizadorProfessor(DALIDENT.LigacaoUtilizadorProfessor.Columns.Fk_Professor, pkProfessor)
-        Dim user = InovarServices.InovarMembership.GetUser(lup.Fk_Utilizador)
+        Dim user = InovarMembership.GetUser(lup.Fk_Utilizador)
         If user Is Nothing Then Return False
         Dim utRoles = Roles.GetRolesForUser(user.UserName)
         Return utRoles.Contains(PERFIL_DOCENTE)
@@ -33,7 +33,7 @@ Public Class UtilizadorService
 
     Private Sub CriaUsers(ByVal profs As DALIDENT.ProfessorCollection, ByVal userLog As String, ByVal ip As String)
         Dim lst = New DALIDENT.LigacaoUtilizadorProfessorCollection()
-        Dim dsrh As New InovarServices.EnsinoBasico.DocenteService()
+        Dim dsrh As New Services.DocenteService()
         Dim dsn = System.Configuration.ConfigurationManager.AppSettings("ConexaoUtilizadores")
 
         For Each prof As DALIDENT.Professor In profs
@@ -41,7 +41,7 @@ Public Class UtilizadorService
             If login = "0" OrElse login = "" Then login = prof.NumeroContribuinte
             If dsrh.VerificaSeLoginExistente(login) Then Continue For
             Dim email = If(prof.Email = "", "no.email@nowhere.com", prof.Email)
-            Dim user = InovarServices.InovarMembership.CreateUser(login, login, email)
+            Dim user = InovarMembership.CreateUser(login, login, email)
             Dim lup As New DALIDENT.LigacaoUtilizadorProfessor()
             Roles.AddUserToRole(user.UserName, PERFIL_DOCENTE)
             lup.Fk_Professor = prof.Pk_Professor
@@ -53,9 +53,9 @@ Public Class UtilizadorService
     End Sub
 
     Private Sub SetNameUser(ByVal login As String, ByVal pass As String, ByVal name As String, ByVal email As String)
-        Dim user = InovarServices.InovarMembership.GetUser(login)
+        Dim user = InovarMembership.GetUser(login)
         If user Is Nothing OrElse CInt(user.ProviderUserKey) = 0 Then
-            user = InovarServices.InovarMembership.CreateUser(login, pass, If(email <> "", email, "no.email@nowhere.com"))
+            user = InovarMembership.CreateUser(login, pass, If(email <> "", email, "no.email@nowhere.com"))
         End If
         SetNameUser(CInt(user.ProviderUserKey), name)
     End Sub

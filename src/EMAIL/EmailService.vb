@@ -1,9 +1,9 @@
 Imports System.Net.Mail
 Imports RecorrenteService.Services
 Imports RecorrenteService.DALDTOs
-Imports GalmelioRecorrenteDAL
-Imports GalmelioMais.Core.Extensions
-Imports GalmelioMais.Core.Extensions.Data
+Imports InovarRecorrenteDAL
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Data
 
 Namespace EMAIL
 

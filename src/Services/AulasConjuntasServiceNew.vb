@@ -26,7 +26,7 @@ Namespace Services
             Dim PrServ As New ProfessorService
             Dim CurrServ As New CursoService
             Dim DTProftTurmas As DataTable = PrServ.DaListaTurmasProfessor(IDProfessor, AnoLectivo).Tables(0)
-            Dim IDTurmas As List(Of Integer) = MilaLia.Core.Extensions.Data.DataTables.Distinct(DTProftTurmas, "IDTurma")
+            Dim IDTurmas As List(Of Integer) = InovarMais.Core.Extensions.Data.DataTables.Distinct(DTProftTurmas, "IDTurma")
             ' Only offers where this teacher's ProfessorTurno is active (Activo <> 0) and the
             ' class is in the teacher's class list are returned. Rows come ordered by subject
             ' name, then shift number.
@@ -258,7 +258,7 @@ Namespace Services
 
             ' The distinct offer IDs are turned into the text of an IN list for the hand-built
             ' WHERE clause below.
-            Dim listadeFertasWHERE As String = UtilService.BuildIN(MilaLia.Core.Extensions.Data.DataTables.Distinct(DTOFertas, ProfessorTurno.Columns.Fk_OfertaTurno), "")
+            Dim listadeFertasWHERE As String = UtilService.BuildIN(InovarMais.Core.Extensions.Data.DataTables.Distinct(DTOFertas, ProfessorTurno.Columns.Fk_OfertaTurno), "")
             Dim Sql As String = DB.Select(ProfessorSumario.Columns.Pk_ProfessorSumario, ProfessorSumario.Columns.DataSumario, AnoLectivoTempoLectivo.Columns.Tempo, AnoLectivoTempoLectivo.Columns.HoraInicio, AnoLectivoTempoLectivo.Columns.HoraTermo, ProfessorSumario.Columns.NumeroSumario, ProfessorSumario.Columns.DescricaoSumario, ProfessorSumario.Columns.DataGravacao, ProfessorSumario.Columns.Fk_DistribuicaoModulo, ProfessorSumario.Columns.Fk_Professor, Tables.ProfessorSumario & "." & ProfessorSumario.Columns.HoraInicio & " AS InicioSumario ", Tables.ProfessorSumario & "." & ProfessorSumario.Columns.HoraFim & " AS FimSumario ", Tables.ProfessorSumario & "." & ProfessorSumario.Columns.SumarioAulasConjuntas & " AS SumarioAulasConjuntas ").From(ProfessorSumario.Schema).InnerJoin(AnoLectivoTempoLectivo.Pk_AnoLectivoTempoLectivoColumn, ProfessorSumario.Fk_TempoLectivoColumn).BuildSqlStatement
             ' Dates are written as dd-MM-yyyy, and CONVERT uses style 105, which reads that same
             ' day-month-year layout. This keeps parsing independent of the server's date settings.
@@ -273,7 +273,7 @@ Namespace Services
             DTOFertas = New UtilService().GetDataSet(SubsonicProviderHelpers.Recorrente, Sql).Tables(0)
             ' Nulls are replaced before the columns are read into strings below, so the reads do
             ' not meet DBNull.
-            MilaLia.Core.Extensions.Data.DataTables.UnNullify(DTOFertas)
+            InovarMais.Core.Extensions.Data.DataTables.UnNullify(DTOFertas)
             ' Rows are sorted newest first by date and then by period. Keeping only the first row
             ' per GUID shows each shared lesson once, using its latest row.
             For Each DR As DataRow In DTOFertas.Rows

@@ -1,6 +1,6 @@
-Imports GalmelioRecorrenteDAL.DAL
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioMais.Core.Extensions.Collections
+Imports InovarRecorrenteDAL.DAL
+Imports InovarMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
 Imports RecorrenteService.DALDTOs
 
 Namespace Services
@@ -74,34 +74,34 @@ Public Class AuxilioService
 
         ' DISTINCT on enrolment and student gives one row per enrolment, even when the enrolment
         ' has several lines in this class.
-        Dim DtMatriculasTurma As DataTable = DB.Select("DISTINCT " & GalmelioRecorrenteDAL.DAL.Matricula.Columns.Pk_Matricula, _
-                                    GalmelioRecorrenteDAL.DAL.Matricula.Columns.Fk_Aluno) _
-                     .From(GalmelioRecorrenteDAL.DAL.Matricula.Schema) _
-                     .InnerJoin(GalmelioRecorrenteDAL.DAL.LinhaMatricula.Fk_MatriculaColumn, GalmelioRecorrenteDAL.DAL.Matricula.Pk_MatriculaColumn) _
-                     .InnerJoin(GalmelioRecorrenteDAL.DAL.OfertaTurno.Pk_OfertaTurnoColumn, GalmelioRecorrenteDAL.DAL.LinhaMatricula.Fk_OfertaTurnoColumn) _
-                     .InnerJoin(GalmelioRecorrenteDAL.DAL.OfertaCurricular.Pk_OfertaCurricularColumn, GalmelioRecorrenteDAL.DAL.OfertaTurno.Fk_OfertaCurricularColumn) _
-                     .Where(GalmelioRecorrenteDAL.DAL.OfertaCurricular.Columns.Fk_Turma).IsEqualTo(idTurma) _
+        Dim DtMatriculasTurma As DataTable = DB.Select("DISTINCT " & InovarRecorrenteDAL.DAL.Matricula.Columns.Pk_Matricula, _
+                                    InovarRecorrenteDAL.DAL.Matricula.Columns.Fk_Aluno) _
+                     .From(InovarRecorrenteDAL.DAL.Matricula.Schema) _
+                     .InnerJoin(InovarRecorrenteDAL.DAL.LinhaMatricula.Fk_MatriculaColumn, InovarRecorrenteDAL.DAL.Matricula.Pk_MatriculaColumn) _
+                     .InnerJoin(InovarRecorrenteDAL.DAL.OfertaTurno.Pk_OfertaTurnoColumn, InovarRecorrenteDAL.DAL.LinhaMatricula.Fk_OfertaTurnoColumn) _
+                     .InnerJoin(InovarRecorrenteDAL.DAL.OfertaCurricular.Pk_OfertaCurricularColumn, InovarRecorrenteDAL.DAL.OfertaTurno.Fk_OfertaCurricularColumn) _
+                     .Where(InovarRecorrenteDAL.DAL.OfertaCurricular.Columns.Fk_Turma).IsEqualTo(idTurma) _
                      .ExecuteDataSet().Tables(0)
 
 
-        dadosCriteria = DtMatriculasTurma.Distinct(Of Integer)(GalmelioRecorrenteDAL.DAL.Matricula.Columns.Fk_Aluno)
+        dadosCriteria = DtMatriculasTurma.Distinct(Of Integer)(InovarRecorrenteDAL.DAL.Matricula.Columns.Fk_Aluno)
 
         ' Names come from the separate identification database. They are loaded in one IN query
         ' and then matched in memory for each row.
-        Dim lAlunos As List(Of GalmelioRecorrenteDAL.DALIDENT.IdentAluno) = GalmelioRecorrenteDAL.DALIDENT.DB.Select() _
-                                               .From(GalmelioRecorrenteDAL.DALIDENT.IdentAluno.Schema) _
-                                               .Where(GalmelioRecorrenteDAL.DALIDENT.IdentAluno.Columns.Pk_IdentAluno).In(dadosCriteria) _
-                                               .ExecuteAsCollection(Of GalmelioRecorrenteDAL.DALIDENT.IdentAlunoCollection).GetList()
+        Dim lAlunos As List(Of InovarRecorrenteDAL.DALIDENT.IdentAluno) = InovarRecorrenteDAL.DALIDENT.DB.Select() _
+                                               .From(InovarRecorrenteDAL.DALIDENT.IdentAluno.Schema) _
+                                               .Where(InovarRecorrenteDAL.DALIDENT.IdentAluno.Columns.Pk_IdentAluno).In(dadosCriteria) _
+                                               .ExecuteAsCollection(Of InovarRecorrenteDAL.DALIDENT.IdentAlunoCollection).GetList()
 
         Dim alu As Integer
 
         For Each daMatricula As DataRow In DtMatriculasTurma.Rows
 
-            alu = CType(daMatricula(GalmelioRecorrenteDAL.DAL.Matricula.Columns.Fk_Aluno), Integer)
+            alu = CType(daMatricula(InovarRecorrenteDAL.DAL.Matricula.Columns.Fk_Aluno), Integer)
 
-            Dim aluno As GalmelioRecorrenteDAL.DALIDENT.IdentAluno = lAlunos.Find(Function(x) x.Pk_IdentAluno = alu)
+            Dim aluno As InovarRecorrenteDAL.DALIDENT.IdentAluno = lAlunos.Find(Function(x) x.Pk_IdentAluno = alu)
 
-            tAux.Rows.Add(daMatricula(GalmelioRecorrenteDAL.DAL.Matricula.Columns.Pk_Matricula), aluno.Nome)
+            tAux.Rows.Add(daMatricula(InovarRecorrenteDAL.DAL.Matricula.Columns.Pk_Matricula), aluno.Nome)
 
         Next
 

@@ -1,6 +1,6 @@
 Imports SubSonic
-Imports MilaLia.Core.Extensions.Data
-Imports MilaLia.Core.Extensions.Collections
+Imports InovarMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
 Imports InovarRecorrenteDAL
 Imports InovarRecorrenteDAL.DAL
 

@@ -1,6 +1,6 @@
-Imports GalmelioMais.Core.Extensions.Collections
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
+Imports InovarMais.Core.Extensions.Collections
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
 Imports RecorrenteService.DALDTOs
 
 Namespace Services

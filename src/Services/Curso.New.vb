@@ -1,6 +1,6 @@
 Imports InovarRecorrenteDAL.DAL
-Imports MilaLia.Core.Extensions.Collections
-Imports MilaLia.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
+Imports InovarMais.Core.Extensions.Data
 Imports RecorrenteService.DALDTOs
 
 Namespace Services

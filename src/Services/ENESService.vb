@@ -1,12 +1,12 @@
 Imports System.ServiceModel
 Imports ServiceStack.Text
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.Shared
-Imports GalmelioMais.Core.Extensions.Data
+Imports InovarMais.Core
+Imports InovarMais.Core.Shared
+Imports InovarMais.Core.Extensions.Data
 Imports System.Web
 Imports SubSonic
 Imports RecorrenteService.DALDTOs
-Imports GalmelioRecorrenteDAL
+Imports InovarRecorrenteDAL
 
 Namespace Services
 Public Class ENESService
@@ -146,7 +146,7 @@ Public Class ENESService
             Dim sexo As String = Left(dsAluno.Rows(0).Try("Sexo"), 1).PadRight(1, " ")
 
             Dim IDCurso As Integer = New CursoService().DaIDCursoPelaTurma(linha.FK_Turma)
-            Dim Curso As New GalmelioRecorrenteDAL.DAL.Curso(IDCurso)
+            Dim Curso As New InovarRecorrenteDAL.DAL.Curso(IDCurso)
             ' Only the first 6 characters of the course name are exported, so names sharing that
             ' prefix export the same value.
             Dim curso1 As String = Left(Curso.Nome, 6).PadRight(6, " ")
@@ -179,7 +179,7 @@ Public Class ENESService
             ' The enrolment is looked up per student and class, so a student listed in two classes
             ' can carry a different support level in each record.
             Dim IDMatricula As Integer = New MatriculaService().DaIDMatriculaAluno(linha.PK_Aluno, linha.FK_Turma)
-            Dim Matricula As New GalmelioRecorrenteDAL.DAL.Matricula(IDMatricula)
+            Dim Matricula As New InovarRecorrenteDAL.DAL.Matricula(IDMatricula)
 
             Dim escalaoAse As String = Matricula.EscalaoAse
             Dim ascEscKOs As String = "N"

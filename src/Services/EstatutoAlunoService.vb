@@ -1,6 +1,6 @@
 Imports RecorrenteService.DALDTOs
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
 
 Namespace Services
 Public Class EstatutoAlunoService

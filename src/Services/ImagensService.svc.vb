@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Imports GalmelioRecorrenteDAL
+Imports InovarRecorrenteDAL
 Imports RecorrenteService.DALDTOs
 
 Namespace Services

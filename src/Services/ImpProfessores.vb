@@ -1,8 +1,8 @@
-Imports GalmelioRecorrenteDAL.SubSonicHelper
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.Extensions.Data
+Imports InovarRecorrenteDAL.SubSonicHelper
+Imports InovarMais.Core
+Imports InovarMais.Core.Extensions.Data
 Imports System.Data.SqlClient
-Imports GalmelioRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL.DAL
 
 Namespace Services
 Public Class ImpProfessores

@@ -1,20 +1,20 @@
 Imports System.Data.SqlClient
 Imports RecorrenteService.DALDTOs
 Imports RecorrenteService.DTOs
-Imports GalmelioRecorrenteDAL.DAL
-Imports DALIDENT = GalmelioRecorrenteDAL.DALIDENT
-Imports GalmelioRecorrenteDAL.SubSonicHelper
-Imports GalmelioRecorrenteDAL.RulesException
+Imports InovarRecorrenteDAL.DAL
+Imports DALIDENT = InovarRecorrenteDAL.DALIDENT
+Imports InovarRecorrenteDAL.SubSonicHelper
+Imports InovarRecorrenteDAL.RulesException
 Imports System.Data.OleDb
-Imports GalmelioServices
+Imports InovarServices
 
 Imports SubSonic
 Imports SubSonic.Query
 Imports SubSonic.Utilities
 Imports System.Data
 Imports SubSonic.SqlGeneration
-Imports MilaLia.Core.Extensions
-Imports MilaLia.Core.Extensions.Data
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Data
 
 Imports System.Security
 Imports System.Security.Cryptography

@@ -1,10 +1,10 @@
 Imports SubSonic
-Imports GalmelioRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL.DAL
 Imports System.Web
 Imports RecorrenteService.pautas
-Imports GalmelioRecorrenteDAL
+Imports InovarRecorrenteDAL
 Imports RecorrenteService.DALDTOs
-Imports GalmelioRecorrenteDAL.CustomClasses
+Imports InovarRecorrenteDAL.CustomClasses
 
 Namespace Services
 
@@ -45,7 +45,7 @@ Namespace Services
             ' The dated list built below follows this date order.
             strSql = strSql & "ORDER BY " & LinhaMatriculaFaltum.Columns.DataFalta & " "
 
-            dsFaltas = (New UtilService).GetDataSet(GalmelioRecorrenteDAL.SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, strSql)
+            dsFaltas = (New UtilService).GetDataSet(InovarRecorrenteDAL.SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, strSql)
 
             Disciplinas = New List(Of String)
             Dim dadosDisciplina As DataView = dsFaltas.Tables(0).DefaultView
@@ -151,7 +151,7 @@ Namespace Services
                         Else
                             numAlunos.Add(alunosTurma(j).NumOrdem)
                         End If
-                        Dim tbImagemAluno As New GalmelioRecorrenteDAL.DALIMAGENS.Imagem(DALIMAGENS.Imagem.Columns.Fk_Aluno, alunosTurma(j).FK_Aluno)
+                        Dim tbImagemAluno As New InovarRecorrenteDAL.DALIMAGENS.Imagem(DALIMAGENS.Imagem.Columns.Fk_Aluno, alunosTurma(j).FK_Aluno)
                         fotos.Add(tbImagemAluno.ImagemX)
                         ' Trim prevents empty first or last words. The short name is the first and
                         ' last word, so a one-word name appears twice, as "Ana Ana".

@@ -1,9 +1,9 @@
 Imports System.Runtime.CompilerServices
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
 Imports System.ServiceModel
 Imports SubSonic
-Imports GalmelioRecorrenteDAL.Web
+Imports InovarRecorrenteDAL.Web
 Imports RecorrenteService.DALDTOs
 
 Namespace Services

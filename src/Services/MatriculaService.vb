@@ -1,14 +1,14 @@
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
-Imports GalmelioRecorrenteDAL.DALIDENT
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL.DALIDENT
 Imports RecorrenteService.DALDTOs
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.Extensions
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioMais.Core.Extensions.Collections
-Imports GalmelioRecorrenteDAL.DALHelpersNEW
+Imports InovarMais.Core
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
+Imports InovarRecorrenteDAL.DALHelpersNEW
 Imports SubSonic
-Imports DB = GalmelioRecorrenteDAL.DAL.DB
+Imports DB = InovarRecorrenteDAL.DAL.DB
 
 Namespace Services
 ''' <summary>
@@ -67,7 +67,7 @@ Public Class MatriculaService
         ' Students live in the identification database (DALIDENT), so they cannot be joined into
         ' the enrolment query above.
         Dim listaDeAlunos As List(Of IdentAluno) = _
-            GalmelioRecorrenteDAL.DALIDENT.DB.Select().From(IdentAluno.Schema).Where(IdentAluno.Columns.Pk_IdentAluno).In(pkAlunos).ExecuteAsCollection(Of IdentAlunoCollection).GetList
+            InovarRecorrenteDAL.DALIDENT.DB.Select().From(IdentAluno.Schema).Where(IdentAluno.Columns.Pk_IdentAluno).In(pkAlunos).ExecuteAsCollection(Of IdentAlunoCollection).GetList
         Dim listaEE As List(Of EncarregadoEducacao) = _
             DB.Select().From(EncarregadoEducacao.Schema).Where(EncarregadoEducacao.Columns.Pk_EncarregadoEducacao).In(pkEncEdus).ExecuteAsCollection(Of EncarregadoEducacaoCollection).GetList
 
@@ -414,14 +414,14 @@ Public Class MatriculaService
             ' enrolment already has lines but guardian 0, so the filter excludes it.
             Dim dtEE As DataTable = _
                 SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, _
-                      "SELECT DISTINCT " & GalmelioRecorrenteDAL.DAL.Matricula.Columns.EncarregadoEducacao & " FROM M_Matricula JOIN M_LinhaMatricula ON pk_matricula = fk_matricula JOIN m_ofertaturno " & _
+                      "SELECT DISTINCT " & InovarRecorrenteDAL.DAL.Matricula.Columns.EncarregadoEducacao & " FROM M_Matricula JOIN M_LinhaMatricula ON pk_matricula = fk_matricula JOIN m_ofertaturno " & _
                       "ON fk_ofertaturno = pk_ofertaturno JOIN m_ofertacurricular ON fk_ofertacurricular = pk_ofertacurricular JOIN m_turma ON fk_turma = pk_turma WHERE FK_Aluno = " & _
-                      aluno.Pk_IdentAluno & " AND AnoLectivo = " & turma.AnoLetivo & " AND ISNULL(" & GalmelioRecorrenteDAL.DAL.Matricula.Columns.EncarregadoEducacao & ", 0) <> 0")
+                      aluno.Pk_IdentAluno & " AND AnoLectivo = " & turma.AnoLetivo & " AND ISNULL(" & InovarRecorrenteDAL.DAL.Matricula.Columns.EncarregadoEducacao & ", 0) <> 0")
             Dim dtEEAnosAnteriores As DataTable = _
                 SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, _
-                      "SELECT DISTINCT " & GalmelioRecorrenteDAL.DAL.Matricula.Columns.EncarregadoEducacao & " FROM M_Matricula JOIN M_LinhaMatricula ON pk_matricula = fk_matricula JOIN m_ofertaturno " & _
+                      "SELECT DISTINCT " & InovarRecorrenteDAL.DAL.Matricula.Columns.EncarregadoEducacao & " FROM M_Matricula JOIN M_LinhaMatricula ON pk_matricula = fk_matricula JOIN m_ofertaturno " & _
                       "ON fk_ofertaturno = pk_ofertaturno JOIN m_ofertacurricular ON fk_ofertacurricular = pk_ofertacurricular JOIN m_turma ON fk_turma = pk_turma WHERE FK_Aluno = " & _
-                      aluno.Pk_IdentAluno & " AND AnoLectivo < " & turma.AnoLetivo & " AND ISNULL(" & GalmelioRecorrenteDAL.DAL.Matricula.Columns.EncarregadoEducacao & ", 0) <> 0")
+                      aluno.Pk_IdentAluno & " AND AnoLectivo < " & turma.AnoLetivo & " AND ISNULL(" & InovarRecorrenteDAL.DAL.Matricula.Columns.EncarregadoEducacao & ", 0) <> 0")
             Dim nome As String = ""
             If dtEE.Rows.Count > 0 Then
                 'tem EE. Carregar e associar à matricula
@@ -773,8 +773,8 @@ Public Class MatriculaService
                                         .InnerJoin(LinhaMatricula.Fk_MatriculaColumn, Matricula.Pk_MatriculaColumn) _
                                         .InnerJoin(OfertaTurno.Pk_OfertaTurnoColumn, LinhaMatricula.Fk_OfertaTurnoColumn) _
                                         .InnerJoin(OfertaCurricular.Pk_OfertaCurricularColumn, OfertaTurno.Fk_OfertaCurricularColumn) _
-                                        .InnerJoin(GalmelioRecorrenteDAL.DAL.Turma.Pk_TurmaColumn, OfertaCurricular.Fk_TurmaColumn) _
-                                        .Where(GalmelioRecorrenteDAL.DAL.Turma.Columns.AnoLectivo).IsEqualTo(anoLectivo) _
+                                        .InnerJoin(InovarRecorrenteDAL.DAL.Turma.Pk_TurmaColumn, OfertaCurricular.Fk_TurmaColumn) _
+                                        .Where(InovarRecorrenteDAL.DAL.Turma.Columns.AnoLectivo).IsEqualTo(anoLectivo) _
                                         .And(Matricula.Columns.Fk_Aluno).IsEqualTo(idAluno) _
                                         .ExecuteAsCollection(Of MatriculaCollection)().FirstOrDefault
         Dim idMatricula As Integer = 0
@@ -834,7 +834,7 @@ Public Class MatriculaService
 
         Dim idsAlunos As List(Of Integer) = dt.Distinct(Of Integer)(Matricula.Columns.Fk_Aluno)
 
-        Dim listaAlunos As List(Of IdentAluno) = GalmelioRecorrenteDAL.DALIDENT.DB.Select().From(IdentAluno.Schema) _
+        Dim listaAlunos As List(Of IdentAluno) = InovarRecorrenteDAL.DALIDENT.DB.Select().From(IdentAluno.Schema) _
                                                             .Where(IdentAluno.Columns.Pk_IdentAluno) _
                                                             .In(idsAlunos) _
                                                             .ExecuteAsCollection(Of IdentAlunoCollection)().GetList
@@ -1317,7 +1317,7 @@ Public Class MatriculaService
         ' Numbers enrolments 1..n in alphabetical order of student name, so numbers stay
         ' contiguous. Students missing from the identification database get no number.
         Dim lAlunos As List(Of Integer) = dt.Distinct(Matricula.Columns.Fk_Aluno)
-        Dim q As SqlQuery = GalmelioRecorrenteDAL.DALIDENT.DB.Select() _
+        Dim q As SqlQuery = InovarRecorrenteDAL.DALIDENT.DB.Select() _
                             .From(IdentAluno.Schema) _
                         .Where(IdentAluno.Columns.Pk_IdentAluno).In(lAlunos)
         Dim ls As IdentAlunoCollection = q.OrderAsc(IdentAluno.Columns.Nome).ExecuteAsCollection(Of IdentAlunoCollection)()

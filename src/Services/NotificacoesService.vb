@@ -1,8 +1,8 @@
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.Extensions.Collections
+Imports InovarMais.Core
+Imports InovarMais.Core.Extensions.Collections
 Imports SubSonic
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DALIDENT
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DALIDENT
 Imports RecorrenteService.DALDTOs
 
 Namespace Services

@@ -1,8 +1,8 @@
 Option Explicit On
 Imports InovarRecorrenteDAL
-Imports MilaLia.Core.Extensions
-Imports MilaLia.Core.Extensions.Data
-Imports MilaLia.Core.Extensions.Collections
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
 
 Namespace Services
 Public Class PautaR18Service
@@ -246,7 +246,7 @@ Public Class PautaR18Service
         If Not faltasAcumuladas Then query &= " AND " & DAL.LinhaMatriculaFaltum.Columns.DataFalta & " >= CONVERT(DATETIME, '" & inicio.ToShortDateString & "', 105) AND " & DAL.LinhaMatriculaFaltum.Columns.DataFalta & " <= CONVERT(DATETIME, '" & termo.ToShortDateString & "', 105)"
         ' Grouping by enrolment line and absence type gives at most one row per line and type.
         query &= " AND " & DAL.TempoTipoFaltum.Columns.Fk_TipoFalta & " IN (1, 4) GROUP BY " & DAL.LinhaMatricula.Columns.Pk_LinhaMatricula & ", " & DAL.TempoTipoFaltum.Columns.Fk_TipoFalta
-        Return MilaLia.Core.SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, query)
+        Return InovarMais.Core.SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, query)
     End Function
 
     Private Function Matriculas(idTurma As Integer) As DataTable
@@ -265,7 +265,7 @@ Public Class PautaR18Service
     Private Function Habilitacoes(lIdAlunos As List(Of Integer), semEquivalencias As Boolean) As DataTable
         Dim query As String = DAL.DB.Select(DAL.HabilitacoesRecorrente.Columns.Fk_Aluno, DAL.HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina, DAL.HabilitacoesRecorrenteDisciplina.Columns.Fk_GrupoOpcaoDisciplina, DAL.HabilitacoesRecorrenteDisciplina.Columns.Fk_Componente, DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Modulo, DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Alinea, DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Nota, DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.DataNota, DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.NotaEquivalencia, DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Situacao).From(DAL.HabilitacoesRecorrente.Schema).InnerJoin(DAL.HabilitacoesRecorrenteDisciplina.Fk_HabilitacoesRecorrenteColumn, DAL.HabilitacoesRecorrente.Pk_HabilitacoesRecorrenteColumn).InnerJoin(DAL.HabilitacoesRecorrenteDisciplinasModulo.Fk_HabilitacoesRecorrenteDisciplinasColumn, DAL.HabilitacoesRecorrenteDisciplina.Pk_HabilitacoesRecorrenteDisciplinasColumn).BuildSqlStatement() &
             " Where " & DAL.HabilitacoesRecorrente.Columns.Fk_Aluno & " In (-1," & lIdAlunos.ToCsv & ") "
-        Dim dt As DataTable = MilaLia.Core.SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, query)
+        Dim dt As DataTable = InovarMais.Core.SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, query)
         Return dt
     End Function
     Private Function Identificacao(lIdAlunos As List(Of Integer)) As List(Of DALIDENT.IdentAluno)

@@ -1,12 +1,12 @@
 Imports System.Data
-Imports GalmelioMais.Core.Extensions
+Imports InovarMais.Core.Extensions
 Imports SubSonic
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.SubSonicHelper
-Imports GalmelioMais.Core
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.SubSonicHelper
+Imports InovarMais.Core
 Imports RecorrenteService.Services.DALUtilsRecorrente
 Imports RecorrenteService.DALDTOs
-Imports GalmelioMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Data
 
 Namespace Services
     Partial Public Class ProfessorService

@@ -1,11 +1,11 @@
 Imports System.Collections.Generic
 Imports RecorrenteService.DALDTOs
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DALIDENT
-Imports GalmelioRecorrenteDAL.DAL
-Imports GalmelioServices.CursoService
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.Extensions.Data
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DALIDENT
+Imports InovarRecorrenteDAL.DAL
+Imports InovarServices.CursoService
+Imports InovarMais.Core
+Imports InovarMais.Core.Extensions.Data
 Imports ServiceStack.Text
 Imports SubSonic
 

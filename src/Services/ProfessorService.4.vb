@@ -1,8 +1,8 @@
 Imports Microsoft.VisualBasic
 Imports SubSonic
-Imports TelsaTraDAL
-Imports TelsaTraDAL.DAL
-Imports MilaLia.Core.Extensions.Data
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
+Imports InovarMais.Core.Extensions.Data
 
 
 Namespace Services
@@ -35,7 +35,7 @@ Namespace Services
             strSQL = strSQL & "ORDER BY " & ProfessorSumario.Columns.DataSumario & " ASC, " & AnoLectivoTempoLectivo.Columns.Tempo & " ASC"
 
             Dim uti As New UtilService
-            dss = uti.GetDataSet(MilaLia.Core.SQL.GetConnectionString(MilaLia.Core.Shared.BdItem.Recorrente), strSQL)
+            dss = uti.GetDataSet(InovarMais.Core.SQL.GetConnectionString(InovarMais.Core.Shared.BdItem.Recorrente), strSQL)
 
             ' Each summary is loaded and saved on its own. If a save fails midway, the rows before
             ' it keep their new numbers.

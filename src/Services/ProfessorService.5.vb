@@ -1,18 +1,18 @@
 Imports RecorrenteService.DALDTOs
 Imports RecorrenteService.MEFModels
-Imports MilaLia.Core.SQL
+Imports InovarMais.Core.SQL
 Imports InovarRecorrenteDAL
 Imports InovarRecorrenteDAL.DAL
 Imports SubSonic
-Imports MilaLia.Core
+Imports InovarMais.Core
 Imports RecorrenteService.DALUtils
-Imports MilaLia.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Data
 Imports InovarRecorrenteDAL.DALIDENT
 Imports InovarServices.Core.Extensions
 Imports InovarRecorrenteDAL.DTO
-Imports MilaLia.Core.Linq
+Imports InovarMais.Core.Linq
 Imports System.Web.Script.Serialization
-Imports MilaLia.Core.Extensions
+Imports InovarMais.Core.Extensions
 Namespace Services
 Partial Public Class ProfessorService
 
@@ -261,7 +261,7 @@ Partial Public Class ProfessorService
         ' Dia is used.
         strSql += "WHERE (" & ProfessorSumario.Columns.Fk_Turma & " = " & IDTurma & ") AND (" & ProfessorSumario.Columns.Fk_Disciplina & " = " & IDDisciplina & ") AND (" & ProfessorSumario.Columns.Fk_OfertaTurno & " = " & IDOfertaTurno & ") AND (" & ProfessorSumario.Columns.Fk_TempoLectivo & " = " & IDTempoLectivo & ") AND (" & ProfessorSumario.Columns.Fk_DistribuicaoModulo & " = " & IDDistribuicaoModulo & ") AND (" & ProfessorSumario.Columns.DataSumario & " = CONVERT(DATETIME,'" & Dia.ToString("dd-MM-yyyy") & "',105)) "
 
-        Dim ds As DataSet = New UtilService().GetDataSet(SQL.GetConnectionString(MilaLia.Core.Shared.BdItem.RECORRENTE), strSql)
+        Dim ds As DataSet = New UtilService().GetDataSet(SQL.GetConnectionString(InovarMais.Core.Shared.BdItem.RECORRENTE), strSql)
         ' True means no summary exists yet for this class, discipline, shift, lesson time, module
         ' and day.
         If ds.Tables(0).Rows.Count = 0 Then
@@ -276,7 +276,7 @@ Partial Public Class ProfessorService
         ' strings. The same slot at other hours counts as free.
         strSql += "WHERE (" & ProfessorSumario.Columns.Fk_Turma & " = " & IDTurma & ") AND (" & ProfessorSumario.Columns.Fk_Disciplina & " = " & IDDisciplina & ") AND (" & ProfessorSumario.Columns.Fk_OfertaTurno & " = " & IDOfertaTurno & ") AND (" & ProfessorSumario.Columns.Fk_TempoLectivo & " = " & IDTempoLectivo & ") AND (" & ProfessorSumario.Columns.Fk_DistribuicaoModulo & " = " & IDDistribuicaoModulo & ") AND (" & ProfessorSumario.Columns.DataSumario & " = CONVERT(DATETIME,'" & Dia.ToString("dd-MM-yyyy") & "',105)) AND (" & ProfessorSumario.Columns.HoraInicio & " = '" & Replace(HoraInicio, "'", "''") & "')AND (" & ProfessorSumario.Columns.HoraFim & " = '" & Replace(HoraFim, "'", "''") & "') "
 
-        Dim ds As DataSet = New UtilService().GetDataSet(SQL.GetConnectionString(MilaLia.Core.Shared.BdItem.RECORRENTE), strSql)
+        Dim ds As DataSet = New UtilService().GetDataSet(SQL.GetConnectionString(InovarMais.Core.Shared.BdItem.RECORRENTE), strSql)
         If ds.Tables(0).Rows.Count = 0 Then
             Return True
         End If

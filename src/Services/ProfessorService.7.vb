@@ -1,12 +1,12 @@
 Imports System.Collections.Generic
-Imports GalmelioMais.Core.Extensions
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Data
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
 Imports RecorrenteService.DALDTOs
 Imports SubSonic
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.Shared
+Imports InovarMais.Core
+Imports InovarMais.Core.Shared
 Imports ServiceStack.Text
 
 Namespace Services

@@ -6,7 +6,7 @@ Partial Public Class ProfessorService
     ''' RegistaLogSumarioFinal once the summary is saved.
     ''' </summary>
     Public Function RegistaLogSumarioInicial(ByVal IDSumario As Integer, ByVal IDUtilizador As Integer, ByVal TipoUtilizador As String, ByVal EnderecoIP As String) As Integer
-        Dim aProfessorSL As New GalmelioRecorrenteDAL.DAL.ProfessorSumarioLog
+        Dim aProfessorSL As New InovarRecorrenteDAL.DAL.ProfessorSumarioLog
         aProfessorSL.Fk_Sumario = IDSumario
         ' Zero means the summary does not exist yet, so the before values are blank and the date
         ' is flagged as unset.
@@ -23,7 +23,7 @@ Partial Public Class ProfessorService
             aProfessorSL.HoraInicioInicial = ""
             aProfessorSL.HoraFimInicial = ""
         Else
-            Dim aProfessorSInicial As New GalmelioRecorrenteDAL.DAL.ProfessorSumario(IDSumario)
+            Dim aProfessorSInicial As New InovarRecorrenteDAL.DAL.ProfessorSumario(IDSumario)
             aProfessorSL.Fk_ProfessorInicial = aProfessorSInicial.Fk_Professor
             aProfessorSL.DataSumarioInicial = aProfessorSInicial.DataSumario
             aProfessorSL.Fk_TempoLectivoInicial = aProfessorSInicial.Fk_TempoLectivo
@@ -50,9 +50,9 @@ Partial Public Class ProfessorService
     ''' Fills the after values of an existing log record from the summary as it is now saved.
     ''' </summary>
     Public Sub RegistaLogSumarioFinal(ByVal IDSumarioLog As Integer, ByVal IDSumario As Integer)
-        Dim aProfessorSFinal As New GalmelioRecorrenteDAL.DAL.ProfessorSumario(IDSumario)
+        Dim aProfessorSFinal As New InovarRecorrenteDAL.DAL.ProfessorSumario(IDSumario)
 
-        Dim aProfessorSL As New GalmelioRecorrenteDAL.DAL.ProfessorSumarioLog(IDSumarioLog)
+        Dim aProfessorSL As New InovarRecorrenteDAL.DAL.ProfessorSumarioLog(IDSumarioLog)
         ' Set again because a log started for a new summary holds zero here.
         aProfessorSL.Fk_Sumario = IDSumario
         aProfessorSL.Fk_Professor = aProfessorSFinal.Fk_Professor
@@ -76,21 +76,21 @@ Partial Public Class ProfessorService
         Dim sql As String = ""
 
         sql = "SELECT "
-        sql += GalmelioRecorrenteDAL.DAL.ProfessorSumario.Columns.DescricaoSumario + ", "
-        sql += GalmelioRecorrenteDAL.DAL.ProfessorSumario.Columns.DataSumario + " "
+        sql += InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.DescricaoSumario + ", "
+        sql += InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.DataSumario + " "
 
-        sql += "FROM " + GalmelioRecorrenteDAL.DAL.Tables.ProfessorSumario + " "
+        sql += "FROM " + InovarRecorrenteDAL.DAL.Tables.ProfessorSumario + " "
 
-        sql += "WHERE (" + GalmelioRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_OfertaTurno + " = " + CStr(IDOfertaTurno) + ") AND ("
-        sql += GalmelioRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Disciplina + " = " + CStr(IDDisciplina) + ") AND ("
-        sql += GalmelioRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Turma + " = " + CStr(IDTurma) + ") AND ("
-        sql += GalmelioRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Professor + " = " + CStr(IDProfessor) + ") "
+        sql += "WHERE (" + InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_OfertaTurno + " = " + CStr(IDOfertaTurno) + ") AND ("
+        sql += InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Disciplina + " = " + CStr(IDDisciplina) + ") AND ("
+        sql += InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Turma + " = " + CStr(IDTurma) + ") AND ("
+        sql += InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Professor + " = " + CStr(IDProfessor) + ") "
 
         ' Descending order puts the highest-numbered summary in the first row, which is the one
         ' read below.
-        sql += "ORDER BY " + GalmelioRecorrenteDAL.DAL.ProfessorSumario.Columns.NumeroSumario + " DESC "
+        sql += "ORDER BY " + InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.NumeroSumario + " DESC "
 
-        Dim ds As DataSet = New UtilService().GetDataSet(GalmelioRecorrenteDAL.SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, sql)
+        Dim ds As DataSet = New UtilService().GetDataSet(InovarRecorrenteDAL.SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, sql)
 
         ' With no matching rows or a NULL description, an empty string is returned.
         If ds.Tables(0).Rows.Count > 0 Then
@@ -105,7 +105,7 @@ Partial Public Class ProfessorService
 
 
     Public Sub AlteraDistribuicaoModuloDoSumario(ByVal idSumario As Integer, ByVal IDDistribuicaoModulo As Integer)
-        Dim aProfessorSumario As New GalmelioRecorrenteDAL.DAL.ProfessorSumario(idSumario)
+        Dim aProfessorSumario As New InovarRecorrenteDAL.DAL.ProfessorSumario(idSumario)
         ' IsNew means no summary with that id was loaded; saving would insert a record instead of
         ' updating one.
         If aProfessorSumario.IsNew = False Then
@@ -117,17 +117,17 @@ Partial Public Class ProfessorService
     Public Function VerificaSeNIFDocenteExiste(ByVal NIF As String) As Boolean
 
         ' Deleted teachers are not filtered out, so any stored tax number counts.
-        Dim sql As SubSonic.SqlQuery = GalmelioRecorrenteDAL.DALIDENT.DB.Select(GalmelioRecorrenteDAL.DALIDENT.Professor.Columns.Pk_Professor).From(GalmelioRecorrenteDAL.DALIDENT.Professor.Schema).Where(GalmelioRecorrenteDAL.DALIDENT.Professor.Columns.NumeroContribuinte).IsEqualTo(NIF)
+        Dim sql As SubSonic.SqlQuery = InovarRecorrenteDAL.DALIDENT.DB.Select(InovarRecorrenteDAL.DALIDENT.Professor.Columns.Pk_Professor).From(InovarRecorrenteDAL.DALIDENT.Professor.Schema).Where(InovarRecorrenteDAL.DALIDENT.Professor.Columns.NumeroContribuinte).IsEqualTo(NIF)
         Dim ds As DataSet = sql.ExecuteDataSet
         Return (ds.Tables(0).Rows.Count > 0)
 
     End Function
 
-    Public Function DaListaProfessores() As List(Of GalmelioRecorrenteDAL.DALIDENT.Professor)
+    Public Function DaListaProfessores() As List(Of InovarRecorrenteDAL.DALIDENT.Professor)
 
-        Dim aProfessorCollection As New GalmelioRecorrenteDAL.DALIDENT.ProfessorCollection
+        Dim aProfessorCollection As New InovarRecorrenteDAL.DALIDENT.ProfessorCollection
         ' Only teachers not flagged as deleted are returned.
-        aProfessorCollection.Where(GalmelioRecorrenteDAL.DALIDENT.Professor.Columns.Apagado, False)
+        aProfessorCollection.Where(InovarRecorrenteDAL.DALIDENT.Professor.Columns.Apagado, False)
         aProfessorCollection.Load()
 
         Return aProfessorCollection.GetList
@@ -139,13 +139,13 @@ Partial Public Class ProfessorService
         Dim sql As String
 
         ' The built statement has no filter, so the WHERE clause is appended as text.
-        sql = GalmelioRecorrenteDAL.DAL.DB.Select(GalmelioRecorrenteDAL.DAL.ProfessorSumario.Columns.Pk_ProfessorSumario).From(GalmelioRecorrenteDAL.DAL.ProfessorSumario.Schema).BuildSqlStatement
-        sql += "WHERE" & " " & "(" + GalmelioRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Turma & " = " & IDTurma & ")"
+        sql = InovarRecorrenteDAL.DAL.DB.Select(InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Pk_ProfessorSumario).From(InovarRecorrenteDAL.DAL.ProfessorSumario.Schema).BuildSqlStatement
+        sql += "WHERE" & " " & "(" + InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Turma & " = " & IDTurma & ")"
         ' Style 105 reads dd-mm-yyyy, the same format written here. Equality compares the full
         ' datetime, so only a value stored at midnight of that day matches.
-        sql += " AND " & "(" & GalmelioRecorrenteDAL.DAL.ProfessorSumario.Columns.DataSumario & " = CONVERT(DATETIME,'" & Dia.ToString("dd-MM-yyyy") & "',105)) "
+        sql += " AND " & "(" & InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.DataSumario & " = CONVERT(DATETIME,'" & Dia.ToString("dd-MM-yyyy") & "',105)) "
 
-        Dim ds As DataSet = New UtilService().GetDataSet(GalmelioRecorrenteDAL.SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, sql)
+        Dim ds As DataSet = New UtilService().GetDataSet(InovarRecorrenteDAL.SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, sql)
         Return (ds.Tables(0).Rows.Count > 0)
 
     End Function

@@ -1,12 +1,12 @@
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
 Imports System.Web.Security
 Imports RecorrenteService.DALDTOs
 Imports SubSonic
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.Extensions
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioMais.Core.Extensions.Collections
+Imports InovarMais.Core
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
 
 Namespace Services
 Partial Public Class ProfessorService
@@ -66,7 +66,7 @@ Partial Public Class ProfessorService
         SQL = SQL & "WHERE (" & ProfessorAgenda.Columns.Fk_Turma & " = " & IDTurma & ") AND (MONTH(" & ProfessorAgenda.Columns.Data & ") = " & Mes & ") AND (YEAR(" & ProfessorAgenda.Columns.Data & ") = " & Ano & ") "
         SQL = SQL & "GROUP BY " & ProfessorAgenda.Columns.Data & " "
         SQL = SQL & "ORDER BY " & ProfessorAgenda.Columns.Data & " "
-        dtLM = GalmelioMais.Core.SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, SQL)
+        dtLM = InovarMais.Core.SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, SQL)
         For Each dr As DataRow In dtLM.Rows
             ' ID and Dia hold the same zero-padded day/month/year text. Day 5 of month 3 gives
             ' "05/03/" followed by the year.
@@ -210,14 +210,14 @@ Partial Public Class ProfessorService
                     login = l.Login
                     pass = l.Passw
                 End If
-                GalmelioMembership.CreateUser(login, pass, l.Email)
+                InovarMembership.CreateUser(login, pass, l.Email)
 
                 Roles.AddUserToRole(login, "Pessoal Docente")
 
                 Dim lg As New DALIDENT.LigacaoUtilizadorProfessor()
                 lg.Fk_Professor = p.Pk_Professor
                 ' This cast requires the membership provider's user key to be an integer.
-                lg.Fk_Utilizador = CInt(GalmelioMembership.GetUser(login).ProviderUserKey)
+                lg.Fk_Utilizador = CInt(InovarMembership.GetUser(login).ProviderUserKey)
                 lg.Save()
             End If
         Next
@@ -284,7 +284,7 @@ Partial Public Class ProfessorService
         IDTurma
 
 
-        Dim dt As DataTable = GalmelioMais.Core.SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, sql)
+        Dim dt As DataTable = InovarMais.Core.SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, sql)
         Return dt
 
     End Function

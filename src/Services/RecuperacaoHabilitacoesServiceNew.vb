@@ -1,13 +1,13 @@
 Imports System.ServiceModel
-Imports MilaLia.Core.Extensions.Collections
-Imports MilaLia.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
+Imports InovarMais.Core.Extensions.Data
 Imports InovarRecorrenteDAL
 Imports InovarRecorrenteDAL.DAL
 Imports InovarRecorrenteDAL.SubSonicHelper
 Imports InovarRecorrenteDAL.SubSonicHelper.ConnString
 Imports RecorrenteService.DALDTOs
 Imports SubSonic
-Imports MilaLia.Core.Extensions
+Imports InovarMais.Core.Extensions
 Imports System.Web.Util
 Imports InovarServices
 

@@ -1,6 +1,6 @@
-Imports GalmelioRecorrenteDAL.DALIDENT
+Imports InovarRecorrenteDAL.DALIDENT
 Imports RecorrenteService.Sige3ws36
-Imports GalmelioRecorrenteDAL
+Imports InovarRecorrenteDAL
 
 Namespace Services
 Public Class Sige3Service
