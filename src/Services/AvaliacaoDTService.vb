@@ -17,7 +17,7 @@ Public Class AvaliacaoDTService
         Dim listaAlunos As New List(Of AvaliacaoDTService.Aluno)
         ' One row per enrolment line of the class, carrying the student, the class number, the
         ' enrolment status and the subject and option group from the curriculum.
-        Dim alunosData As Data.DataTable = DB.Select(DAL.Matricula.Columns.Fk_Aluno, _
+        Dim alunosData As DataTable = DB.Select(DAL.Matricula.Columns.Fk_Aluno, _
                                                      DAL.Matricula.Columns.NumeroOrdemTurma, _
                                                      DAL.LinhaMatricula.Columns.Fk_SituacaoMatricula, _
                                                      DAL.MatrizCurricular.Columns.Fk_Disciplina, DAL.MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar) _
@@ -37,7 +37,7 @@ Public Class AvaliacaoDTService
         Dim alunosIds As List(Of Int32) = alunosData.Distinct(DAL.Matricula.Columns.Fk_Aluno)
 
         ''OBTER AVALIACOES
-        Dim dadosHEVA As Data.DataTable = DB.Select("DISTINCT " & DAL.HabilitacoesRecorrente.Columns.Pk_HabilitacoesRecorrente, _
+        Dim dadosHEVA As DataTable = DB.Select("DISTINCT " & DAL.HabilitacoesRecorrente.Columns.Pk_HabilitacoesRecorrente, _
                                                     DAL.HabilitacoesRecorrente.Columns.Fk_Aluno, _
                                                     DAL.HabilitacoesRecorrente.Columns.Fk_Curso, _
                                                     DAL.HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina, _

@@ -89,7 +89,7 @@ Public Class CursoRecorrenteService
 
             ' Placeholder with zeros and 1 Jan 1900 for empty slots; each slot gets its own clone
             ' so filling one never changes another.
-            Dim Mmodulo1 = New DTOMenuMatriculaModuloNew(0, 0, 0, New Date(1900, 1, 1), 0)
+            Dim Mmodulo1 = New DTOMenuMatriculaModuloNew(0, 0, 0, New Date(1900, 1, 1), 0, "", False)
             Dim M1modulo1 = Mmodulo1.Clone()
             Dim M1modulo2 = Mmodulo1.Clone()
             Dim M1modulo3 = Mmodulo1.Clone()
@@ -301,7 +301,7 @@ Public Class CursoRecorrenteService
             End If
             Dim Rmodulos As List(Of DAL.HabilitacoesRecorrenteDisciplinasModulo) = habDModulos.FindAll(Function(x) x.Fk_HabilitacoesRecorrenteDisciplinas = Fk_Hab)
 
-            Dim Mmodulo1 = New DTOMenuMatriculaModuloNew(0, 0, 0, New Date(1900, 1, 1), 0)
+            Dim Mmodulo1 = New DTOMenuMatriculaModuloNew(0, 0, 0, New Date(1900, 1, 1), 0, "", False)
             Dim M1modulo1 = Mmodulo1.Clone()
             Dim M1modulo2 = Mmodulo1.Clone()
             Dim M1modulo3 = Mmodulo1.Clone()

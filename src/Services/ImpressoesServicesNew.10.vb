@@ -56,7 +56,7 @@ Partial Public Class ImpressoesServicesNew
 
         If idsquery.Count() = 0 Then Return dt
 
-        Dim danomes = DaIdentAlunos(idsquery.ToList())
+        Dim danomes = UtilService.DaIdentAlunos(idsquery.ToList())
 
         Dim sitmat = (New SituacaoMatriculaCollection).Load().GetList()
         ' Buscar os alunos admitidos oral

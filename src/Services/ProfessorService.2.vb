@@ -11,7 +11,7 @@ Imports InovarMais.Core.Extensions.Data
 Namespace Services
     Partial Public Class ProfessorService
 
-        Public Function DaListaProfessoresAnoLectivo(AnoLectivo As Integer, IDEscola As Integer) As Data.DataTable
+        Public Function DaListaProfessoresAnoLectivo(AnoLectivo As Integer, IDEscola As Integer) As DataTable
             ' The professor table is read from the separate Ident database by a three-part name,
             ' and the school filter applies to that table. DISTINCT gives one row per professor,
             ' however many shifts they teach in the year, sorted by name.

@@ -7,6 +7,7 @@ Imports InovarMais.Core.Extensions.Data
 
 Namespace Services
     Partial Public Class ProfessorService
+        Implements IProfessorService
         ''' <summary>
         ''' Renumbers the lesson summaries of one discipline and class from 1 upwards, in order of
         ''' date and then lesson period. For example, summaries on 3 Mar period 2, 3 Mar period 1

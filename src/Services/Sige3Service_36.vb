@@ -156,7 +156,7 @@ Namespace Services
             'Ve se esta definido na tabela de equivalencias de escalaoes ... caso contrario utiliza Escalao Normal por defeito
             If EquivEscaloesSIGE3 IsNot Nothing Then
                 For Each EquivEsc As DTOEquivaEscalaoSIGE3 In EquivEscaloesSIGE3.Lista_Escaloes
-                    If EquivEsc.Nome_EscalaoInovar = Escalao Then
+                    If EquivEsc.Nome_EscalaoGalmelio = Escalao Then
                         For Each escalao_i In EscaloesSige
                             If escalao_i.ID = EquivEsc.PK_EscalaoSIGE Then
                                 Return escalao_i
@@ -559,6 +559,14 @@ Namespace Services
         ''' <summary>
         ''' Any error from the test call, including an unreachable URL, is reported as False.
         ''' </summary>
+        Public Function DaEquivalenciaEscaloesSIGE3(IDEscola As Integer, AnoLectivo As Integer) As DTOConfigEscalaoSIGE3 Implements ISige3Service.DaEquivalenciaEscaloesSIGE3
+            Return New Sige3Service().DaEquivalenciaEscaloesSIGE3(IDEscola, AnoLectivo)
+        End Function
+
+        Public Sub GravaEquivalenciaEscaloesSIGE3(IDEscola As Integer, AnoLectivo As Integer, D As DTOConfigEscalaoSIGE3) Implements ISige3Service.GravaEquivalenciaEscaloesSIGE3
+            Call New Sige3Service().GravaEquivalenciaEscaloesSIGE3(IDEscola, AnoLectivo, D)
+        End Sub
+
         Public Function VerificaLigacaoWebServiceSigeOK(url As String) As Boolean Implements ISige3Service.VerificaLigacaoWebServiceSigeOK
             Dim ws As New SIGE3WebServiceSoapClient()
             ws.Endpoint.Address = New System.ServiceModel.EndpointAddress(url)

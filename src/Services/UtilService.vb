@@ -1012,7 +1012,7 @@ Public Class UtilService
         Dim Separador As String
         Separador = System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator '= ","
 
-        If InStr(Valor, Separador, CompareMethod.Text) = 0 Then
+        If InStr(CStr(Valor), Separador, CompareMethod.Text) = 0 Then
             Return Valor
         Else
             Dim Inteiro As String

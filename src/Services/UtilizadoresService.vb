@@ -42,7 +42,7 @@ Public Class UtilizadoresService
                 End If
             Next
 
-            listaResult.Add(New DTOUtilizadores(objRow("PK_Utilizador"), objRow("FK_Professor"), objRow("NomeUtilizador"), objRow("Login"), objRow("Password"), objRow("Email"), nomePerfil))
+            listaResult.Add(New DTOUtilizadores(objRow("PK_Utilizador"), objRow("FK_Professor"), objRow("NomeUtilizador"), objRow("Login"), objRow("Email"), nomePerfil))
 
         Next
         Return listaResult
