@@ -6,8 +6,7 @@ Imports MySqlConnector
 ''' at 127.0.0.1, then gives the tests short helpers to set up rows and read them back.
 ''' </summary>
 Public Class Database
-    Public Const Port As Integer = 3316
-    Public Shared ReadOnly Servidor As String = "Server=127.0.0.1;Port=" & Port & ";User ID=root;Password=;AllowUserVariables=true"
+    Public Shared ReadOnly Servidor As String = Configuration.ConfigurationManager.ConnectionStrings("SubSonicProviderInovarRecorrente").ConnectionString.Replace("Database=dbo;", "") & ";AllowUserVariables=true"
 
     Public Sub New()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-PT")
