@@ -88,9 +88,9 @@ CREATE TABLE D_AnoLectivo (
 CREATE TABLE D_AnoLectivoTempoLectivo (
     PK_AnoLectivoTempoLectivo INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
     FK_AnoLectivo INT NULL,
+    Tempo INT NULL,
     HoraInicio VARCHAR(255) NULL,
-    HoraTermo VARCHAR(255) NULL,
-    Tempo INT NULL
+    HoraTermo VARCHAR(255) NULL
 );
 CREATE TABLE D_Cae (
     PK_Cae INT NOT NULL AUTO_INCREMENT PRIMARY KEY,

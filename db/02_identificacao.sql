@@ -4,14 +4,14 @@
 CREATE TABLE D_EquivEscalaoSIGE3 (
     PK_EquivEscalaoSIGE3 INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
     AnoLectivo INT NULL,
-    EscalaoNormalSIGE3 INT NULL,
+    EscalaoNormalSIGE3 VARCHAR(255) NULL,
     FK_Escola INT NULL,
     IDEscalaoNormalSIGE3 INT NULL
 );
 CREATE TABLE D_EquivEscalaoSIGE3Escaloes (
     PK_EquivEscalaoSIGE3Escaloes INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-    EscalaoGalmelio INT NULL,
-    EscalaoSIGE3 INT NULL,
+    EscalaoGalmelio VARCHAR(255) NULL,
+    EscalaoSIGE3 VARCHAR(255) NULL,
     FK_EquivEscalaoSIGE3 INT NULL,
     IDEscalaoSIGE3 INT NULL
 );

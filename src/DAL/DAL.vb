@@ -66,6 +66,10 @@ Public Class ActasDireccaoCurso
         t.AddColumn("Acta", DbType.String)
         t.AddColumn("Data", DbType.DateTime)
         t.AddColumn("FK_Curso", DbType.Int32)
+        t.AddColumn("FK_Presidente", DbType.Int32)
+        t.AddColumn("FK_Secretario", DbType.Int32)
+        t.AddColumn("Hora", DbType.String)
+        t.AddColumn("ActaBloqueada", DbType.Boolean)
         Return t
     End Function
     Protected Overrides Function GetSchema() As TableSchema.Table
@@ -114,6 +118,7 @@ Public Class ActasDireccaoCursoOrdemTrabalho
         Dim t As New TableSchema.Table("M_ActasDireccaoCursoOrdemTrabalhos", "SubSonicProviderInovarRecorrente")
         t.AddColumn("PK_ActaDireccaoCursoOrdemTrabalhos", DbType.Int32, True)
         t.AddColumn("FK_ActaDireccaoCurso", DbType.Int32)
+        t.AddColumn("OrdemTrabalhos", DbType.String)
         Return t
     End Function
     Protected Overrides Function GetSchema() As TableSchema.Table
@@ -144,6 +149,7 @@ Public Class ActasDireccaoCursoOutrosElemento
         t.AddColumn("PK_ActaDireccaoCursoOutrosElementos", DbType.Int32, True)
         t.AddColumn("Disciplina", DbType.String)
         t.AddColumn("FK_ActaDireccaoCurso", DbType.Int32)
+        t.AddColumn("Professor", DbType.String)
         Return t
     End Function
     Protected Overrides Function GetSchema() As TableSchema.Table
@@ -437,9 +443,9 @@ Public Class AnoLectivoTempoLectivo
         Dim t As New TableSchema.Table("D_AnoLectivoTempoLectivo", "SubSonicProviderInovarRecorrente")
         t.AddColumn("PK_AnoLectivoTempoLectivo", DbType.Int32, True)
         t.AddColumn("FK_AnoLectivo", DbType.Int32)
+        t.AddColumn("Tempo", DbType.Int32)
         t.AddColumn("HoraInicio", DbType.String)
         t.AddColumn("HoraTermo", DbType.String)
-        t.AddColumn("Tempo", DbType.Int32)
         Return t
     End Function
     Protected Overrides Function GetSchema() As TableSchema.Table
@@ -6709,6 +6715,7 @@ Public Class TipologiaEscolaMISI
         Dim t As New TableSchema.Table("D_TipologiaEscolaMISI", "SubSonicProviderInovarRecorrente")
         t.AddColumn("PK_TipologiaEscolaMISI", DbType.Int32, True)
         t.AddColumn("CodigoMISI", DbType.String)
+        t.AddColumn("Descricao", DbType.String)
         Return t
     End Function
     Protected Overrides Function GetSchema() As TableSchema.Table

@@ -523,7 +523,7 @@ Public Class EquivEscalaoSIGE3
         Dim t As New TableSchema.Table("D_EquivEscalaoSIGE3", "SubSonicProviderIdentificacao")
         t.AddColumn("PK_EquivEscalaoSIGE3", DbType.Int32, True)
         t.AddColumn("AnoLectivo", DbType.Int32)
-        t.AddColumn("EscalaoNormalSIGE3", DbType.Int32)
+        t.AddColumn("EscalaoNormalSIGE3", DbType.String)
         t.AddColumn("FK_Escola", DbType.Int32)
         t.AddColumn("IDEscalaoNormalSIGE3", DbType.Int32)
         Return t
@@ -558,9 +558,9 @@ Public Class EquivEscalaoSIGE3
         End Set
     End Property
 
-    Public Property EscalaoNormalSIGE3 As Integer
+    Public Property EscalaoNormalSIGE3 As String
         Get
-            Return GetColumnValue(Of Integer)("EscalaoNormalSIGE3")
+            Return GetColumnValue(Of String)("EscalaoNormalSIGE3")
         End Get
         Set
             SetColumnValue("EscalaoNormalSIGE3", Value)
@@ -602,8 +602,8 @@ Public Class EquivEscalaoSIGE3Escalo
     Private Shared Function BuildSchema() As TableSchema.Table
         Dim t As New TableSchema.Table("D_EquivEscalaoSIGE3Escaloes", "SubSonicProviderIdentificacao")
         t.AddColumn("PK_EquivEscalaoSIGE3Escaloes", DbType.Int32, True)
-        t.AddColumn("EscalaoGalmelio", DbType.Int32)
-        t.AddColumn("EscalaoSIGE3", DbType.Int32)
+        t.AddColumn("EscalaoGalmelio", DbType.String)
+        t.AddColumn("EscalaoSIGE3", DbType.String)
         t.AddColumn("FK_EquivEscalaoSIGE3", DbType.Int32)
         t.AddColumn("IDEscalaoSIGE3", DbType.Int32)
         Return t
@@ -620,18 +620,18 @@ Public Class EquivEscalaoSIGE3Escalo
         Public Const IDEscalaoSIGE3 As String = "IDEscalaoSIGE3"
     End Class
 
-    Public Property EscalaoGalmelio As Integer
+    Public Property EscalaoGalmelio As String
         Get
-            Return GetColumnValue(Of Integer)("EscalaoGalmelio")
+            Return GetColumnValue(Of String)("EscalaoGalmelio")
         End Get
         Set
             SetColumnValue("EscalaoGalmelio", Value)
         End Set
     End Property
 
-    Public Property EscalaoSIGE3 As Integer
+    Public Property EscalaoSIGE3 As String
         Get
-            Return GetColumnValue(Of Integer)("EscalaoSIGE3")
+            Return GetColumnValue(Of String)("EscalaoSIGE3")
         End Get
         Set
             SetColumnValue("EscalaoSIGE3", Value)

@@ -423,6 +423,7 @@ Public Class AuxilioService
             ' The record is looked up by student only after CriaCurriculoNasHabilitacoes has run,
             ' so a record saved by that call is found here.
             Dim hNew As New HabilitacoesRecorrente(HabilitacoesRecorrente.Columns.Fk_Aluno, idAl)
+            lHs.Add(hNew)
 
             Dim matServ As New MatriculaService
 

@@ -6,6 +6,9 @@
 ' code's own SQL over Utilizador, UtilizadorNoPerfil and NomesUtilizadores sees the same users.
 ' Only what the code calls: GetUser by login and by key, CreateUser, UpdateUser (the e-mail),
 ' GetAllUsers, DeleteUser. Every other member throws NotSupportedException.
+' Under Mono, where the process has no entry assembly (a test runner's domain), System.Web reads its
+' sections (and then every ConfigurationManager setting) from System.Web.dll.config in the base folder
+' instead of the domain's .config: such a caller puts a copy of its .config there (the tests' fixture does).
 Imports System.Configuration.Provider
 Imports System.Web.Security
 

@@ -71,6 +71,9 @@ Namespace Global.SqlServerStandIn
                 prm.Value = v
                 cmd.Parameters.Add(prm)
             Next
+            ' Bytes go as a prepared statement's binary value: MySqlConnector inlines them with backslash escapes,
+            ' which the session's NO_BACKSLASH_ESCAPES would store as written (ImagensService.GravaFotoAluno).
+            If parameters.Any(Function(p) TypeOf p.Value Is Byte()) Then cmd.Prepare()
         End Sub
 
         ''' <summary>First result set as a DataTable (empty table when there is none); throws on an SQL error.</summary>

@@ -9,7 +9,11 @@ Public Class Database
     Public Shared ReadOnly Servidor As String = Configuration.ConfigurationManager.ConnectionStrings("SubSonicProviderInovarRecorrente").ConnectionString.Replace("Database=dbo;", "") & ";AllowUserVariables=true"
 
     Public Sub New()
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-PT")
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("pt-PT")
+        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.DefaultThreadCurrentCulture
+        ' Mono's System.Web (Membership, Roles), in the runner's domain that has no entry assembly, reads its settings
+        ' (and from then on every ConfigurationManager setting) from System.Web.dll.config in the base folder.
+        File.Copy(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "System.Web.dll.config"), True)
         Dim pasta = AppDomain.CurrentDomain.BaseDirectory
         Do Until Directory.Exists(Path.Combine(pasta, "db"))
             pasta = Path.GetDirectoryName(pasta)
@@ -20,6 +24,16 @@ Public Class Database
             For Each ficheiro In Directory.GetFiles(Path.Combine(pasta, "db"), "*.sql").OrderBy(Function(f) f)
                 Run(conn, File.ReadAllText(ficheiro))
                 Run(conn, "USE dbo;")
+            Next
+            ' Auto-numbered rows start above the ids that the tests write explicitly.
+            Dim tabelas As New List(Of String)
+            Using cmd As New MySqlCommand("SELECT CONCAT(table_schema, '.', table_name) FROM information_schema.tables WHERE table_schema IN ('dbo', 'basico') AND auto_increment IS NOT NULL", conn), r = cmd.ExecuteReader()
+                While r.Read()
+                    tabelas.Add(r.GetString(0))
+                End While
+            End Using
+            For Each t In tabelas
+                Run(conn, "ALTER TABLE " & t & " AUTO_INCREMENT = 1000000")
             Next
         End Using
     End Sub
