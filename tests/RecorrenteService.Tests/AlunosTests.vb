@@ -14,9 +14,6 @@ End Module
 
 <Collection("db")>
 Public Class AlunosTests
-    Public Sub New()
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-PT")
-    End Sub
 
     Friend Shared Function Aluno(nome As String, processo As Integer, escola As Integer, Optional bi As Object = Nothing,
                                  Optional pai As String = Nothing, Optional nascimento As Object = Nothing) As Integer
@@ -38,46 +35,51 @@ Public Class AlunosTests
     End Function
 
     <Fact>
-    Public Sub J01_SearchesStudentsByNameTextAndNumber()
+    Public Sub J01_SearchesStudents()
         Dim ana = Aluno("A1-Ana Silva", 101001, 101, 101900101)
         Dim rui = Aluno("A1-Rui Costa", 101002, 101, Nothing, "A1-Ana Pai")
         Aluno("A1-Ana Outra Escola", 101003, 102)
         Dim turma = Matricular(ana, 2101, 101, "10", "A1-10A")(0)
-        Dim ent As New Entidade
+        Dim svc As New AlunoService
 
-        Assert.Equal(rui, ent.DaPKAlunoPeloProcesso(101002, 101))
-        Assert.Equal(0, ent.DaPKAlunoPeloProcesso(101003, 101))
-        Assert.Equal({ana, rui}, ent.DaListaPKAlunosFiltroNome("A1-%").Intersect({ana, rui, -1}).OrderBy(Function(x) x).ToArray())
-        Dim ds = ent.DaListaAlunosFiltroNome("A1-Ana%")
-        Assert.Equal({"A1-Ana Outra Escola", "A1-Ana Silva"}, Coluna(Of String)(ds, "Nome").OrderBy(Function(x) x).ToArray())
-        Assert.Equal(101001, ds.Tables(0).Select("PK_Aluno = " & ana)(0)("Processo"))
-        Assert.Equal(1, ent.DaListaAlunosFiltroNome("A1-Ana%", 2, 1).Tables(0).Rows.Count)
-        Dim estranho = Aluno("_A1-Estranho", 101004, 101)
-        Dim estranhos = Coluna(Of Integer)(ent.DaListaAlunosFiltroNomeCaractEstranhos(), "PK_Aluno")
-        Assert.Contains(estranho, estranhos)
-        Assert.DoesNotContain(ana, estranhos)
-
-        ' Text matches the name or the parents' names in the school; numbers match process number or BI.
-        Dim porTexto = Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroTexto("A1 Ana", 101), "FK_Aluno")
-        Assert.Equal({ana, rui}, porTexto.OrderBy(Function(x) x).ToArray())
-        Assert.Equal({rui}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroNumero(101002, 101), "FK_Aluno"))
-        ' The SQL text the other search path hands to GetDataSet runs on the stand-in as it is.
-        Dim texto = SqlServerStandIn.Db.Fill("SubSonicProviderIdentificacao", ent.DaQueryListaPK_AlunosFiltroTexto("A1-Ana Sil", 101))
-        Dim numero = SqlServerStandIn.Db.Fill("SubSonicProviderIdentificacao", ent.DaQueryListaPK_AlunosFiltroNumero(101900101, 101))
-        Assert.Equal({ana, ana}, Coluna(Of Integer)(texto, "FK_Aluno").Concat(Coluna(Of Integer)(numero, "FK_Aluno")))
-
-        Dim lista = New AlunoService().DaListaAlunosProcura(101, True, False, "A1-Ana", 2101).OrderBy(Function(x) x.PK_Aluno).ToList()
+        Dim lista = svc.DaListaAlunosProcura(101, True, False, "A1-Ana", 2101).OrderBy(Function(x) x.PK_Aluno).ToList()
         Assert.Equal({ana, rui}, lista.Select(Function(x) x.PK_Aluno).ToArray())
         Assert.Equal({"10", "A1-10A", CStr(turma)}, {lista(0).Turmas, lista(0).Anos, CStr(lista(0).FK_Turma)})
         Assert.Equal("A1-Rui Costa" & vbNewLine & "     Pai: A1-Ana Pai", lista(1).Texto)
         Assert.Equal(0, lista(1).FK_Turma)
-        Dim porBi = New AlunoService().DaListaAlunosProcura(101, True, True, "101900101", 2101).Single()
-        Assert.Equal("A1-Ana Silva" & vbNewLine & "     BI: 101900101", porBi.Texto)
-
-        Assert.Equal({"10#A1-10A#" & turma}, New AlunoService().DaAnoTurmaAluno(ana, 2101).ToArray())
-        Assert.Empty(New AlunoService().DaAnoTurmaAluno(ana, 2102))
+        Assert.Equal("A1-Ana Silva" & vbNewLine & "     BI: 101900101", svc.DaListaAlunosProcura(101, True, True, "101900101", 2101).Single().Texto)
+        Assert.Equal({"10#A1-10A#" & turma}, svc.DaAnoTurmaAluno(ana, 2101).ToArray())
+        Assert.Empty(svc.DaAnoTurmaAluno(ana, 2102))
         Assert.Equal(rui, New MatriculaService().DaIDPorProcesso("101002", True).Pk_IdentAluno)
         Assert.Null(New MatriculaService().DaIDPorProcesso(" ", True))
+    End Sub
+
+    <Fact>
+    Public Sub EntidadeSearchesFilterBySchoolNamePatternAndNumber()
+        Dim ana = Aluno("A1-Bia Silva", 101005, 101, 101900105)
+        Dim rui = Aluno("A1-Rui Bia", 101006, 101, Nothing, "A1-Bia Pai")
+        Dim outra = Aluno("A1-Bia Outra Escola", 101007, 102)
+        Dim estranho = Aluno("_A1-Estranho", 101004, 101)
+        Dim ent As New Entidade
+
+        Assert.Equal({rui, 0}, {ent.DaPKAlunoPeloProcesso(101006, 101), ent.DaPKAlunoPeloProcesso(101007, 101)})
+        Assert.Equal({ana, outra}, ent.DaListaPKAlunosFiltroNome("A1-Bia%").OrderBy(Function(x) x))
+        Dim ds = ent.DaListaAlunosFiltroNome("A1-Bia%")
+        Assert.Equal({"A1-Bia Outra Escola", "A1-Bia Silva"}, Coluna(Of String)(ds, "Nome").OrderBy(Function(x) x))
+        Assert.Equal(101005, ds.Tables(0).Select("PK_Aluno = " & ana)(0)("Processo"))
+        Assert.Equal(1, ent.DaListaAlunosFiltroNome("A1-Bia%", 2, 1).Tables(0).Rows.Count)
+        Dim estranhos = Coluna(Of Integer)(ent.DaListaAlunosFiltroNomeCaractEstranhos(), "PK_Aluno")
+        Assert.Contains(estranho, estranhos)
+        Assert.DoesNotContain(ana, estranhos)
+
+        ' Words are matched in order in the name or the parents' names, in the school only.
+        Assert.Equal({ana, rui}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroTexto("A1 Bia", 101), "FK_Aluno").OrderBy(Function(x) x))
+        Assert.Equal({ana}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroTexto("Bia Sil", 101), "FK_Aluno"))
+        Assert.Equal({rui}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroNumero(101006, 101), "FK_Aluno"))
+        ' The SQL text that the other search path hands to GetDataSet runs on the stand-in as it is.
+        Dim texto = SqlServerStandIn.Db.Fill("SubSonicProviderIdentificacao", ent.DaQueryListaPK_AlunosFiltroTexto("A1-Bia Sil", 101))
+        Dim numero = SqlServerStandIn.Db.Fill("SubSonicProviderIdentificacao", ent.DaQueryListaPK_AlunosFiltroNumero(101900105, 101))
+        Assert.Equal({ana, ana}, Coluna(Of Integer)(texto, "FK_Aluno").Concat(Coluna(Of Integer)(numero, "FK_Aluno")))
     End Sub
 
     <Fact>

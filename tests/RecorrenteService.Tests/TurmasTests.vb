@@ -2,57 +2,34 @@ Imports RecorrenteService.Services
 
 ''' <summary>Rows of courses, classes and teachers (ids 202000-202999, years 2201-2219, names "T2-").</summary>
 Friend Module T2
-    Private reservado As Boolean
-    ''' <summary>
-    ''' Once per run, moves each table's auto-number past 202500 before the first explicit id below it, so that rows other
-    ''' tests or the code number themselves later never take one of these ids.
-    ''' </summary>
-    Sub Reserva()
-        If reservado Then Return
-        reservado = True
-        For Each t In {"C_Curso", "C_Disciplina", "C_MatrizCurricular", "C_DistribuicaoCurricular", "M_Turma", "M_OfertaCurricular", "M_OfertaTurno", "D_Professor",
-                       "P_ProfessorTurno", "I_IdentAluno", "M_Matricula", "D_NomeAnoEscolar", "D_AnoLectivoTempoLectivo", "P_ProfessorSumario"}
-            Dim pk = "PK_" & t.Substring(2)
-            Database.Exec($"INSERT INTO {t} ({pk}) SELECT 202500 FROM DUAL WHERE NOT EXISTS (SELECT * FROM {t} WHERE {pk} >= 202500); DELETE FROM {t} WHERE {pk} = 202500")
-        Next
-    End Sub
     Sub Curso(id As Integer, nome As String, Optional oficial As Boolean = False)
-        Reserva()
         Database.Exec("INSERT INTO C_Curso (PK_Curso, Nome, CodigoInterno, FK_Escola, CursoOficial) VALUES (@p0, @p1, @p2, 201, @p3)", id, nome, "C" & id, oficial)
     End Sub
     Sub Disciplina(id As Integer, nome As String)
-        Reserva()
         Database.Exec("INSERT INTO C_Disciplina (PK_Disciplina, NomeExtenso, Sigla) VALUES (@p0, @p1, @p2)", id, nome, "D" & id)
     End Sub
     Sub Matriz(id As Integer, curso As Integer, disciplina As Integer, ordem As Integer, Optional ativo As Boolean = True)
-        Reserva()
         Database.Exec("INSERT INTO C_MatrizCurricular (PK_MatrizCurricular, FK_Curso, FK_Disciplina, FK_GrupoOpcaoDisciplinar, FK_ComponenteFormacao, Ordem, Ativo) VALUES (@p0, @p1, @p2, 0, 1, @p3, @p4)", id, curso, disciplina, ordem, ativo)
     End Sub
     Sub Distribuicao(id As Integer, matriz As Integer, ano As Integer, carga As Integer)
-        Reserva()
         Database.Exec("INSERT INTO C_DistribuicaoCurricular (PK_DistribuicaoCurricular, FK_MatrizCurricular, Ano, CargaHorariaMaxima, Ordem, FK_Escola) VALUES (@p0, @p1, @p2, @p3, 1, 201)", id, matriz, ano, carga)
     End Sub
     Sub Turma(id As Integer, ano As Integer, nome As String, Optional fkAno As Integer = 10)
-        Reserva()
         Database.Exec("INSERT INTO M_Turma (PK_Turma, AnoLectivo, Designacao, FK_Ano) VALUES (@p0, @p1, @p2, @p3)", id, ano, nome, fkAno)
     End Sub
     ''' <summary>An offer of the matrix row in the class, with shift id = offer id (number 1).</summary>
     Sub Oferta(id As Integer, turma As Integer, matriz As Integer, carga As Integer)
-        Reserva()
         Database.Exec("INSERT INTO M_OfertaCurricular (PK_OfertaCurricular, FK_Turma, FK_MatrizCurricular, CargaHoraria, FK_Escola, Ordem) VALUES (@p0, @p1, @p2, @p3, 201, 1)", id, turma, matriz, carga)
         Database.Exec("INSERT INTO M_OfertaTurno (PK_OfertaTurno, FK_OfertaCurricular, Numero) VALUES (@p0, @p0, 1)", id)
     End Sub
     Sub Professor(id As Integer, nome As String, Optional nif As String = Nothing)
-        Reserva()
         Database.Exec("INSERT INTO D_Professor (PK_Professor, Nome, NomeReduzido, NumeroContribuinte, FK_Escola, Apagado) VALUES (@p0, @p1, @p1, @p2, 201, 0)", id, nome, nif)
     End Sub
     Sub ProfessorTurno(id As Integer, turno As Integer, professor As Integer, Optional activo As Boolean = True)
-        Reserva()
         Database.Exec("INSERT INTO P_ProfessorTurno (PK_ProfessorTurno, FK_OfertaTurno, FK_Professor, Activo, Inicio, Fim) VALUES (@p0, @p1, @p2, @p3, '2025-09-01', '2026-06-30')", id, turno, professor, activo)
     End Sub
     ''' <summary>A student (IdentAluno id = enrolment id) enrolled with a line in the shift.</summary>
     Sub Aluno(id As Integer, turno As Integer, nome As String, ordem As Integer, Optional email As String = "")
-        Reserva()
         Database.Exec("INSERT INTO I_IdentAluno (PK_IdentAluno, Nome, NumeroProcesso, Email, Nascimento) VALUES (@p0, @p1, @p0, @p2, '2000-01-01')", id, nome, email)
         Database.Exec("INSERT INTO M_Matricula (PK_Matricula, FK_Aluno, NumeroOrdemTurma, Presencial, MatriculaActiva) VALUES (@p0, @p0, @p1, 1, 1)", id, ordem)
         LinhaMatricula(id, turno)
