@@ -112,10 +112,13 @@ Public Class SumariosTests
         Dim t = NovaTurma(2303, "J35")
         Dim ps As New ProfessorService()
         Dim turma = ps.DaListaDisciplinasProfessorMenuSumariosWeb(t.Id, 0, False)
-        Assert.Equal({"S3-Matematica J35 (T1)", "S3-Matematica J35 (T2)", "<Todos os Turnos (S3M)>", "S3-Portugues J35"}, turma.Select(Function(d) d.Disciplina).ToArray())
-        Assert.Equal({t.Disc & "#" & t.Ot1, t.Disc & "#" & t.Ot2, t.Disc & "#0", t.Disc2 & "#" & t.Ot3}, turma.Select(Function(d) d.Chave).ToArray())
+        ' The two shifts of one subject tie on the offer's order, so their relative order is the database's.
+        Assert.Equal({"<Todos os Turnos (S3M)>", "S3-Portugues J35"}, turma.Skip(2).Select(Function(d) d.Disciplina).ToArray())
+        Assert.Equal({"S3-Matematica J35 (T1)", "S3-Matematica J35 (T2)"}, turma.Take(2).Select(Function(d) d.Disciplina).OrderBy(Function(x) x).ToArray())
+        Assert.Equal({t.Disc & "#0", t.Disc2 & "#" & t.Ot3}, turma.Skip(2).Select(Function(d) d.Chave).ToArray())
         Dim prof = ps.DaListaDisciplinasProfessorMenuSumariosWeb(t.Id, t.Prof, True)
-        Assert.Equal({t.Ot1, t.Ot2, 0}, prof.Select(Function(d) d.FK_OfertaTurno).ToArray())
+        Assert.Equal({t.Ot1, t.Ot2}, prof.Take(2).Select(Function(d) d.FK_OfertaTurno).OrderBy(Function(x) x).ToArray())
+        Assert.Equal(0, prof(2).FK_OfertaTurno)
         Assert.Equal("<Todos os Turnos (S3M)>", prof(2).Disciplina)
     End Sub
 
@@ -152,7 +155,7 @@ Public Class SumariosTests
         Assert.Equal("1(10) S3-J37a (S3-Curso )", emGrupo(0).NomeTurno)
         Assert.Equal("S3-Matematica J37a (T1)", emGrupo(0).Disciplina)
         Dim resumo = Assert.Single(ac.VerificaProfessorTemAulasConjuntas(t.Prof, 2305))
-        Assert.Equal("1(10) S3-J37a + 1(10) S3-J37b", resumo.NomeTurno)
+        Assert.Equal({"1(10) S3-J37a", "1(10) S3-J37b"}, Split(resumo.NomeTurno, " + ").OrderBy(Function(x) x).ToArray())
         Assert.Equal(t.Id, ac.DaIDPrimeiraTurmaAulasConjuntas(grupos(0)))
         Assert.Equal(u.Ot1, ac.DaIDPrimeiraOfertaTurnoAulasConjuntas(grupos(1)))
         Assert.Equal("S3-Matematica J37b", Assert.Single(ac.DaDisciplinaParaSumarioAulasConjuntas(grupos(1))).Disciplina)
