@@ -209,8 +209,6 @@ Public Class EscolaTests
         Dim exemplos = util.DaListaProfissoesExemplos(CInt(enfermeiro)).Tables(0)
         Assert.Equal({"A1-Chefe de enfermagem", "A1-Enfermeiro"}, {CStr(exemplos.Rows(0)("Profissao")), CStr(exemplos.Rows(0)("MISIProfisao"))})
 
-        ' These lists read every row's text, which MISI tables always carry (rows set up elsewhere may lack it).
-        Database.Exec("UPDATE D_TipoContratoMEMISI SET Descricao = '' WHERE Descricao IS NULL; UPDATE D_TipologiaEscolaMISI SET Descricao = '' WHERE Descricao IS NULL; UPDATE D_ParentescoMISI SET Parentesco = '' WHERE Parentesco IS NULL")
         Database.Exec("INSERT INTO D_TipoContratoMEMISI (CodME, Descricao) VALUES (1, 'A1-Contrato B'), (2, 'A1-Contrato A')")
         Database.Exec("INSERT INTO D_ParentescoMISI (Parentesco) VALUES ('A1-Tio'), ('A1-Avo')")
         Dim tipologia = Database.Exec("INSERT INTO D_TipologiaEscolaMISI (CodigoMISI, Descricao) VALUES ('A1', 'A1-Secundaria')")

@@ -37,7 +37,7 @@ Public Class ExportacoesTests
     Public Sub MisiCodesAndSubjectEquivalenceTable()
         Database.Exec("INSERT INTO D_NacionalidadeMISI (PK_NacionalidadeMISI, Sigla) VALUES (707001, 'E7P'); INSERT INTO D_FormacaoAcademicaMISI (PK_FormacaoAcademicaMISI, CodFormacao) VALUES (707001, 7);
             INSERT INTO D_ProfissaoMISI (PK_ProfissaoMISI, CodProf) VALUES (707001, 'E7-21'); INSERT INTO D_SituacaoEmpregoMISI (PK_SituacaoEmpregoMISI, CodSitEmp) VALUES (707001, 2);
-            INSERT INTO D_TipoContratoMEMISI (PK_TipoContratoME, CodME) VALUES (707001, 3);
+            INSERT INTO D_TipoContratoMEMISI (PK_TipoContratoME, CodME, Descricao) VALUES (707001, 3, 'E7-Contrato');
             INSERT INTO C_Disciplina (PK_Disciplina, NomeExtenso, Cod_Misi, PodeMexerCodMISI) VALUES (707101, 'E7-Fisica', '0', 1), (707102, 'E7-Artes', '0', 1);
             INSERT INTO DisciplinasMISI (CodDisc, Disciplina, Sec_Profissional) VALUES ('E7M', 'E7-Mecanica', 'x'), ('E7L', 'E7-Latim', NULL)")
         Dim s As New MISIService()
@@ -71,7 +71,7 @@ Public Class ExportacoesTests
     <Fact>
     Public Sub MisiEnrolmentSituationAndCourseConclusionCodes()
         Database.Exec("INSERT INTO C_Disciplina (PK_Disciplina, NomeExtenso, Cod_Misi) VALUES (707111, 'E7-Mat', '1'), (707112, 'E7-Port', '2');
-            INSERT INTO D_TipologiaEscolaMISI (PK_TipologiaEscolaMISI, CodigoMISI) VALUES (707001, 'T5')")
+            INSERT INTO D_TipologiaEscolaMISI (PK_TipologiaEscolaMISI, CodigoMISI, Descricao) VALUES (707001, 'T5', 'E7-Tipologia')")
         Dim turnos = Turma(707120, 16, 2716, "E7-12C", 707, 707100, 707111, 707112)
         Dim s As New MISIService()
         Dim limite = "30-06-2717"
