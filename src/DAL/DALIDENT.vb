@@ -5,20 +5,9 @@ Imports SubSonic
 Namespace Global.InovarRecorrenteDAL.DALIDENT
 
 Public Module DBModule
-    ''' <summary>Entry point of queries: DB.Select(...).From(X.Schema)...</summary>
+    ''' <summary>Entry point of queries, the same as DAL.DB's: DB.Select(...).From(X.Schema)...</summary>
     Public Class DB
-        Public Shared Function [Select]() As SubSonic.Select
-            Return New SubSonic.Select()
-        End Function
-        Public Shared Function [Select](ParamArray columns As String()) As SubSonic.Select
-            Return New SubSonic.Select(columns)
-        End Function
-        Public Shared Function [Select](ParamArray aggregates As SubSonic.Aggregate()) As SubSonic.Select
-            Return New SubSonic.Select(aggregates)
-        End Function
-        Public Shared Function [Select](ParamArray columns As TableSchema.TableColumn()) As SubSonic.Select
-            Return New SubSonic.Select(columns)
-        End Function
+        Inherits Global.InovarRecorrenteDAL.DAL.DB
     End Class
 
     ''' <summary>Database table names, for SQL written as text.</summary>
