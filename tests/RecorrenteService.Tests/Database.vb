@@ -44,24 +44,27 @@ Public Class Database
         End Using
     End Sub
 
-    ''' <summary>Runs SQL on the dbo database; values are passed as @p0, @p1 ...</summary>
+    ''' <summary>A command on the dbo database, its connection open; values are passed as @p0, @p1 ...</summary>
+    Private Shared Function Comando(sql As String, valores() As Object) As MySqlCommand
+        Dim conn As New MySqlConnection(Servidor & ";Database=dbo")
+        conn.Open()
+        Dim cmd As New MySqlCommand(sql, conn)
+        For i = 0 To valores.Length - 1
+            cmd.Parameters.AddWithValue("@p" & i, valores(i))
+        Next
+        Return cmd
+    End Function
+
+    ''' <summary>Runs SQL on the dbo database and returns the last auto-numbered id.</summary>
     Public Shared Function Exec(sql As String, ParamArray valores() As Object) As Long
-        Using conn As New MySqlConnection(Servidor & ";Database=dbo"), cmd As New MySqlCommand(sql, conn)
-            conn.Open()
-            For i = 0 To valores.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, valores(i))
-            Next
+        Using cmd = Comando(sql, valores), conn = cmd.Connection
             cmd.ExecuteNonQuery()
             Return cmd.LastInsertedId
         End Using
     End Function
 
     Public Shared Function Query(sql As String, ParamArray valores() As Object) As DataTable
-        Using conn As New MySqlConnection(Servidor & ";Database=dbo"), cmd As New MySqlCommand(sql, conn)
-            conn.Open()
-            For i = 0 To valores.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, valores(i))
-            Next
+        Using cmd = Comando(sql, valores), conn = cmd.Connection
             Dim dt As New DataTable()
             dt.Load(cmd.ExecuteReader())
             Return dt
