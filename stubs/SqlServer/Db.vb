@@ -39,8 +39,18 @@ Namespace Global.SqlServerStandIn
             Return conn
         End Function
 
-        ''' <summary>Zero dates convert (to DateTime.MinValue), TINYINT(1) reads as Boolean, @name is a parameter or a user variable.</summary>
+        ''' <summary>Zero dates convert (to DateTime.MinValue), TINYINT(1) reads as Boolean, @name is a parameter or a user variable.
+        ''' Where the appSetting SqlServerStandIn.MariaDB says where MariaDB listens, the caller's string is SQL Server's
+        ''' (Data Source=host,port; Database=...; User ID=...): only its database is taken, the rest from that setting.</summary>
         Private Function WithOptions(connectionString As String) As String
+            Dim mariaDb = ConfigurationManager.AppSettings("SqlServerStandIn.MariaDB")
+            If Not String.IsNullOrEmpty(mariaDb) Then
+                Dim given As New DbConnectionStringBuilder() With {.ConnectionString = connectionString}
+                Dim server As New MySqlConnectionStringBuilder(mariaDb)
+                Dim database As Object = Nothing
+                If given.TryGetValue("Database", database) OrElse given.TryGetValue("Initial Catalog", database) Then server.Database = CStr(database)
+                connectionString = server.ConnectionString
+            End If
             Dim b As New MySqlConnectionStringBuilder(connectionString)
             b.AllowUserVariables = True
             b.ConvertZeroDateTime = True
@@ -147,6 +157,8 @@ Namespace Global.SqlServerStandIn
         Private ReadOnly DatabasePrefixRx As New Regex("(?<![\w\]\.])(?:\[[^\]]*\]|\w+)\.(\[dbo\]|dbo)\.", Opts)
         ' getdate() -> NOW() (UtilizadorService.vb:66, NewModelPersistence.vb, UtilService.BuildIN(Of Date)).
         Private ReadOnly GetDateRx As New Regex("\bgetdate\s*\(\s*\)", Opts)
+        ' @@LANGUAGE -> 'us_english', the login language of a server installed in English (UtilService.DaFormatoDataCorrecto).
+        Private ReadOnly LanguageRx As New Regex("@@LANGUAGE\b", Opts)
         ' ISNULL(a, b) -> IFNULL(a, b): T-SQL's ISNULL always takes two arguments (MatriculaService.vb:194...).
         Private ReadOnly IsNullRx As New Regex("\bISNULL\s*\(", Opts)
         ' CONVERT(DATETIME, x, 105|103) -> STR_TO_DATE: x is dd-MM-yyyy or, by the pt-PT culture's ToShortDateString
@@ -180,6 +192,7 @@ Namespace Global.SqlServerStandIn
             s = RewriteIfExists(s)
             s = DatabasePrefixRx.Replace(s, "$1.")
             s = GetDateRx.Replace(s, "NOW()")
+            s = LanguageRx.Replace(s, "'us_english'")
             s = IsNullRx.Replace(s, "IFNULL(")
             s = ConvertDateRx.Replace(s, "STR_TO_DATE(REPLACE($1, '/', '-'), '%d-%m-%Y %H:%i:%s')")
             s = CastVarcharRx.Replace(s, "$1CHAR")

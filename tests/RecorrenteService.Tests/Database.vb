@@ -6,7 +6,7 @@ Imports MySqlConnector
 ''' at 127.0.0.1, then gives the tests short helpers to set up rows and read them back.
 ''' </summary>
 Public Class Database
-    Public Shared ReadOnly Servidor As String = Configuration.ConfigurationManager.ConnectionStrings("SubSonicProviderInovarRecorrente").ConnectionString.Replace("Database=dbo;", "") & ";AllowUserVariables=true"
+    Public Shared ReadOnly Servidor As String = Configuration.ConfigurationManager.AppSettings("SqlServerStandIn.MariaDB") & ";AllowUserVariables=true"
 
     Public Sub New()
         Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("pt-PT")

@@ -82,9 +82,10 @@ Public Class SumariosTests
         Assert.Equal(303002, CInt(logs.Rows(2)("FK_Utilizador")))
 
         Dim doc = New ImagensService().GravaDocumentoSumario(0, id2, "S3-a.pdf", "S3", {1, 2})
-        ' The renumbering at the end runs through UtilService.GetDataSet (SqlClient), which needs a real SQL Server.
-        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() ps.ApagaSumarioWeb(id2, #9/1/2023#, #6/30/2024#, 303003, "P", "10.0.0.3"))
-        Assert.Contains("UtilService.GetDataSet", ex.StackTrace)
+        Dim id3 = Sumario(t, #10/9/2023#, t.Tempo1, 3, "S3-Limites")
+        ps.ApagaSumarioWeb(id2, #9/1/2023#, #6/30/2024#, 303003, "P", "10.0.0.3")
+        ' The summaries left are numbered again in date order (GravaNumeracaoSumarios, through SqlClient).
+        Assert.Equal(2, CInt(Database.Query("SELECT NumeroSumario FROM P_ProfessorSumario WHERE PK_ProfessorSumario = @p0", id3).Rows(0)(0)))
         Assert.Equal(0, Database.Query("SELECT 1 FROM P_ProfessorSumario WHERE PK_ProfessorSumario = @p0", id2).Rows.Count)
         Assert.Equal(0, Database.Query("SELECT 1 FROM I_DocumentosSumariosRecorrente WHERE PK_DocumentoSumarioProfissional = @p0", doc).Rows.Count)
         Dim apagado = Database.Query("SELECT * FROM P_ProfessorSumarioApagados WHERE FK_Sumario = @p0", id2).Rows(0)
