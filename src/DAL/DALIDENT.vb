@@ -755,6 +755,60 @@ Public Class IdentAluno
         End Set
     End Property
 
+    Public Property Bi As Integer
+        Get
+            Return GetColumnValue(Of Integer)("BI")
+        End Get
+        Set
+            SetColumnValue("BI", Value)
+        End Set
+    End Property
+
+    Public Property Cedula As String
+        Get
+            Return GetColumnValue(Of String)("Cedula")
+        End Get
+        Set
+            SetColumnValue("Cedula", Value)
+        End Set
+    End Property
+
+    Public Property Codigo_Nivel_Mae As Integer
+        Get
+            Return GetColumnValue(Of Integer)("Codigo_Nivel_Mae")
+        End Get
+        Set
+            SetColumnValue("Codigo_Nivel_Mae", Value)
+        End Set
+    End Property
+
+    Public Property Codigo_Nivel_Pai As Integer
+        Get
+            Return GetColumnValue(Of Integer)("Codigo_Nivel_Pai")
+        End Get
+        Set
+            SetColumnValue("Codigo_Nivel_Pai", Value)
+        End Set
+    End Property
+
+    Public Property Codigo_Socio_Mae As Integer
+        Get
+            Return GetColumnValue(Of Integer)("Codigo_Socio_Mae")
+        End Get
+        Set
+            SetColumnValue("Codigo_Socio_Mae", Value)
+        End Set
+    End Property
+
+    Public Property Codigo_Socio_Pai As Integer
+        Get
+            Return GetColumnValue(Of Integer)("Codigo_Socio_Pai")
+        End Get
+        Set
+            SetColumnValue("Codigo_Socio_Pai", Value)
+        End Set
+    End Property
+
     Public Property Email As String
         Get
             Return GetColumnValue(Of String)("Email")
@@ -764,12 +818,39 @@ Public Class IdentAluno
         End Set
     End Property
 
+    Public Property Email_Mae As String
+        Get
+            Return GetColumnValue(Of String)("Email_Mae")
+        End Get
+        Set
+            SetColumnValue("Email_Mae", Value)
+        End Set
+    End Property
+
+    Public Property Email_Pai As String
+        Get
+            Return GetColumnValue(Of String)("Email_Pai")
+        End Get
+        Set
+            SetColumnValue("Email_Pai", Value)
+        End Set
+    End Property
+
     Public Property Fax As String
         Get
             Return GetColumnValue(Of String)("Fax")
         End Get
         Set
             SetColumnValue("Fax", Value)
+        End Set
+    End Property
+
+    Public Property Fk_Escola As Integer
+        Get
+            Return GetColumnValue(Of Integer)("FK_Escola")
+        End Get
+        Set
+            SetColumnValue("FK_Escola", Value)
         End Set
     End Property
 
@@ -808,12 +889,48 @@ Public Class IdentAluno
         End Set
     End Property
 
+    Public Property Id_Nacionalidade_Mae As Integer
+        Get
+            Return GetColumnValue(Of Integer)("ID_Nacionalidade_Mae")
+        End Get
+        Set
+            SetColumnValue("ID_Nacionalidade_Mae", Value)
+        End Set
+    End Property
+
+    Public Property Id_Nacionalidade_Pai As Integer
+        Get
+            Return GetColumnValue(Of Integer)("ID_Nacionalidade_Pai")
+        End Get
+        Set
+            SetColumnValue("ID_Nacionalidade_Pai", Value)
+        End Set
+    End Property
+
     Public Property Id_Naturalidade As Integer
         Get
             Return GetColumnValue(Of Integer)("ID_Naturalidade")
         End Get
         Set
             SetColumnValue("ID_Naturalidade", Value)
+        End Set
+    End Property
+
+    Public Property Id_Naturalidade_Mae As Integer
+        Get
+            Return GetColumnValue(Of Integer)("ID_Naturalidade_Mae")
+        End Get
+        Set
+            SetColumnValue("ID_Naturalidade_Mae", Value)
+        End Set
+    End Property
+
+    Public Property Id_Naturalidade_Pai As Integer
+        Get
+            Return GetColumnValue(Of Integer)("ID_Naturalidade_Pai")
+        End Get
+        Set
+            SetColumnValue("ID_Naturalidade_Pai", Value)
         End Set
     End Property
 
@@ -831,6 +948,51 @@ Public Class IdentAluno
         End Get
         Set
             If Not Value Then SetColumnValue("ID_NaturalidadePais", Nothing)
+        End Set
+    End Property
+
+    Public Property Id_SituacaoEmp_Mae As Integer
+        Get
+            Return GetColumnValue(Of Integer)("ID_SituacaoEmp_Mae")
+        End Get
+        Set
+            SetColumnValue("ID_SituacaoEmp_Mae", Value)
+        End Set
+    End Property
+
+    Public Property Id_SituacaoEmp_Pai As Integer
+        Get
+            Return GetColumnValue(Of Integer)("ID_SituacaoEmp_Pai")
+        End Get
+        Set
+            SetColumnValue("ID_SituacaoEmp_Pai", Value)
+        End Set
+    End Property
+
+    Public Property Mae As String
+        Get
+            Return GetColumnValue(Of String)("Mae")
+        End Get
+        Set
+            SetColumnValue("Mae", Value)
+        End Set
+    End Property
+
+    Public Property N_Benef As String
+        Get
+            Return GetColumnValue(Of String)("N_Benef")
+        End Get
+        Set
+            SetColumnValue("N_Benef", Value)
+        End Set
+    End Property
+
+    Public Property NArquivoMorto As String
+        Get
+            Return GetColumnValue(Of String)("NArquivoMorto")
+        End Get
+        Set
+            SetColumnValue("NArquivoMorto", Value)
         End Set
     End Property
 
@@ -868,6 +1030,33 @@ Public Class IdentAluno
         End Set
     End Property
 
+    Public Property NFiscalMAE As Integer
+        Get
+            Return GetColumnValue(Of Integer)("NFiscalMAE")
+        End Get
+        Set
+            SetColumnValue("NFiscalMAE", Value)
+        End Set
+    End Property
+
+    Public Property NFiscalPAI As Integer
+        Get
+            Return GetColumnValue(Of Integer)("NFiscalPAI")
+        End Get
+        Set
+            SetColumnValue("NFiscalPAI", Value)
+        End Set
+    End Property
+
+    Public Property Nib As String
+        Get
+            Return GetColumnValue(Of String)("NIB")
+        End Get
+        Set
+            SetColumnValue("NIB", Value)
+        End Set
+    End Property
+
     Public Property Nome As String
         Get
             Return GetColumnValue(Of String)("Nome")
@@ -883,6 +1072,24 @@ Public Class IdentAluno
         End Get
         Set
             SetColumnValue("NumeroProcesso", Value)
+        End Set
+    End Property
+
+    Public Property Pai As String
+        Get
+            Return GetColumnValue(Of String)("Pai")
+        End Get
+        Set
+            SetColumnValue("Pai", Value)
+        End Set
+    End Property
+
+    Public Property Passaporte As String
+        Get
+            Return GetColumnValue(Of String)("Passaporte")
+        End Get
+        Set
+            SetColumnValue("Passaporte", Value)
         End Set
     End Property
 
@@ -919,6 +1126,24 @@ Public Class IdentAluno
         End Get
         Set
             SetColumnValue("Telemovel", Value)
+        End Set
+    End Property
+
+    Public Property Telemovel_Mae As String
+        Get
+            Return GetColumnValue(Of String)("Telemovel_Mae")
+        End Get
+        Set
+            SetColumnValue("Telemovel_Mae", Value)
+        End Set
+    End Property
+
+    Public Property Telemovel_Pai As String
+        Get
+            Return GetColumnValue(Of String)("Telemovel_Pai")
+        End Get
+        Set
+            SetColumnValue("Telemovel_Pai", Value)
         End Set
     End Property
 End Class

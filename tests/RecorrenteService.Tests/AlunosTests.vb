@@ -133,6 +133,21 @@ Public Class AlunosTests
     End Sub
 
     <Fact>
+    Public Sub J03_SavesSchoolAndIdentityFields()
+        Dim svc As New AlunoService
+        Dim id = svc.GravaAluno(New IdentAluno With {.Nome = "A1-Completo", .NumeroProcesso = 101025, .Fk_Escola = 103, .Bi = 1010251,
+            .Pai = "A1-Pai C", .Mae = "A1-Mae C", .N_Benef = "B1", .Cedula = "C1", .Passaporte = "P1", .Nib = "N1",
+            .NFiscalPAI = 11, .NFiscalMAE = 12, .Email_Mae = "c@a1.pt"}, 103, False).Pk_IdentAluno
+        Dim ent As New Entidade
+        Assert.Equal(id, ent.DaPKAlunoPeloProcesso(101025, 103))
+        Assert.True(svc.VerificaJaExisteProcesso(0, 101025, 103))
+        ent.LoadAluno(id)
+        Assert.Equal({"A1-Completo", "A1-Pai C", "A1-Mae C", "B1", "C1", "P1", "N1"}, {ent.Nome, ent.Pai, ent.Mae, ent.N_Benef, ent.Cedula, ent.Passaporte, ent.NIB})
+        Assert.Equal({101025, 1010251, 11, 12}, {ent.Processo, ent.BI, ent.NFiscalPai, ent.NFiscalMae})
+        Assert.Equal("c@a1.pt", svc.DaDadosMaeAluno(id)(2))
+    End Sub
+
+    <Fact>
     Public Sub J04_ReadsFatherAndMotherData()
         Dim freg = Database.Exec("INSERT INTO D_FreguesiasMISI (CodFreg, Freguesia) VALUES ('A10612', 'A1-Freguesia')")
         Dim id = Database.Exec("INSERT INTO I_IdentAluno (Nome, FK_Escola, Pai, Telemovel_Pai, NFiscalPAI, Mae, Email_Mae, Codigo_Nivel_Mae, ID_Freguesia_Residencia) " &
