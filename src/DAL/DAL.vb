@@ -4412,11 +4412,21 @@ Public Class MatriculaTransferida
     End Function
 
     Public Class Columns
+        Public Const Pk_MatriculaTransferida As String = "PK_MatriculaTransferida"
         Public Const Fk_Matricula As String = "FK_Matricula"
     End Class
 
     Public Shared ReadOnly Property Fk_MatriculaColumn As TableSchema.TableColumn = Schema.GetColumn("FK_Matricula")
     Public Shared ReadOnly Property NomeEscolaColumn As TableSchema.TableColumn = Schema.GetColumn("NomeEscola")
+
+    Public Property Pk_MatriculaTransferida As Integer
+        Get
+            Return GetColumnValue(Of Integer)("PK_MatriculaTransferida")
+        End Get
+        Set
+            SetColumnValue("PK_MatriculaTransferida", Value)
+        End Set
+    End Property
 
     Public Property CodigoEscola As Integer
         Get

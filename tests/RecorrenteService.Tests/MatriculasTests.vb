@@ -192,6 +192,15 @@ Public Class MatriculasTests
         Assert.Equal({"6", "3"}, M4.Coluna(linhas, a.PK_Matricula))
     End Sub
 
+    <Fact>
+    Public Sub J46_ApagaATransferenciaLida()
+        Dim srv As New MatriculaService
+        Dim mat = CInt(Database.Exec("INSERT INTO M_Matricula (FK_Aluno) VALUES (0)"))
+        Database.Exec("INSERT INTO M_MatriculaTransferida (FK_Matricula, NomeEscola) VALUES (@p0, 'M4-Escola lida')", mat)
+        srv.ApagaTransferencia(srv.CarregaTransicao(mat).Pk_MatriculaTransferida)
+        Assert.True(srv.CarregaTransicao(mat).IsNew)
+    End Sub
+
     ''' <summary>J47: the class numbered alphabetically, then one number set by hand.</summary>
     <Fact>
     Public Sub J47_NumerosDeOrdemNaTurma()
