@@ -349,7 +349,90 @@ Namespace Services
             Dim CicloSecID As Integer = GetCicloSige(listaciclos, "SECUND")
             Dim CicloRecID As Integer = GetCicloSige(listaciclos, "REC")
 
-            Return 0
+            AnosSige = DaListaAnosSige(ws)
+            TurmasSige = DaListaTurmasSige(ws)
+            EscaloesSige = DaListaEscaloesSige(ws)
+            IDGrupoAlunosSige = DaIDGrupoAlunosSige(ws)
+            Dim ObjCicloProfissional As WSRegimeEnsino = DaRegimeTurmaProfissional(ws)
+
+            ' The same cycle, year and class lookups as CreateUsers, for the one student of the class.
+            Dim CicloTurmasRecorrentesSige As Integer = 3
+            If Not CicloRecID = Nothing Then
+                CicloTurmasRecorrentesSige = CicloRecID
+            ElseIf Not CicloSecID = Nothing Then
+                CicloTurmasRecorrentesSige = CicloSecID
+            End If
+
+            Dim TurmaInovar As New Turma(PKTurma)
+            Dim AnoSige As New WSAno
+            Select Case TurmaInovar.Fk_Ano
+                Case 14
+                    AnoSige = DaAnoSige(ws, AnosSige, "10")
+                Case 15
+                    AnoSige = DaAnoSige(ws, AnosSige, "11")
+                Case 16
+                    AnoSige = DaAnoSige(ws, AnosSige, "12")
+            End Select
+
+            Dim LID As List(Of Integer) = (From XX In classeservice.DaListaAlunosTurma(PKTurma) Select XX.FK_Aluno).Distinct.ToList
+            Dim IDENT As IdentAluno = Nothing
+            If Not PKALuno = 0 Then IDENT = DaListaIdentificacoes(LID).Find(Function(V) V.Pk_IdentAluno = PKALuno)
+
+            If Not IDENT Is Nothing Then
+
+                SincronizaExternalID(ws, IDENT.Pk_IdentAluno, IDENT.NumeroProcesso)
+                IDEscolaSige = GetIDsEscolasMISI_SIGE(ws)
+
+                Dim TurmaSige As New WSTurma
+                If Not TurmaInovar.Designacao = "" Then
+                    TurmaSige = DaTurmaSige(ws, TurmasSige, AnoSige, TurmaInovar.Designacao, CicloTurmasRecorrentesSige, ObjCicloProfissional, IDEscolaSige)
+                End If
+
+                Dim UserSige As New WSUtilizador
+                If IDENT.NascimentoHasValue Then UserSige.DataNascimento = IDENT.Nascimento
+                UserSige.Nome = IDENT.Nome
+                UserSige.Processo = IDENT.NumeroProcesso
+                If IDENT.NFiscalHasValue Then UserSige.NContribuinte = CStr(IDENT.NFiscal)
+                UserSige.Sexo = IIf(IDENT.Sexo = "M", True, False)
+                UserSige.Morada = Replace(IDENT.Residencia, vbCrLf, " ")
+
+                Dim MatriculaI As New Matricula(classematriculaservice.DaIDMatriculaAluno(PKALuno, PKTurma))
+                If Not MatriculaI.IsNew Then
+                    If MatriculaI.AutorizaSairLivreHasValue Then UserSige.SaidaLivre = MatriculaI.AutorizaSairLivre
+                    If MatriculaI.AutorizaSairTempoHasValue Then UserSige.SaidaUltimoTempo = MatriculaI.AutorizaSairTempo
+                    If MatriculaI.AutorizaSairAlmocoHasValue Then
+                        Try
+                            UserSige.AutorizaSaidaAlmoco = MatriculaI.AutorizaSairAlmoco
+                        Catch ex As Exception
+
+                        End Try
+                    End If
+                End If
+
+                UserSige.ExternalID = CStr(IDENT.Pk_IdentAluno)
+                If Not IDEscolaSige = Nothing Then UserSige.EstablecimentoID = IDEscolaSige
+                Dim ID As ResultOfInt64 = ws.SalvarUtilzador2(UserSige)
+                ws.AddGroupToUser(ID.Value, IDGrupoAlunosSige)
+
+                ' As Sige3Service.CreateUser: the tier always comes from EscalaoAse, else the normal one.
+                Dim EscalaoID As Integer = 0
+                If MatriculaI.EscalaoAse IsNot DBNull.Value Then
+                    If Trim(MatriculaI.EscalaoAse) = "" Then
+                        EscalaoID = DTOEquivEsc.PK_EscalaoSIGENormal
+                    Else
+                        EscalaoID = DaEscalaoSige(ws, MatriculaI.EscalaoAse, DTOEquivEsc).ID
+                    End If
+                End If
+                If EscalaoID = Nothing Then EscalaoID = DTOEquivEsc.PK_EscalaoSIGENormal
+                If Not EscalaoID = Nothing And Not ID.Value = Nothing Then ws.SetEscalao(ID.Value, EscalaoID)
+
+                ws.UtilizadorAdicionarTurma(ID.Value, TurmaSige.ID)
+                nrcreatedusers += 1
+                classeutilservice.GravaLOGSige(PKTurma, TurmaInovar.AnoLectivo, "ACTUALIZAR ALUNO", Utilizador, EnderecoIP)
+
+            End If
+
+            Return nrcreatedusers
 
         End Function
 

@@ -61,7 +61,7 @@ Public Class Sige3Tests
             Assert.Single(s.Turmas)
             Assert.Single(s.Anos)
             Assert.Equal(2, s.Utilizadores.Count)
-            Assert.Equal(0, ws.CreateUser(s.Url, 707501, 707011, Escola, 2711, equiv, "E7-user", "127.0.0.1")) ' a stub in the 3.6 service
+            Assert.Equal(1, ws.CreateUser(s.Url, 707501, 707011, Escola, 2711, equiv, "E7-user", "127.0.0.1"))
 
             Assert.True(ws.ColocaAlunosSemTurma(s.Url, 2711, "E7-user", "127.0.0.1"))
             Assert.All(s.Utilizadores, Sub(u) Assert.Empty(u.Turmas))
@@ -71,6 +71,23 @@ Public Class Sige3Tests
         End Try
         Assert.False(New Sige3Service().VerificaLigacaoWebServiceSigeOK(s.Url))
         Assert.ThrowsAny(Of Exception)(Function() Sige3Service.getWs(s.Url))
+    End Sub
+
+    <Fact>
+    Public Sub J82_CreateUserSendsOneStudentToSige36()
+        Turma(707504, 15, 2714, "E7-11D", 707041, "E7-Sara", "", 707042, "E7-Tomas", "")
+        Dim s As New Sige3Server With {.DatabaseVersion = "3.36.4.1"}
+        s.Start(0)
+        Try
+            Dim equiv As New DTOConfigEscalaoSIGE3(0, 3, "Normal", New List(Of DTOEquivaEscalaoSIGE3))
+            Assert.Equal(1, Sige3Service.getWs(s.Url).CreateUser(s.Url, 707504, 707042, Escola, 2714, equiv, "E7-user", "127.0.0.1"))
+            Dim u = Assert.Single(s.Utilizadores)
+            Assert.Equal({"707042", "E7-Tomas", "3"}, {u("ExternalID"), u("Nome"), u("Escalao")})
+            Assert.Equal({Assert.Single(s.Turmas).ID}, u.Turmas)
+            Assert.Equal({"ACTUALIZAR ALUNO"}, Logs(707504))
+        Finally
+            s.Stop()
+        End Try
     End Sub
 
     <Fact>
