@@ -212,7 +212,7 @@ Partial Public Class ProfessorService
 
             If linhas.FindAll(Function(x) x.Activo = True = True).Count > 0 Then
                 linhaPorPrescricao = "P"
-            ElseIf linhas.FindAll(Function(x) x.Activo = False = False).Count > 0 Then
+            ElseIf linhas.FindAll(Function(x) x.Activo = False).Count > 0 Then
                 linhaPorPrescricao = "NP"
             End If
 

@@ -209,6 +209,14 @@ Public Class SumariosTests
     End Sub
 
     <Fact>
+    Public Sub J38_DirectorListGivesNPForOnlyInactiveLines()
+        Dim t = NovaTurma(2311, "J38NP")
+        Database.Exec("UPDATE M_LinhaMatricula SET Activo = 0 WHERE PK_LinhaMatricula = @p0", t.Linhas(0))
+        Dim dt = New ProfessorService().DaListaAlunosProfessorParaDirectorTurma(t.Id, 0, 0)
+        Assert.Equal({"NP", "P", "P", "P"}, dt.OrderBy(Function(a) a.NumOrdem).Select(Function(a) a.Situacao).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub J39_DirectorSummariesAreSavedAndListedByTypeAndYear()
         Dim t = NovaTurma(2307, "J39")
         Dim ps As New ProfessorService()
