@@ -8,11 +8,11 @@ Public Class ComparadoresTests
 
     <Fact>
     Public Sub AlunosTurmaSortByNameIgnoringCaseWithEmptyFirst()
-        ' Names without accents: under Mono, StripAccents (iso-8859-8 best fit) turns accented letters into "?".
-        Dim l As New List(Of DTOListaAlunosDirectorTurma) From {Aluno(1, "E7-Oscar", 3), Aluno(2, "e7-ana", 9), Aluno(3, "", 5), Aluno(4, "E7-Angela Ze", 1), Aluno(5, "E7-bruno", 2)}
+        ' Accented letters sort as their plain letters.
+        Dim l As New List(Of DTOListaAlunosDirectorTurma) From {Aluno(1, "E7-Óscar", 3), Aluno(2, "e7-ana", 9), Aluno(3, "", 5), Aluno(4, "E7-Élia", 1), Aluno(5, "E7-bruno", 2), Aluno(6, "E7-Álvaro", 4)}
         l.Sort(New ComparadorDTOAlunosTurma)
-        Assert.Equal({"", "e7-ana", "E7-Angela Ze", "E7-bruno", "E7-Oscar"}, l.Select(Function(a) a.NomeAluno).ToArray())
-        Assert.Equal(0, New ComparadorDTOAlunosTurma().Compare(Aluno(1, "E7-Jose", 1), Aluno(2, "E7-JOSE", 2)))
+        Assert.Equal({"", "E7-Álvaro", "e7-ana", "E7-bruno", "E7-Élia", "E7-Óscar"}, l.Select(Function(a) a.NomeAluno).ToArray())
+        Assert.Equal(0, New ComparadorDTOAlunosTurma().Compare(Aluno(1, "E7-José", 1), Aluno(2, "E7-JOSE", 2)))
 
         Dim e As New List(Of DTOAlunoTurmaParaEmail)
         For Each n In {"E7-Ze", "", "e7-alvaro", "E7-Beatriz"}
