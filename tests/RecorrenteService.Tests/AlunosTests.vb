@@ -48,6 +48,9 @@ Public Class AlunosTests
         Assert.Equal("A1-Rui Costa" & vbNewLine & "     Pai: A1-Ana Pai", lista(1).Texto)
         Assert.Equal(0, lista(1).FK_Turma)
         Assert.Equal("A1-Ana Silva" & vbNewLine & "     BI: 101900101", svc.DaListaAlunosProcura(101, True, True, "101900101", 2101).Single().Texto)
+        ' Not every level of teaching: the same searches through the query that GetDataSet (SqlClient) runs.
+        Assert.Equal({ana, rui}, svc.DaListaAlunosProcura(101, False, False, "A1-Ana", 2101).Select(Function(x) x.PK_Aluno).OrderBy(Function(x) x))
+        Assert.Equal("A1-10A", svc.DaListaAlunosProcura(101, False, True, "101900101", 2101).Single().Anos)
         Assert.Equal({"10#A1-10A#" & turma}, svc.DaAnoTurmaAluno(ana, 2101).ToArray())
         Assert.Empty(svc.DaAnoTurmaAluno(ana, 2102))
         Assert.Equal(rui, New MatriculaService().DaIDPorProcesso("101002", True).Pk_IdentAluno)
@@ -76,10 +79,6 @@ Public Class AlunosTests
         Assert.Equal({ana, rui}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroTexto("A1 Bia", 101), "FK_Aluno").OrderBy(Function(x) x))
         Assert.Equal({ana}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroTexto("Bia Sil", 101), "FK_Aluno"))
         Assert.Equal({rui}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroNumero(101006, 101), "FK_Aluno"))
-        ' The SQL text that the other search path hands to GetDataSet runs on the stand-in as it is.
-        Dim texto = SqlServerStandIn.Db.Fill("SubSonicProviderIdentificacao", ent.DaQueryListaPK_AlunosFiltroTexto("A1-Bia Sil", 101))
-        Dim numero = SqlServerStandIn.Db.Fill("SubSonicProviderIdentificacao", ent.DaQueryListaPK_AlunosFiltroNumero(101900105, 101))
-        Assert.Equal({ana, ana}, Coluna(Of Integer)(texto, "FK_Aluno").Concat(Coluna(Of Integer)(numero, "FK_Aluno")))
     End Sub
 
     <Fact>
@@ -130,6 +129,9 @@ Public Class AlunosTests
         Assert.True(svc.VerificaJaExisteProcesso(outro.Pk_IdentAluno, 101021, 103))
         Assert.False(svc.VerificaJaExisteProcesso(gravado.Pk_IdentAluno, 101021, 103))
         Assert.False(svc.VerificaJaExisteProcesso(outro.Pk_IdentAluno, 101021, 104))
+        ' A new student gets the school's next process number.
+        Aluno("A1-Ultimo", 245, 1039)
+        Assert.Equal(246, svc.GravaAluno(New IdentAluno With {.Nome = "A1-Terceiro", .Fk_Escola = 1039}, 1039, True).NumeroProcesso)
     End Sub
 
     <Fact>
@@ -253,6 +255,21 @@ Public Class AlunosTests
         ' Inactive enrolments are left out.
         Database.Exec("UPDATE M_Matricula SET MatriculaActiva = 0 WHERE PK_Matricula = @p0", t2(1))
         Assert.Equal({2104}, New AlunoService().DaListaPercursoEscolarAluno_Profissional(aluno, "", New List(Of DTOPercursoEscolarAluno)).Select(Function(p) p.AnoLectivo_Inteiro).ToArray())
+
+        ' The whole history: basic-school enrolments, then the stored history of the other years, then these.
+        Database.Exec("INSERT INTO basico.M_Turma (PK_Turma, AnoLectivo, FK_Escola) VALUES (108001, 2102, 108)")
+        Database.Exec("INSERT INTO basico.M_Matricula (PK_Matricula, FK_Turma, FK_Aluno, FK_Nivel, FK_AnoNaTurma) VALUES (108001, 108001, @p0, 108009, 108009)", aluno)
+        Database.Exec("INSERT INTO basico.M_LinhaMatricula (FK_Matricula, TransitaAno) VALUES (108001, 1)")
+        Database.Exec("INSERT INTO D_NomeAnoEscolar (PK_NomeAnoEscolar, Designacao, FK_NivelEnsino) VALUES (108009, 'A1-9.º ano', 108003)")
+        Database.Exec("INSERT INTO NivelEnsino (PK_NivelEnsino, Designacao) VALUES (108003, 'A1-Básico')")
+        Database.Exec("INSERT INTO D_EscolasAgrupamento (PK_EscolaAgrupamento, NomeEscola) VALUES (108, 'A1-EB 2,3')")
+        For Each ano In {2101, 2102}
+            Database.Exec("INSERT INTO D_PercursoEscolarAluno (FK_Aluno, AnoLectivo, AnoLectivoTexto, NomeEscola, FK_AnoEscolar, NomeAnoEscolar, FK_NivelEscolar) VALUES (@p0, @p1, 'A1-texto', 'A1-Outra', 108009, 'A1-8.º', 108003)", aluno, ano)
+        Next
+        Dim todos = New AlunoService().DaListaPercursoEscolarAluno(aluno, "A1-Escola")
+        Assert.Equal({2101, 2102, 2104}, todos.Select(Function(p) p.AnoLectivo_Inteiro).ToArray())
+        Assert.Equal({"A1-Outra", "A1-8.º", "A1-Básico", "True"}, {todos(0).NomeEscola, todos(0).AnoEscolar, todos(0).NivelEnsino, CStr(todos(0).TransitaAno)})
+        Assert.Equal({"2102/03", "A1-EB 2,3", "A1-9.º ano", "A1-Básico", "108001"}, {todos(1).AnoLectivo, todos(1).NomeEscola, todos(1).AnoEscolar, todos(1).NivelEnsino, CStr(todos(1).FK_Matricula)})
     End Sub
 
     <Fact>

@@ -20,7 +20,7 @@ Public Class Database
         Loop
         Using conn As New MySqlConnection(Servidor)
             conn.Open()
-            Run(conn, "DROP DATABASE IF EXISTS dbo; DROP DATABASE IF EXISTS basico; CREATE DATABASE dbo; CREATE DATABASE basico; USE dbo;")
+            Run(conn, "DROP DATABASE IF EXISTS dbo; DROP DATABASE IF EXISTS basico; DROP DATABASE IF EXISTS UtilizadoresMaisPermissoes; CREATE DATABASE dbo; CREATE DATABASE basico; CREATE DATABASE UtilizadoresMaisPermissoes; USE dbo;")
             For Each ficheiro In Directory.GetFiles(Path.Combine(pasta, "db"), "*.sql").OrderBy(Function(f) f)
                 Run(conn, File.ReadAllText(ficheiro))
                 Run(conn, "USE dbo;")

@@ -175,6 +175,11 @@ Public Class ExportacoesTests
                   " OR Nome = '" & New UtilService().FazTextoSQL("E7-d'Avila") & "' OR Nascimento = CONVERT(DATETIME, '" & UtilService.CDateSQL(#4/9/2701#) & "', 105) ORDER BY 1"
         Assert.Equal({707081L, 707082L, 707083L}, SQL.Q(BdItem.Ident, texto).Rows.Cast(Of DataRow).Select(Function(r) Convert.ToInt64(r(0))).ToArray())
         Assert.Equal("07-03-2701", UtilService.CDateSQL(#3/7/2701#))
+        ' Through SqlClient: the server's language (English here) gives month/day/year; MISI answers on its own connection.
+        Dim u As New UtilService
+        Assert.Equal("12/25/2026", u.DaFormatoDataCorrecto(#12/25/2026#))
+        Assert.Equal(InovarRecorrenteDAL.SubSonicHelper.ConnString.SubsonicProviderHelpers.Misi, u.DaConnectionStringInovarMISI())
+        Assert.Equal("dbo", u.DaNomeBaseDados("SubSonicProviderInovarRecorrente"))
 
         ' Empty lists still give SQL that runs and matches nothing.
         Dim vazio = "SELECT * FROM I_IdentAluno WHERE PK_IdentAluno IN " & UtilService.BuildIN(New Integer() {}) & " OR Nome IN " & UtilService.BuildIN(New String() {}) & " OR Nascimento IN " & UtilService.BuildIN(New Date() {})

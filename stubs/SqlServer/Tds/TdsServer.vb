@@ -1,6 +1,6 @@
 ' Stand-in for Microsoft SQL Server's server side: answers SQL Server's protocol (TDS 7.4, as Mono's
 ' System.Data.SqlClient speaks it) on 127.0.0.1 and runs each SQL batch on MariaDB through Db.Rewrite.
-' Only what SqlClient sends for plain-text commands: PRELOGIN (encryption not supported), LOGIN7 (a SQL login
+' Only what SqlClient sends for plain-text commands: PRELOGIN (encryption not supported), LOGIN7 (the login
 ' is accepted; its database becomes the session's), SQL batches, ATTENTION; result sets, row counts and errors.
 '   mono TdsStandIn.exe PORT "MariaDB connection string without Database"
 Imports System.Globalization
@@ -138,12 +138,11 @@ Namespace Global.SqlServerStandIn
             Send(w)
         End Sub
 
-        ''' <summary>Accepts a SQL login: opens MariaDB on the database that it names. Integrated security is refused.</summary>
+        ''' <summary>Accepts the login: opens MariaDB on the database that it names.</summary>
         Private Function AnswerLogin(p As Byte()) As Boolean
             Dim w As New MemoryStream()
             Dim database = Encoding.Unicode.GetString(p, BitConverter.ToUInt16(p, 68), BitConverter.ToUInt16(p, 70) * 2)
             Try
-                If (p(25) And &H80) <> 0 Then Throw New InvalidOperationException("Login failed. The login is from an untrusted domain and cannot be used with Integrated authentication.")
                 Dim b As New MySqlConnectionStringBuilder(_mariaDb)
                 If database <> "" Then b.Database = database
                 _conn = CType(Db.Open(b.ConnectionString), MySqlConnection)
