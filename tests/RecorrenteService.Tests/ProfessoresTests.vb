@@ -212,5 +212,7 @@ Public Class ProfessoresTests
         Assert.Single(n.DaListaNotificacoesDoProfessor(202192))
         Assert.Equal(2, Database.Query("SELECT * FROM P_NotificacaoApagadaProfessorLog WHERE Utilizador = 't2user' AND Assunto = 'T2-Reunião'").Rows.Count)
         Assert.Contains(n.DaListaProfessoresAlunosEProfissional(), Function(p) p.NomeProfessor = "T2-Notif1" AndAlso p.NIFProfessor = "202190191")
+        ' The identification database's D_Professor is read through SqlClient.
+        Assert.True(n.VerificaSeUsaGalmelioAlunos())
     End Sub
 End Class

@@ -104,6 +104,25 @@ Public Class SumariosTests
         Assert.False(ps.VerificaProfessorPodeFazerSumarioDisciplina(t.Prof2, t.Id, t.Disc2, 0, idSum))
         ' A zero period is refused before the timetable is read.
         Assert.False(ps.VerificaProfessorPodeFazerSumarioPeloHorario("05-10-2023", 0, t.Prof, t.Ot1, t.Id, t.Disc))
+        ' The timetable has shift 1 in periods 1 and 2 on 5 Oct, the subject without a shift in period 1 on 6 Oct;
+        ' these checks read it (and the summaries) through SqlClient.
+        Database.Exec("INSERT INTO M_HorarioDatas (Data, FK_OfertaCurricular, FK_OfertaTurno, FK_Turma, TempoLectivo) VALUES ('2023-10-05', @p0, @p1, @p2, 2), ('2023-10-05', @p0, @p1, @p2, 1), ('2023-10-06', @p0, 0, @p2, 1)", t.Oc, t.Ot1, t.Id)
+        Assert.Equal({True, False, False, True}, {ps.VerificaProfessorPodeFazerSumarioPeloHorario("05-10-2023", t.Tempo1, t.Prof, t.Ot1, t.Id, t.Disc),
+                                                  ps.VerificaProfessorPodeFazerSumarioPeloHorario("05-10-2023", t.Tempo1, t.Prof, t.Ot2, t.Id, t.Disc),
+                                                  ps.VerificaProfessorPodeFazerSumarioPeloHorario("06-10-2023", t.Tempo1, t.Prof, t.Ot1, t.Id, t.Disc),
+                                                  ps.VerificaProfessorPodeFazerSumarioPeloHorario("06-10-2023", t.Tempo1, t.Prof, 0, t.Id, t.Disc)})
+        Assert.Equal({1, 2}, ps.DaListaTemposLivresSumarioPeloHorario("05-10-2023", t.Prof, t.Ot1, t.Id, t.Disc).OrderBy(Function(x) x).ToArray())
+        Assert.Equal({1}, ps.DaListaTemposLivresSumarioPeloHorario("06-10-2023", t.Prof, 0, t.Id, t.Disc))
+        Assert.Empty(ps.DaListaTemposLivresSumarioPeloHorario("05-10-2023", t.Prof, t.Ot2, t.Id, t.Disc))
+        ps.AlteraDistribuicaoModuloDoSumario(idSum, 303400)
+        Assert.Equal({False, True, True}, {ps.VerificaPodeGravarSumario(#10/5/2023 10:00:00 AM#, t.Id, t.Disc, t.Ot1, t.Tempo1, 303400),
+                                           ps.VerificaPodeGravarSumario(#10/5/2023#, t.Id, t.Disc, t.Ot1, t.Tempo2, 303400),
+                                           ps.VerificaPodeGravarSumario(#10/5/2023#, t.Id, t.Disc, t.Ot1, t.Tempo1, 303400, "08:30", "09:30")})
+        Assert.False(ps.VerificaPodeGravarSumario(#10/5/2023#, t.Id, t.Disc, t.Ot1, t.Tempo1, 303400, "08:30", "09:20"))
+        Assert.Equal({"S3-Matematica J34", "", "S3-Matematica J34", ""}, {ps.VerificaJaExisteSumarioTurma_Disciplina_Dia_Tempo(#10/5/2023#, t.Id, t.Disc, t.Ot1, t.Tempo1),
+            ps.VerificaJaExisteSumarioTurma_Disciplina_Dia_Tempo(#10/5/2023#, t.Id, t.Disc, t.Ot2, t.Tempo1), ps.VerificaJaExisteSumarioTurma_Disciplina_Dia_Tempo(#10/5/2023#, t.Id, t.Disc2, t.Ot3, t.Tempo1),
+            ps.VerificaJaExisteSumarioTurma_Disciplina_Dia_Tempo(#10/5/2023#, t.Id, t.Disc2, t.Ot3, t.Tempo2)})
+        Assert.Equal({True, False}, {ps.VerificaJaExisteSumarioTurma_Dia(#10/5/2023#, t.Id), ps.VerificaJaExisteSumarioTurma_Dia(#10/6/2023#, t.Id)})
         Database.Exec("UPDATE P_ProfessorTurno SET Activo = 0 WHERE PK_ProfessorTurno = @p0", t.Pt3)
         Assert.False(ps.VerificaProfessorPodeFazerSumarioDisciplina(t.Prof2, t.Id, t.Disc2, 0, 0))
     End Sub
@@ -121,6 +140,19 @@ Public Class SumariosTests
         Assert.Equal({t.Ot1, t.Ot2}, prof.Take(2).Select(Function(d) d.FK_OfertaTurno).OrderBy(Function(x) x).ToArray())
         Assert.Equal(0, prof(2).FK_OfertaTurno)
         Assert.Equal("<Todos os Turnos (S3M)>", prof(2).Disciplina)
+
+        ' The summaries listed (through SqlClient) newest first: numbered by position for a teacher, by their stored numbers for all.
+        Dim s1 = Sumario(t, #10/5/2023#, t.Tempo2, 1, "S3-Equacoes")
+        Dim s2 = Sumario(t, #10/5/2023#, t.Tempo1, 2, "S3-Funcoes")
+        Dim s3 = Sumario(t, #10/9/2023#, t.Tempo1, 7, "S3-Limites", ot:=t.Ot2)
+        Sumario(t, #11/2/2023#, t.Tempo1, 8, "S3-fora")
+        Dim lista = ps.DaListaSumariosWeb(#9/1/2023#, #10/31/2023#, New List(Of Integer) From {t.Ot1, t.Ot2}, t.Disc, t.Id, t.Prof, False)
+        Assert.Equal({s3, s1, s2}, lista.Select(Function(x) x.Pk_ProfessorSumario).ToArray())
+        Assert.Equal({"S3-Limites", "S3-Equacoes", "S3-Funcoes"}, lista.Select(Function(x) x.Sumario).ToArray())
+        Assert.Equal({"09/10/2023", "08:30 - 09:20", "Sumário Nº : 3"}, Split(lista(0).Datas, vbCrLf).Take(3).ToArray())
+        Assert.Equal({"Sumário Nº : 7", "Sumário Nº : 1", "Sumário Nº : 2"}, ps.DaListaSumariosWeb(#9/1/2023#, #10/31/2023#, New List(Of Integer) From {t.Ot1, t.Ot2}, t.Disc, t.Id, 0, False).Select(Function(x) Split(x.Datas, vbCrLf)(2)).ToArray())
+        Assert.Empty(ps.DaListaSumariosWeb(#9/1/2023#, #10/31/2023#, New List(Of Integer) From {t.Ot1}, t.Disc, t.Id, t.Prof2, False))
+        Assert.Equal({"S3-fora", "S3-Limites", ""}, {ps.RecuperaTextoUltimoSumario(t.Prof, t.Ot1, t.Id, t.Disc, 0), ps.RecuperaTextoUltimoSumario(t.Prof, t.Ot2, t.Id, t.Disc, 0), ps.RecuperaTextoUltimoSumario(t.Prof2, t.Ot1, t.Id, t.Disc, 0)})
     End Sub
 
     <Fact>
@@ -174,6 +206,24 @@ Public Class SumariosTests
         Assert.Equal(0, ac.GavaSumarioProfessorAulasConjuntas(sozinho, 2305, #9/1/2023#, #6/30/2024#, grupos(0), t.Prof, #10/6/2023#, t.Tempo1, t.Disc, 0, 2, "S3-mudado", "", "", 1, "P", ""))
         Assert.Equal("S3-so", Database.Query("SELECT DescricaoSumario FROM P_ProfessorSumario WHERE PK_ProfessorSumario = @p0", sozinho).Rows(0)(0))
 
+        ' A new shared summary on 4 Oct goes to both classes, each class renumbered (through SqlClient); the edit moves it to 7 Oct.
+        Dim num = Function(ids As Integer()) ids.Select(Function(i) Database.Query("SELECT NumeroSumario FROM P_ProfessorSumario WHERE PK_ProfessorSumario = @p0", i).Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))).SingleOrDefault()).ToArray()
+        Dim novo = ac.GavaSumarioProfessorAulasConjuntas(0, 2305, #9/1/2023#, #6/30/2024#, grupos(0), t.Prof, #10/4/2023#, t.Tempo1, t.Disc, 0, 9, "S3-conj2", "08:30", "09:20", 1, "P", "")
+        Dim novos = Database.Query("SELECT PK_ProfessorSumario FROM P_ProfessorSumario WHERE SumarioAulasConjuntas = (SELECT SumarioAulasConjuntas FROM P_ProfessorSumario WHERE PK_ProfessorSumario = @p0) ORDER BY FK_Turma", novo).Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))).ToArray()
+        Assert.Equal({1, 2, 3, 1}, num({novos(0), s1, sozinho, novos(1)}))
+        Dim lista = ac.DaListaSumariosWebAulasConjuntas(#9/1/2023#, #6/30/2024#, t.Disc, grupos(0), t.Prof, False)
+        Assert.Equal({"S3-conjunta", "S3-conj2"}, lista.Select(Function(x) x.Sumario).ToArray())
+        Assert.Equal({guid, "Sumário Nº : 2"}, {lista(0).Sumario_AulasConjuntas, Split(lista(0).Datas, vbCrLf)(2)})
+        ac.GavaSumarioProfessorAulasConjuntas(novos(0), 2305, #9/1/2023#, #6/30/2024#, grupos(0), t.Prof, #10/7/2023#, t.Tempo1, t.Disc, 0, 9, "S3-conj2 II", "08:30", "09:20", 1, "P", "")
+        Assert.Equal({3, 1, 2, 1}, num({novos(0), s1, sozinho, novos(1)}))
+        ' Absences of the shared summary list the students of both classes; deleting it renumbers what is left.
+        Dim dia = Id("INSERT INTO M_LinhaMatriculaFalta (FK_LinhaMatricula, DataFalta) VALUES (@p0, '2023-10-05')", u.Linhas(1))
+        Database.Exec("INSERT INTO M_TempoTipoFalta (FK_LinhaMatriculaFalta, FK_TipoFalta, Tempo) VALUES (@p0, 2, 1)", dia)
+        Assert.Equal({"S3-Aluno J37a1:0:0", "S3-Aluno J37a2:0:0", "S3-Aluno J37b1:0:0", "S3-Aluno J37b2:1:" & dia},
+                     ac.DaListaAlunosParaFaltasSumarioAulasConjuntas(s1, 1).Select(Function(a) a.NomeAluno & ":" & a.Falta_Material & ":" & a.PK_LinhaMatriculaFalta).OrderBy(Function(x) x).ToArray())
+        ac.ApagaSumarioAulasConjuntasWeb(s2, #9/1/2023#, #6/30/2024#, 1, "P", "")
+        Assert.Equal({0, 0, 1, 2}, num({s1, s2, sozinho, novos(0)}))
+
         ac.ApagaAulasConjuntas(grupos)
         Assert.Empty(ac.VerificaProfessorTemAulasConjuntas(t.Prof, 2305))
     End Sub
@@ -198,10 +248,17 @@ Public Class SumariosTests
         Dim tipo3 = Id("INSERT INTO M_TempoTipoFalta (FK_LinhaMatriculaFalta, FK_TipoFalta, Tempo) VALUES (@p0, 4, 1)", dia3)
         Dim dia2 = Id("INSERT INTO M_LinhaMatriculaFalta (FK_LinhaMatricula, DataFalta) VALUES (@p0, '2023-10-05')", t.Linhas(1))
         Database.Exec("INSERT INTO M_TempoTipoFalta (FK_LinhaMatriculaFalta, FK_TipoFalta, Tempo) VALUES (@p0, 1, 1)", dia2)
+        ' The day lines and period-1 absences are read through SqlClient; rows without a day-line key look theirs up.
+        Dim faltas = Function() ps.DaListaAlunosParaFaltasSumario(idSum, 1).Select(Function(a) a.NomeAluno & ":" & a.PK_LinhaMatriculaFalta & ":" & a.Falta_Injustificada & a.Falta_Material).OrderBy(Function(x) x).ToArray()
+        Assert.Equal({"S3-Aluno J381:0:00", "S3-Aluno J382:" & dia2 & ":10"}, faltas())
+        Assert.Equal({dia1, 0}, {ps.DaIDLinhaMatriculaFalta(t.Linhas(0), #10/5/2023#), ps.DaIDLinhaMatriculaFalta(t.Linhas(0), #10/6/2023#)})
         ps.GravaMarcacaoFaltasAlunos(New List(Of DTOFaltasAlunoParaSumario) From {
-            New DTOFaltasAlunoParaSumario(dia1, t.Linhas(0), t.Alunos(0), "", 0, 1, 0, 0, 1, 1),
-            New DTOFaltasAlunoParaSumario(dia2, t.Linhas(1), t.Alunos(1), "", 0, 2, 0, 0, 0, 0),
-            New DTOFaltasAlunoParaSumario(dia3, t.Linhas(2), t.Alunos(2), "", 0, 3, 1, 1, 0, 0)}, idSum, "S3-user", "Web")
+            New DTOFaltasAlunoParaSumario(0, t.Linhas(0), t.Alunos(0), "", 0, 1, 0, 0, 1, 1),
+            New DTOFaltasAlunoParaSumario(0, t.Linhas(1), t.Alunos(1), "", 0, 2, 0, 0, 0, 0),
+            New DTOFaltasAlunoParaSumario(dia3, t.Linhas(2), t.Alunos(2), "", 0, 3, 1, 1, 0, 0),
+            New DTOFaltasAlunoParaSumario(0, t.Linhas(3), t.Alunos(3), "", 0, 4, 0, 1, 0, 0)}, idSum, "S3-user", "Web")
+        Assert.Equal({"S3-Aluno J381:" & dia1 & ":01", "S3-Aluno J382:0:00"}, faltas())
+        Assert.Equal("1:4", CStr(Database.Query("SELECT CONCAT(Tempo, ':', FK_TipoFalta) FROM M_TempoTipoFalta WHERE FK_LinhaMatriculaFalta = @p0", ps.DaIDLinhaMatriculaFalta(t.Linhas(3), #10/5/2023#)).Rows(0)(0)))
 
         Assert.Equal({"2:4", "1:2"}, Database.Query("SELECT CONCAT(Tempo, ':', FK_TipoFalta) FROM M_TempoTipoFalta WHERE FK_LinhaMatriculaFalta = @p0 ORDER BY PK_TempoTipoFalta", dia1).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
         Assert.Equal(0, Database.Query("SELECT 1 FROM M_LinhaMatriculaFalta WHERE PK_LinhaMatriculaFalta = @p0", dia2).Rows.Count)
