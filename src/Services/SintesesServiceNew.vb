@@ -121,6 +121,7 @@ Namespace Services
                              .Where(DAL.HabilitacoesRecorrente.Columns.Fk_Aluno).IsEqualTo(idAluno) _
                              .And(DAL.HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina).IsEqualTo(idDisciplina) _
                              .And(DAL.HabilitacoesRecorrenteDisciplina.Columns.Fk_GrupoOpcaoDisciplina).IsEqualTo(idGrupo) _
+                             .And(DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Modulo).IsEqualTo(idModulo) _
                              .ExecuteDataSet.Tables(0)
 
             If dtPauta.Rows.Count = 0 Then

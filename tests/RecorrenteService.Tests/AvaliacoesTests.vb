@@ -63,7 +63,14 @@ Public Class AvaliacoesTests
     Public Sub J55_GradesTheShiftInOneModuleAndSetsTheFinalMark()
         Dim c = NovaTurma(2501, Nothing, {6, 7, 1}, {0, 11}, {0, 0}, {0, 0})
         Database.Exec("INSERT INTO M_LinhaMatriculaModulo (FK_LinhaMatricula, FK_Modulo, Nota) VALUES (@p0,1,8)", c.Linhas(0))
+        Database.Exec("INSERT INTO C_DistribuicaoCurricular (FK_MatrizCurricular, Ano) VALUES (@p0,1),(@p0,2)", c.Matriz)
         Dim svc As New AvaliacaoServiceNew()
+
+        ' A subject with two distribution rows: modules 1-3 in the 10th year (14), 4-6 in the 11th; a global class grades both blocks.
+        Assert.Equal({1, 2, 3}, svc.DaModulosAvaliarNaTurmaDisciplina(c.Turma, c.OT))
+        Assert.Equal({4, 5, 6}, New TurmaService().DaListaModulosParaAnoMatricula(c.Disc, 0, c.Curso, 15))
+        Database.Exec("UPDATE M_Turma SET Global = 1 WHERE PK_Turma = @p0", c.Turma)
+        Assert.Equal({1, 2, 3, 4, 5, 6}, svc.DaModulosAvaliarNaTurmaDisciplina(c.Turma, c.OT))
 
         Dim lista = svc.DaRegistoParaAvaliacao(c.OT, 1).OrderBy(Function(x) x.NumeroOrdem).ToList()
 
@@ -98,7 +105,7 @@ Public Class AvaliacoesTests
 
     <Fact>
     Public Sub J57_SynthesesPerEnrolmentLine()
-        Dim c = NovaTurma(2503, Nothing, {6, 7})
+        Dim c = NovaTurma(2503, 0, {6, 7}, {12, 14})
         Dim svc As New SintesesServiceNew()
 
         Dim alunos = svc.DaAlunosMatriculadosParaSinceses(c.OT).OrderBy(Function(x) x.NumeroOrdem).ToList()
@@ -117,6 +124,10 @@ Public Class AvaliacoesTests
         Dim disc = svc.DaDisciplinasMatriculadas(c.Matriculas(1))
         Assert.Equal(String.Join("#", c.Linhas(1), c.Disc, c.OC, c.OT), disc.Rows(0)("ID"))
         Assert.Equal(c.Nome, CStr(disc.Rows(0)("Value")).Trim())
+
+        ' Two distribution rows in a 10th-year class: term index 0 is module 1, index 1 module 2; no record gives 0.
+        Database.Exec("INSERT INTO C_DistribuicaoCurricular (FK_MatrizCurricular, Ano) VALUES (@p0,1),(@p0,2)", c.Matriz)
+        Assert.Equal({12, 14, 0}, {svc.DaNotaDisciplinaDoAluno(c.OT, c.Alunos(0), c.Turma, 0), svc.DaNotaDisciplinaDoAluno(c.OT, c.Alunos(0), c.Turma, 1), svc.DaNotaDisciplinaDoAluno(c.OT, c.Alunos(1), c.Turma, 1)})
     End Sub
 
     <Fact>

@@ -410,22 +410,38 @@ Public Class MatriculasTests
         Return d
     End Function
 
-    ''' <summary>J54: once the run-once marker is in the log, the import returns at once and builds no record. (The import itself reads the *_tmp tables through UtilService.GetDataSet, SqlClient only.)</summary>
+    ''' <summary>J54: once the run-once marker is in the log, CallStuff returns at once and builds no record. The import itself:
+    ''' Recupera builds the records of the students in M_Habilitacao that have none, Recupera2 those of every student and course
+    ''' in the old model's module grades (*_tmp), each with its line's final grade and its modules' grades.</summary>
     <Fact>
-    Public Sub J54_ImportacaoJaFeitaNaoVoltaACorrer()
+    Public Sub J54_ImportaHabilitacoesDasTabelasTmpUmaSoVez()
         Dim c As New M4()
         Database.Exec("INSERT INTO M_Log (Assuntos, ProgressKey) VALUES ('M4-Importação', '0984d6fe-0490-42cb-9cff-69a92e03cc21')")
-        For Each aluno As Integer In {c.AlunoA, c.AlunoB}
-            Dim m = CInt(Database.Exec("INSERT INTO M_Matricula (FK_Aluno) VALUES (@p0)", aluno))
-            Database.Exec("INSERT INTO M_LinhaMatricula (FK_Matricula, FK_OfertaTurno, ClassificacaoFinal) VALUES (@p0, @p1, 13)", m, c.Turno1(0))
-            Database.Exec("INSERT INTO M_Habilitacao (FK_Matricula) VALUES (@p0)", m)
+        ' The import reads every M_Habilitacao row: those that other tests left (enrolments of courses not in C_Curso) are taken out.
+        Database.Exec("DELETE FROM M_Habilitacao")
+        ' A: line of subject 1 (modules 1-3), in M_Habilitacao, module 2 by equivalence; B: line of subject 2 (modules 1-6), module 5.
+        For Each n In {New Integer() {c.AlunoA, 0, 13, 2, 15, 1}, New Integer() {c.AlunoB, 1, 11, 5, 10, 0}}
+            Dim m = Database.Exec("INSERT INTO M_Matricula (FK_Aluno) VALUES (@p0)", n(0))
+            Dim linha = Database.Exec("INSERT INTO M_LinhaMatricula (FK_Matricula, FK_OfertaTurno, ClassificacaoFinal) VALUES (@p0, @p1, @p2)", m, c.Turno1(n(1)), n(2))
+            If n(0) = c.AlunoA Then Database.Exec("INSERT INTO M_Habilitacao (FK_Matricula) VALUES (@p0)", m)
+            Dim dm = Database.Exec("INSERT INTO M_DistribuicaoModulo_tmp (FK_ModuloCurricular) VALUES (@p0)", n(3))
+            Database.Exec("INSERT INTO M_LinhaMatriculaModulo_tmp (FK_LinhaMatricula, FK_DistribuicaoModulo, Nota, DataNota, NotaPorEquivalencia) VALUES (@p0, @p1, @p2, '2025-01-10', @p3)", linha, dm, n(4), n(5))
         Next
         Dim logs = M4.Valor("SELECT COUNT(*) FROM M_Log")
+        Dim srv As New RecuperacaoHabilitacoesServiceNew()
 
-        Call New RecuperacaoHabilitacoesServiceNew().CallStuff("M4-secretaria")
-
+        srv.CallStuff("M4-secretaria")
         Assert.Equal(logs, M4.Valor("SELECT COUNT(*) FROM M_Log"))
         Assert.Equal(0L, M4.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrente WHERE FK_Aluno IN (@p0, @p1)", c.AlunoA, c.AlunoB))
+
+        Dim importados = "SELECT CONCAT(h.FK_Curso, ':', d.FK_Disciplina, ':', d.ClassificacaoFinal, ':', m.FK_Modulo, ':', m.Nota, ':', m.NotaEquivalencia, ':', DATE(m.DataNota))" &
+            " FROM M_HabilitacoesRecorrenteDisciplinasModulos m" & M4.ModHab & "WHERE h.FK_Aluno = @p0 AND m.FK_Situacao = 6"
+        srv.Recupera("M4-secretaria")
+        Assert.Equal({c.Copia & ":" & c.Disc(0) & ":13:2:15:1:2025-01-10"}, M4.Coluna(importados, c.AlunoA))
+        Assert.Empty(M4.Coluna(importados, c.AlunoB))
+        srv.Recupera2("M4-secretaria")
+        Assert.Equal({c.Copia & ":" & c.Disc(1) & ":11:5:10:0:2025-01-10"}, M4.Coluna(importados, c.AlunoB))
+        Assert.Equal(2L, M4.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrente WHERE FK_Aluno IN (@p0, @p1)", c.AlunoA, c.AlunoB))
     End Sub
 
     ''' <summary>J43 rules: only situations 6 and 7 give lines and record subjects; a subject added later gets its modules from the

@@ -67,7 +67,7 @@ Public Class TurmasTests
         Assert.Equal({"T2-A", "T2-B"}, New AuxilioService().DaTurmaParaAuxilioMT(2201).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Value"))).ToArray())
     End Sub
 
-    ''' <summary>J23: a new class gets an offer and a shift per active official matrix row of its year; renamed, directors set, deleted.</summary>
+    ''' <summary>J23: a new class gets an offer and a shift per active official matrix row of its year; renamed, directors set, deleted; a global class.</summary>
     <Fact>
     Public Sub J23_GuardaTurmaCriaOfertasRenomeiaDefineDirectoresEApaga()
         Curso(202050, "T2-Criar")
@@ -97,6 +97,11 @@ Public Class TurmasTests
         s.ApagaTurma(t.PK_Turma)
         Assert.Empty(s.DaListaTurmasDoAnoLectivo(2205))
         Assert.Equal(0, Database.Query("SELECT * FROM M_OfertaCurricular WHERE FK_Turma = @p0", t.PK_Turma).Rows.Count)
+
+        ' A global class (11th year) keeps every active row, with no load where the row has no distribution for its year.
+        s.GuardaTurma(0, 15, 202050, "T2-Global", 2205, True, False)
+        t = s.DaListaTurmasDoAnoLectivo(2205).Single()
+        Assert.Equal({"T2-Filosofia:0:1", "T2-História:70:1"}, t.ListaDisciplina.Select(Function(d) d.NomeDisciplina & ":" & d.CargaHoraria & ":" & d.Turnos).ToArray())
     End Sub
 
     ''' <summary>A class, or one of its subjects, with enrolled students or a teacher can't be deleted.</summary>
