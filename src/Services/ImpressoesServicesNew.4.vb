@@ -62,7 +62,7 @@ Namespace Services
 
             Dim dt = (New UtilService).GetDataSet(ConnString.SubsonicProviderHelpers.Recorrente, sql).Tables(0)
 
-            Dim dv As DataView = dt.AsDataView()
+            Dim dv As DataView = New DataView(dt)
             ' The result has one row per distinct subject and option group pair, whatever the
             ' student.
             Dim tabelaAlunosDisciplinas = dv.ToTable(True, HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina, HabilitacoesRecorrenteDisciplina.Columns.Fk_GrupoOpcaoDisciplina)

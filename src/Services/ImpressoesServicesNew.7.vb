@@ -171,7 +171,7 @@ Partial Public Class ImpressoesServicesNew
                 'tenho que saber o ano da disciplina para o aluno
                 Dim rowsLMD() As DataRow = dtLMD.Select(LinhaMatricula.Columns.Fk_Matricula & " = " & M & " AND " & MatrizCurricular.Columns.Fk_Disciplina & " = " & Dd.FK_Disciplina & " AND " & MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar & " = " & Dd.FK_GrupoOpcaoDisciplinar)
 
-                Dim modulodisciplina As HabilitacoesRecorrenteDisciplina = listAdaptacaoDisc.Find(Function(M1) M1.fk_disciplina = Dd.FK_Disciplina)
+                Dim modulodisciplina As HabilitacoesRecorrenteDisciplina = listAdaptacaoDisc.Find(Function(M1) M1.fk_disciplina = Dd.FK_Disciplina AndAlso (adaptacao Is Nothing OrElse M1.Fk_HabilitacoesRecorrente = adaptacao.Pk_HabilitacoesRecorrente))
                 ' Subjects with no validated record print three dashes and skip the situation and
                 ' absence lookups.
                 If modulodisciplina Is Nothing Then

@@ -1,7 +1,7 @@
 Imports System.Globalization
 Imports RecorrenteService.Services
 
-''' <summary>J66: holidays and calendar helpers of UtilService (no database).</summary>
+''' <summary>J65: a class's calendar events; J66: holidays and calendar helpers of UtilService (no database).</summary>
 <Collection("db")>
 Public Class CalendarioTests
     Public Sub New()
@@ -31,6 +31,44 @@ Public Class CalendarioTests
         Assert.Equal({"1", "2", "5", "6", "7", "8", "9", "12"}, fevereiro.Take(8).ToArray())
         Assert.Equal({"26", "27", "28", "29", "0", "0"}, fevereiro.Skip(17).ToArray())
         Assert.Equal({"Domingo", "Segunda-Feira", "Sábado", ""}, {u.DaDiaSemanaTexto(1), u.DaDiaSemanaTexto(2), u.DaDiaSemanaTexto(7), u.DaDiaSemanaTexto(8)})
+    End Sub
+
+    ''' <summary>J65: a class's events of October (ids 665000-665099, year 2665, names "C6-"): absences with their period times and the
+    ''' student's totals, a behaviour record, an agenda entry and the teacher's notifications, newest first.</summary>
+    <Fact>
+    Public Sub J65_EventosDaTurmaDoMes()
+        Dim x = Sub(sql As String) Database.Exec(sql)
+        x("INSERT INTO D_AnoLectivo (PK_AnoLectivo, Ano) VALUES (665000, 2665)")
+        x("INSERT INTO D_AnoLectivoTempoLectivo (PK_AnoLectivoTempoLectivo, FK_AnoLectivo, Tempo, HoraInicio, HoraTermo) VALUES (665000, 665000, 1, '08:20', '09:10'), (665001, 665000, 2, '09:10', '10:00')")
+        x("INSERT INTO D_TipoFalta (PK_TipoFalta, Letra, TipoFalta) VALUES (665000, 'I', '2'), (665001, 'J', '1')")
+        x("INSERT INTO M_Turma (PK_Turma, AnoLectivo) VALUES (665000, 2665)")
+        x("INSERT INTO C_Disciplina (PK_Disciplina, NomeExtenso) VALUES (665000, 'C6-Música')")
+        x("INSERT INTO C_MatrizCurricular (PK_MatrizCurricular, FK_Disciplina, FK_GrupoOpcaoDisciplinar) VALUES (665000, 665000, 0)")
+        x("INSERT INTO M_OfertaCurricular (PK_OfertaCurricular, FK_Turma, FK_MatrizCurricular, NumMaximoFaltas) VALUES (665000, 665000, 665000, 30)")
+        x("INSERT INTO M_OfertaTurno (PK_OfertaTurno, FK_OfertaCurricular, Numero) VALUES (665000, 665000, 1)")
+        x("INSERT INTO I_IdentAluno (PK_IdentAluno, Nome) VALUES (665000, 'C6-Rui Teles')")
+        x("INSERT INTO M_Matricula (PK_Matricula, FK_Aluno) VALUES (665000, 665000)")
+        x("INSERT INTO M_LinhaMatricula (PK_LinhaMatricula, FK_Matricula, FK_OfertaTurno) VALUES (665000, 665000, 665000)")
+        x("INSERT INTO M_LinhaMatriculaFalta (PK_LinhaMatriculaFalta, FK_LinhaMatricula, DataFalta) VALUES (665000, 665000, '2665-10-05'), (665001, 665000, '2665-10-20'), (665002, 665000, '2665-12-01')")
+        x("INSERT INTO M_TempoTipoFalta (PK_TempoTipoFalta, FK_LinhaMatriculaFalta, FK_TipoFalta, Tempo) VALUES (665000, 665000, 665000, 1), (665001, 665001, 665001, 2), (665002, 665002, 665000, 1)")
+        x("INSERT INTO M_MatriculaComportamentoAluno (PK_MatriculaComportamentoAluno, FK_Matricula, FK_Disciplina, FK_Turma, Data, Comportamento, Grau) VALUES (665000, 665000, 665000, 665000, '2665-10-12 14:35', 'C6-Conversa', 2)")
+        x("INSERT INTO P_ProfessorAgenda (PK_ProfessorAgenda, Data, FK_Disciplina, FK_Turma, FK_AnoLectivoTempoLectivo, HoraInicio, HoraTermo) VALUES (665000, '2665-10-15', 665000, 665000, 665001, '09:10', '10:00')")
+        x("INSERT INTO D_Professor (PK_Professor, Nome) VALUES (665001, 'C6-Prof Ana')")
+        x("INSERT INTO P_Professor (PK_Professor, Nome) VALUES (665002, 'C6-Prof Rui')")
+        x("INSERT INTO P_NotificacaoProfessor (PK_NotificacaoProfessor, FK_ProfessorDestinatarioProfissional, FK_ProfessorProfissional, FK_ProfessorAlunos, Data, Assunto, Notificacao, ApagadoDestinatario) VALUES " &
+          "(665000, 665000, 665001, 0, '2665-10-18', 'C6-Reunião', 'C6-Texto', 0), (665001, 665000, 0, 665002, '2665-10-03', 'C6-Visita', '', 0), (665002, 665000, 665001, 0, '2665-10-04', 'C6-Apagada', '', 1)")
+
+        Dim eventos = New EventosService().DaEventos(601, 665000, 665000, 2665, CType(-1, UtilService.ClassesEventos), #10/1/2665#, #10/31/2665#, 0, 0, False)
+
+        Dim totais = " - C6-Rui Teles - C6-Música (J) (1I - 0J - 2M - 0D - 30MX)"
+        Assert.Equal({"20/10/2665|665001|09:10 / 10:00 - Falta" & totais,
+                      "18/10/2665|0|Notificação - C6-Prof Ana - C6-Reunião",
+                      "15/10/2665|0|09:10 / 10:00 - Agenda - C6-Música",
+                      "12/10/2665 14:35:00|0|14:35 - Comportamento - C6-Rui Teles - Grau 2 - C6-Música",
+                      "05/10/2665|665000|08:20 / 09:10 - Falta" & totais.Replace("(J)", "(I)"),
+                      "03/10/2665|0|Notificação - C6-Prof Rui - C6-Visita"}, eventos.Select(Function(e) e.Data & "|" & e.FK_TempoLectivo & "|" & e.Titulo).ToArray())
+        Assert.Equal({"C6-Conversa"}, eventos.Where(Function(e) e.Tipo = UtilService.ClassesEventos.Comportamento).Select(Function(e) e.Descricao).ToArray())
+        Assert.Empty(New EventosService().DaEventos(601, 665000, 665000, 2665, UtilService.ClassesEventos.Falta, #10/1/2665#, #10/31/2665#, 665099, 0, False))
     End Sub
 
     ''' <summary>Easter by the computus, and the movable days counted back or forward across a month boundary.</summary>

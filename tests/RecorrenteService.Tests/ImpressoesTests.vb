@@ -104,6 +104,80 @@ Public Class ImpressoesTests
         Assert.Equal(60689, alfabetica.Rows(0)("NumAluno_1"))
     End Sub
 
+    ''' <summary>J67: a student's absence notice, per subject in name order: periods, unjustified ones and the dated letters; other enrolment lines, situation 5 and other dates are left out.</summary>
+    <Fact>
+    Public Sub J67_ComunicadoDeFaltasPorDisciplina()
+        Database.Exec("INSERT INTO D_TipoFalta (PK_TipoFalta, Letra, TipoFalta) VALUES (606110, 'I', '2'), (606111, 'J', '1')")
+        I6.Turma(606110, 2608, "I6-C")
+        For i = 0 To 2
+            I6.Disciplina(606110 + i, {"I6-Química C", "I6-Biologia C", "I6-Anulada C"}(i)) : I6.Matriz(606110 + i, 0, 606110 + i) : I6.Oferta(606110 + i, 606110, 606110 + i)
+        Next
+        I6.Aluno(606110, "I6-Vera Gil", 61110) : I6.Matricula(606110, 606110, 1) : I6.Matricula(606111, 606110, 2)
+        I6.Linha(606110, 606110, 606110) : I6.Linha(606111, 606110, 606111) : I6.Linha(606112, 606110, 606112, 5) : I6.Linha(606113, 606111, 606110)
+        I6.Falta(606110, 606110, #10/5/2608#, 606110, 606110) : I6.Falta(606111, 606110, #10/7/2608#, 606111) : I6.Falta(606112, 606111, #10/6/2608#, 606110)
+        I6.Falta(606113, 606110, #12/1/2608#, 606110) : I6.Falta(606114, 606112, #10/6/2608#, 606110) : I6.Falta(606115, 606113, #10/6/2608#, 606110)
+
+        Dim comunicado = imp.ImprimirComunicadoFaltasAluno(606110, 606110, #10/1/2608#, #10/31/2608#)
+
+        Assert.Equal({"I6-Biologia C|1|1|06/10/2608[I]",
+                      "I6-Química C|3|2|05/10/2608[I] ; 05/10/2608[I] ; 07/10/2608[J]"}, Linhas(comunicado, "Disciplina", "TotalFaltas", "FaltasInjustificadas", "DiasFaltas"))
+    End Sub
+
+    ''' <summary>J69: a class's summaries in the range, newest first, with the absent students' process numbers, the shift of a split subject and the year label; by teacher and by subject.</summary>
+    <Fact>
+    Public Sub J69_SumariosPorDocenteEPorDisciplinaComFaltas()
+        Database.Exec("INSERT INTO D_NomeAnoEscolar (PK_NomeAnoEscolar, Designacao) VALUES (606120, '11')")
+        Database.Exec("INSERT INTO D_TipoFalta (PK_TipoFalta, Letra, TipoFalta) VALUES (606120, 'I', '2')")
+        Database.Exec("INSERT INTO D_AnoLectivoTempoLectivo (PK_AnoLectivoTempoLectivo, Tempo) VALUES (606120, 1), (606121, 2)")
+        I6.Turma(606120, 2609, "I6-D", fkAno:=606120)
+        I6.Disciplina(606120, "I6-Física D") : I6.Matriz(606120, 0, 606120) : I6.Oferta(606120, 606120, 606120)
+        I6.Disciplina(606121, "I6-Inglês D") : I6.Matriz(606121, 0, 606121) : I6.Oferta(606121, 606120, 606121)
+        Database.Exec("INSERT INTO M_OfertaTurno (PK_OfertaTurno, FK_OfertaCurricular, Numero) VALUES (606122, 606121, 2)")
+        I6.Professor(606120, "I6-Prof Lia") : I6.Professor(606121, "I6-Prof Vasco")
+        Dim sumario = "INSERT INTO P_ProfessorSumario (FK_Professor, FK_Disciplina, FK_OfertaTurno, DataSumario, FK_TempoLectivo, NumeroSumario, DescricaoSumario, FK_Turma) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, 606120)"
+        Database.Exec(sumario, 606120, 606120, 606120, #10/6/2609#, 606120, 1, "I6-Forças") : Database.Exec(sumario, 606120, 606120, 606120, #10/8/2609#, 606121, 2, "I6-Energia")
+        Database.Exec(sumario, 606121, 606121, 606122, #10/8/2609#, 606120, 1, "I6-Verbs") : Database.Exec(sumario, 606120, 606120, 606120, #11/20/2609#, 606120, 3, "I6-Fora")
+        I6.Aluno(606120, "I6-Sara Luz", 61120) : I6.Matricula(606120, 606120, 1) : I6.Linha(606120, 606120, 606120)
+        I6.Aluno(606121, "I6-Tiago Mar", 61121) : I6.Matricula(606121, 606121, 2) : I6.Linha(606121, 606121, 606120) : I6.Linha(606122, 606121, 606122)
+        I6.Falta(606120, 606120, #10/6/2609#, 606120) : I6.Falta(606121, 606120, #10/8/2609#, 606120) : I6.Falta(606122, 606122, #10/8/2609#, 606120)
+        I6.Falta(606123, 606121, #10/8/2609#) : I6.Novo("M_TempoTipoFalta (PK_TempoTipoFalta, FK_LinhaMatriculaFalta, FK_TipoFalta, Tempo)", 606123, 606120, 2)
+
+        Dim docente = imp.ImprimirSumariosDocente(606120, #10/1/2609#, #10/31/2609#, 0, False)
+
+        Assert.Equal({"08/10/2609|I6-Física D|I6-Prof Lia|2|2|I6-Energia|61121|2(11) I6-D",
+                      "08/10/2609|I6-Inglês D (T2)|I6-Prof Vasco|1|1|I6-Verbs|61121|2(11) I6-D",
+                      "06/10/2609|I6-Física D|I6-Prof Lia|1|1|I6-Forças|61120|2(11) I6-D"}, Linhas(docente, "Data", "Disciplina", "Docente", "NumSumario", "Tempo", "TextoSumario", "FaltasAlunos", "Turma"))
+        Assert.Equal({"I6-Verbs"}, Linhas(imp.ImprimirSumariosDocente(606120, #10/1/2609#, #10/31/2609#, 606121, False), "TextoSumario"))
+        Dim disciplina = imp.ImprimirSumariosDisciplina(606120, #10/1/2609#, #10/31/2609#, 606120, False)
+        Assert.Equal({"I6-Prof Lia|I6-Física D|2(11) I6-D|08/10/2609|2|2|I6-Energia|61121", "I6-Prof Lia|I6-Física D|2(11) I6-D|06/10/2609|1|1|I6-Forças|61120"},
+                     Linhas(disciplina, "Docente", "Disciplina", "Turma", "Data", "NumSumario", "NumTempo", "TextoSumario", "FaltasAlunos"))
+        Assert.Equal(3, imp.ImprimirSumariosDisciplina(606120, #10/1/2609#, #10/31/2609#, 0, False).Rows.Count)
+    End Sub
+
+    ''' <summary>J71: the students of a school year with modules below 10 in the situation, a column per subject in curricular order, names sorted; other situations, passed modules and other years are left out.</summary>
+    <Fact>
+    Public Sub J71_AlunosPorRegimeComModulosEmFalta()
+        I6.Turma(606130, 2610, "I6-E", fkAno:=606130) : I6.Turma(606131, 2610, "I6-F")
+        I6.Disciplina(606130, "I6-Mat E", "I6ME") : I6.Matriz(606130, 0, 606130, 0, 2) : I6.Oferta(606130, 606130, 606130) : I6.Oferta(606131, 606131, 606130)
+        I6.Disciplina(606131, "I6-Port E", "I6PE") : I6.Matriz(606131, 0, 606131, 0, 1)
+        Dim modulo = "M_HabilitacoesRecorrenteDisciplinasModulos (PK_HabilitacoesRecorrenteDisciplinasModulos, FK_HabilitacoesRecorrenteDisciplinas, FK_Modulo, Nota, FK_Situacao)"
+        For Each a In {New Object() {606130, "I6-Xavier Ramos", 606130}, New Object() {606131, "I6-Beatriz Dinis", 606130}, New Object() {606132, "I6-Caio Fora", 606131}}
+            I6.Aluno(a(0), a(1), a(0) - 545000) : I6.Matricula(a(0), a(0), 1) : I6.Linha(a(0), a(0), a(2))
+            I6.Habilitacao(a(0), a(0)) : I6.HabDisciplina(a(0), a(0), 606130)
+        Next
+        I6.HabDisciplina(606133, 606130, 606131)
+        For Each m In {New Object() {606130, 1, DBNull.Value, 606130}, New Object() {606130, 3, 8, 606130}, New Object() {606130, 2, 14, 606130}, New Object() {606130, 4, DBNull.Value, 1},
+                       New Object() {606133, 2, 0, 606130}, New Object() {606131, 5, DBNull.Value, 606130}, New Object() {606132, 6, DBNull.Value, 606130}}
+            I6.Novo(modulo, m)
+        Next
+
+        Dim paginas = imp.DaListaAlunosPorRegime(606130, 606130, 2610)
+
+        Assert.Equal(1, paginas.Count)
+        Assert.Equal({"I6PE", "I6ME"}, paginas(0).ListaSiglas)
+        Assert.Equal({"61131|I6-Beatriz Dinis||5", "61130|I6-Xavier Ramos|2|13"}, paginas(0).Tabela.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Take(4))).ToArray())
+    End Sub
+
     ''' <summary>J70: the behaviour records of a class, and of one enrolment; a record whose teacher is unknown is left out.</summary>
     <Fact>
     Public Sub J70_ComportamentoDaTurmaEDaMatricula()
@@ -204,6 +278,26 @@ Public Class ImpressoesTests
         Assert.Equal({"I6H", "I6-Geografia"}, naoOficiais.Select(Function(d) d.Sigla).ToArray())
         Assert.Equal({0, 24}, naoOficiais.Select(Function(d) d.IDGrupo).ToArray())
         Assert.Contains(imp.DaListaDisciplinasEmCursoNaoOficial(True), Function(d) d.IDDisc = 606020 AndAlso d.Sigla = "I6-História")
+
+        ' Geografia of term 1: Rita's module 1 (enrolment grade 0, an alinea), Bela transferred; module 1 is FK_ModuloDisciplina 12 in the other version's layout.
+        Database.Exec("INSERT INTO D_Alineas (PK_Alinea, Sigla, Descricao) VALUES (606020, 'I6Y', 'I6-Dispensa')")
+        I6.Aluno(606022, "I6-Bela Sá", 62022) : I6.Matricula(606022, 606022, 2) : I6.Linha(606022, 606022, 606021, 3, #10/20/2606#) : I6.Habilitacao(606022, 606022)
+        For Each h In {New Object() {606021, 606020, 0, 606020, #10/30/2606#}, New Object() {606022, 606022, 11, 0, #10/10/2606#}}
+            Database.Exec("INSERT INTO M_HabilitacoesRecorrenteDisciplinas (PK_HabilitacoesRecorrenteDisciplinas, FK_HabilitacoesRecorrente, FK_Disciplina, FK_DisciplinaDisciplina) VALUES (@p0, @p1, 606021, 606021)", h(0), h(1))
+            I6.Novo("M_HabilitacoesRecorrenteDisciplinasModulos (PK_HabilitacoesRecorrenteDisciplinasModulos, FK_HabilitacoesRecorrenteDisciplinas, FK_Modulo, FK_ModuloDisciplina, Nota, FK_Alinea, DataNota)", h(0), 1, 12, h(2), h(3), h(4))
+            I6.HabModulo(h(0), 2, 13, #1/10/2607#) : I6.HabModulo(h(0), 3, Nothing, Nothing)
+            I6.Novo("M_LinhaMatriculaModulo (PK_LinhaMatriculaModulo, FK_LinhaMatricula, FK_Modulo, Nota)", h(0), 1, h(2))
+        Next
+        I6.Falta(606020, 606021, #10/10/2606#, 1, 4) : I6.Falta(606021, 606021, #11/10/2606#, 2) : I6.Falta(606022, 606021, #1/10/2607#, 1)
+
+        Dim colunas = {"Numero", "Nome", "Classificacao", "Faltas", "Legenda"}
+        Assert.Equal({"62020|I6-Rita Paz|I6Y|2|I6Y - I6-Dispensa; "}, Linhas(imp.ListaAvaliacoesParaImpresso(606021, 1, #10/30/2606#, #9/15/2606#, 606020), colunas))
+        Dim geografia As New DTODisciplinaParaImpressao("60602124", 606021, 24, 606021, 606020, "", 0)
+        Dim esperado = {"1|I6-Rita Paz|I6Y|3|1|I6Y - I6-Dispensa; ", "2|I6-Bela Sá|TR|0|1|I6Y - I6-Dispensa; "}
+        colunas = {"Numero", "Nome", "Classificacao", "Faltas", "Modulo", "Legenda"}
+        Assert.Equal(esperado, Linhas(imp.DaListaAvaliacoesAlunos(geografia, 606020, True, 1, 2606, #9/15/2606#, #12/31/2606#, True, New List(Of Integer) From {1, 3}), colunas))
+        Assert.Equal(esperado, Linhas(imp.DaListaAvaliacoesAlunosComNegativas(geografia, 606020, True, 1, 2606, #9/15/2606#, #12/31/2606#, True, New List(Of Integer) From {1, 3}), colunas))
+        Assert.Equal({"I6-Bela Sá"}, Linhas(imp.DaListaAvaliacoesAlunosComNegativas(geografia, 606020, True, 1, 2606, #9/15/2606#, #12/31/2606#, False, New List(Of Integer) From {3}), "Nome"))
     End Sub
 
     ''' <summary>Rows of the class grade sheet: three students, two subjects, grades, absences, an alinea and a transfer.</summary>
@@ -243,7 +337,7 @@ Public Class ImpressoesTests
         Return r.ItemArray.Take(n).Select(Function(v) CStr(v)).ToArray()
     End Function
 
-    ''' <summary>J73: the class grade sheet of term 1, by class number: FJ/FI/CF per subject, then the note and the process number.</summary>
+    ''' <summary>J73: the class grade sheet of term 1, by class number: FJ/FI/CF per subject, then the note and the process number; and the print's own version.</summary>
     <Fact>
     Public Sub J73_PautaDaTurmaComFaltasNotasEAverbamentos()
         Dim disciplinas = PautaR18()
@@ -255,6 +349,12 @@ Public Class ImpressoesTests
         Assert.Equal({"2", "I6-Artur Cunha", "1", "2", "14", "--", "--", "I6X", "", "63030"}, Celulas(pauta.Rows(1)))
         Assert.Equal({"3", "I6-Carla Eça", "--", "--", "--", "--", "--", "--", "", "63032"}, Celulas(pauta.Rows(2)))
         Assert.Equal("I6X - I6-Anulada; ", pauta.Rows(2)("Legenda"))
+        ' The print of the class sheet: no grade when negatives may be entered, else each student's own module grade.
+        Dim linhas = Function(t As DataTable) t.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", Celulas(r))).ToArray()
+        Assert.Equal({"1|I6-Bruno Dias|--|--||--|--|TR|Transferido - 20/10/2602|63031", "2|I6-Artur Cunha|1|2||--|--|||63030", "3|I6-Carla Eça|--|--||--|--|||63032"},
+                     linhas(imp.DaListaAvaliacoesAlunosTurma(disciplinas, 606030, 1, 2602, #9/15/2602#, #12/31/2602#, True, False, False, True)))
+        Assert.Equal({"1|I6-Bruno Dias|--|--|--|--|--|TR|Transferido - 20/10/2602|63031", "2|I6-Artur Cunha|1|2|14|--|--|||63030"},
+                     linhas(imp.DaListaAvaliacoesAlunosTurma(disciplinas, 606030, 1, 2602, #9/15/2602#, #12/31/2602#, True, False, False, False)))
     End Sub
 
     ''' <summary>Term 2 reads module 2, accumulated absences count before the start, no negatives leaves out students without qualification, order by name.</summary>
@@ -320,11 +420,24 @@ Public Class ImpressoesTests
         Assert.Equal("", horario.Rows(0)("Disciplina_6Feira"))
     End Sub
 
-    ''' <summary>J75: the biographical record reads the student's enrolments but hands back no table (the first commit's stub).</summary>
+    ''' <summary>J75: the biographical record reads the student's enrolments but hands back no table (the first commit's stub); the information
+    ''' sheet has a row per subject of the class with a qualification record: module grades by name, and the absences of types 1 and 4 in the range.</summary>
     <Fact>
-    Public Sub J75_RegistoBiograficoNaoDevolveTabela()
+    Public Sub J75_RegistoBiograficoEFichaInformacao()
         I6.Aluno(606100, "I6-Paulo Sé", 60100) : I6.Matricula(606100, 606100, 1) : I6.Matricula(606101, 606100, 4)
         Assert.Null(imp.ImprimeRegistoBiograficoAluno(606100))
+
+        I6.Turma(606100, 2611, "I6-L")
+        I6.Disciplina(606100, "I6-Teatro") : I6.Matriz(606100, 0, 606100) : I6.Oferta(606100, 606100, 606100) : I6.Linha(606100, 606100, 606100)
+        I6.Disciplina(606101, "I6-Dança") : I6.Matriz(606101, 0, 606101) : I6.Oferta(606101, 606100, 606101) : I6.Linha(606101, 606100, 606101)
+        I6.Habilitacao(606100, 606100) : I6.HabDisciplina(606100, 606100, 606100)
+        I6.Novo("M_HabilitacoesRecorrenteDisciplinasModulos (PK_HabilitacoesRecorrenteDisciplinasModulos, FK_HabilitacoesRecorrenteDisciplinas, Nome, Nota)", 606100, "Mod. 2", 9)
+        I6.Novo("M_HabilitacoesRecorrenteDisciplinasModulos (PK_HabilitacoesRecorrenteDisciplinasModulos, FK_HabilitacoesRecorrenteDisciplinas, Nome, Nota)", 606100, "Mod. 1", 14)
+        I6.Falta(606100, 606100, #10/5/2611#, 1, 1, 4, 2) : I6.Falta(606101, 606100, #12/5/2611#, 1) : I6.Falta(606102, 606101, #10/5/2611#, 1)
+
+        Dim ficha = imp.FichaInformacao(606100, 2611, #9/15/2611#, #11/30/2611#, 606100)
+
+        Assert.Equal({"I6-Paulo Sé|60100|I6-Teatro|Mod. 1|Mod. 9|14|9|--|--|2|1"}, Linhas(ficha, "Nome", "NumProcesso", "Disciplina", "Campo1", "Campo9", "Campo23", "Campo24", "Campo25", "Campo31", "FaltasInjustificadas", "FaltasJustificadas"))
     End Sub
 
     ''' <summary>Class with three subjects, one without hours, and teachers active and not; the pedagogical team's minutes.</summary>
