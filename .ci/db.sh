@@ -22,7 +22,7 @@ db_start() {
   cat "$DB_DIR/server.log" "$DB_DIR/tds.log"; return 1
 }
 db_stop() {
-  [ -n "${TDS_PID:-}" ] && kill "$TDS_PID" 2>/dev/null && wait "$TDS_PID" 2>/dev/null
+  [ -n "${TDS_PID:-}" ] && kill "$TDS_PID" 2>/dev/null && wait "$TDS_PID" 2>/dev/null || true
   [ -n "${DB_PID:-}" ] && kill "$DB_PID" 2>/dev/null && wait "$DB_PID" 2>/dev/null
   [ -n "${DB_DIR:-}" ] && rm -rf "$DB_DIR"
   return 0
