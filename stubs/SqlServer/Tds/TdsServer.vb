@@ -106,14 +106,14 @@ Namespace Global.SqlServerStandIn
         End Function
 
         ''' <summary>Sends the reply in packets of at most 4096 bytes, the last marked end-of-message.</summary>
-        Private Sub Send(w As MemoryStream, Optional type As Byte = Reply)
+        Private Sub Send(w As MemoryStream)
             Dim data = w.ToArray()
             Dim offset = 0, packetId = 1
             Do
                 Dim size = Math.Min(4088, data.Length - offset)
                 Dim last = offset + size >= data.Length
                 Dim length = size + 8
-                Dim header As Byte() = {type, CByte(If(last, 1, 0)), CByte(length >> 8), CByte(length And &HFF), CByte(_spid >> 8), CByte(_spid And &HFF), CByte(packetId And &HFF), 0}
+                Dim header As Byte() = {Reply, CByte(If(last, 1, 0)), CByte(length >> 8), CByte(length And &HFF), CByte(_spid >> 8), CByte(_spid And &HFF), CByte(packetId And &HFF), 0}
                 _stream.Write(header, 0, 8)
                 _stream.Write(data, offset, size)
                 offset += size
