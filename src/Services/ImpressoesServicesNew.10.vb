@@ -62,7 +62,7 @@ Partial Public Class ImpressoesServicesNew
         ' Buscar os alunos admitidos oral
         Dim alunos = DB.Select(String.Concat("DISTINCT ", Matricula.Columns.Fk_Aluno, " Fk_Aluno"), LinhaMatricula.Columns.Fk_SituacaoMatricula, String.Concat(Turma.Columns.Designacao, " Designacao"), Turma.Columns.Fk_Ano).From(Matricula.Schema).InnerJoin(LinhaMatricula.Fk_MatriculaColumn, Matricula.Pk_MatriculaColumn).InnerJoin(OfertaTurno.Pk_OfertaTurnoColumn, LinhaMatricula.Fk_OfertaTurnoColumn).InnerJoin(OfertaCurricular.Pk_OfertaCurricularColumn, OfertaTurno.Fk_OfertaCurricularColumn).InnerJoin(MatrizCurricular.Pk_MatrizCurricularColumn, OfertaCurricular.Fk_MatrizCurricularColumn).InnerJoin(Turma.Pk_TurmaColumn, OfertaCurricular.Fk_TurmaColumn).Where(Turma.Columns.AnoLectivo).IsEqualTo(anolectivo).And(LinhaMatricula.Columns.Fk_SituacaoMatricula).NotIn(2, 3, 5).And(MatrizCurricular.Columns.Fk_Disciplina).IsEqualTo(discip.Pk_Disciplina).And(Matricula.Columns.Fk_Aluno).In(idsquery).ExecuteDataSet().Tables(0)
 
-        For Each alunoadm In danomes
+        For Each alunoadm In danomes.Where(Function(a) a.Key <> 0)
             'Encontrar turma
             Dim drs = alunos.Select(String.Concat("Fk_Aluno = ", alunoadm.Key))
             ' This default is kept when the student has no enrolment row for this year and

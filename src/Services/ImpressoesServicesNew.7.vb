@@ -203,8 +203,9 @@ Partial Public Class ImpressoesServicesNew
                                         ano = periodo + 6
                                 End Select
                         End Select
+                        sigla = rowsLMD.FirstOrDefault(Function(x) x.Try(Of Integer)(LinhaMatriculaModulo.Columns.Fk_Modulo) = ano).Try(LinhaMatriculaModulo.Columns.Nota)
                     Else
-                        Dim dataNota As Date
+                        Dim dataNota As Date = Date.MinValue
 
                         ' Picks the module to show from how many validated modules the subject has
                         ' and the class year. Example: 9 modules, Fk_Ano 16 and periodo 2 give

@@ -112,6 +112,48 @@ Partial Public Class ImpressoesServicesNew
         '' Primeiro temos que saber o inicio de matricula do aluno e depois obter para cada ano a matricula em que ele o frequentou.
         matriculas = New MatriculaCollection().Where(Matricula.Columns.Fk_Aluno, idAluno).Load()
 
+        ' As linhas dessas matrículas, com a turma e o ano de cada uma, por ano lectivo
+        Dim dtLinhas As DataTable = DB.Select(LinhaMatricula.Columns.Fk_Matricula, LinhaMatricula.Columns.Pk_LinhaMatricula, LinhaMatricula.Columns.ClassificacaoFinal, MatrizCurricular.Columns.Fk_Disciplina, Disciplina.Columns.NomeExtenso, _
+                                              Turma.Columns.AnoLectivo, Turma.DesignacaoColumn.As("Turma").QualifiedName, NomeAnoEscolar.DesignacaoColumn.As("Ano").QualifiedName) _
+                .From(LinhaMatricula.Schema) _
+                .InnerJoin(OfertaTurno.Pk_OfertaTurnoColumn, LinhaMatricula.Fk_OfertaTurnoColumn) _
+                .InnerJoin(OfertaCurricular.Pk_OfertaCurricularColumn, OfertaTurno.Fk_OfertaCurricularColumn) _
+                .InnerJoin(MatrizCurricular.Pk_MatrizCurricularColumn, OfertaCurricular.Fk_MatrizCurricularColumn) _
+                .InnerJoin(Disciplina.Pk_DisciplinaColumn, MatrizCurricular.Fk_DisciplinaColumn) _
+                .InnerJoin(Turma.Pk_TurmaColumn, OfertaCurricular.Fk_TurmaColumn) _
+                .LeftOuterJoin(NomeAnoEscolar.Pk_NomeAnoEscolarColumn, Turma.Fk_AnoColumn) _
+                .Where(LinhaMatricula.Columns.Fk_Matricula).In(matriculas.Select(Function(m) m.Pk_Matricula)) _
+                .OrderAsc(Turma.Columns.AnoLectivo, LinhaMatricula.Columns.Fk_Matricula) _
+                .ExecuteDataSet().Tables(0)
+
+        ' Notas dos módulos 1 a 3 (os três períodos) de cada linha
+        Dim dtModulos As DataTable = DB.Select(LinhaMatriculaModulo.Columns.Fk_LinhaMatricula, LinhaMatriculaModulo.Columns.Fk_Modulo, LinhaMatriculaModulo.Columns.Nota) _
+                .From(LinhaMatriculaModulo.Schema) _
+                .Where(LinhaMatriculaModulo.Columns.Fk_LinhaMatricula).In(DataTables.Distinct(dtLinhas, LinhaMatricula.Columns.Pk_LinhaMatricula)) _
+                .ExecuteDataSet().Tables(0)
+
+        ' Uma linha por disciplina, um bloco por matrícula (no máximo quatro)
+        Dim idsMatriculas As List(Of Integer) = DataTables.Distinct(dtLinhas, LinhaMatricula.Columns.Fk_Matricula).Take(4).ToList()
+        Dim periodos() As String = {"PrimeiroPeriodo", "SegundoPeriodo", "TerceiroPeriodo"}
+        Dim linhasDisciplina As New Dictionary(Of Integer, DataRow)
+        For Each l As DataRow In dtLinhas.Rows
+            Dim j As Integer = idsMatriculas.IndexOf(l(LinhaMatricula.Columns.Fk_Matricula)) + 1
+            If j = 0 Then Continue For
+            Dim idDisciplina As Integer = l(MatrizCurricular.Columns.Fk_Disciplina)
+            If Not linhasDisciplina.ContainsKey(idDisciplina) Then linhasDisciplina.Add(idDisciplina, dt.Rows.Add(l(Disciplina.Columns.NomeExtenso)))
+            Dim r As DataRow = linhasDisciplina(idDisciplina)
+            r("AnoEscolar" & j) = String.Concat(l(Turma.Columns.AnoLectivo), "/", l(Turma.Columns.AnoLectivo) + 1)
+            r("Ano" & j) = l.Try("Ano")
+            r("Turma" & j) = l("Turma")
+            r("NumeroOrdem" & j) = matriculas.Find(Function(m) m.Pk_Matricula = idsMatriculas(j - 1)).NumeroOrdemTurma
+            r("PK_Matricula" & j) = idsMatriculas(j - 1)
+            For p As Integer = 1 To 3
+                r(periodos(p - 1) & j) = dtModulos.Select(LinhaMatriculaModulo.Columns.Fk_LinhaMatricula & " = " & l(LinhaMatricula.Columns.Pk_LinhaMatricula) & " AND " & LinhaMatriculaModulo.Columns.Fk_Modulo & " = " & p).FirstOrDefault().Try(LinhaMatriculaModulo.Columns.Nota)
+            Next
+            r("ResultadoFinal" & j) = l.Try(LinhaMatricula.Columns.ClassificacaoFinal)
+        Next
+        dtMat = dt
+
         Return dtMat
     End Function
 

@@ -989,7 +989,7 @@ Public Class UtilService
         End If
 
         ' Mono's iso-8859-8 has no best-fit mapping, so the marks are dropped first as .NET Framework's would.
-        text = New String(text.Normalize(NormalizationForm.FormD).Where(Function(c) Globalization.CharUnicodeInfo.GetUnicodeCategory(c) <> Globalization.UnicodeCategory.NonSpacingMark).ToArray())
+        text = New String(text.Normalize(NormalizationForm.FormKD).Where(Function(c) Globalization.CharUnicodeInfo.GetUnicodeCategory(c) <> Globalization.UnicodeCategory.NonSpacingMark).ToArray())
         Dim builtEncoding As Encoding = Encoding.GetEncoding("iso-8859-8")
         Dim bytes As Byte() = Encoding.Convert(Encoding.UTF8, builtEncoding, Encoding.UTF8.GetBytes(text))
         Return builtEncoding.GetString(bytes)

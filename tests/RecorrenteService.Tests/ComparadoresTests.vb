@@ -13,6 +13,7 @@ Public Class ComparadoresTests
         l.Sort(New ComparadorDTOAlunosTurma)
         Assert.Equal({"", "E7-Álvaro", "e7-ana", "E7-bruno", "E7-Élia", "E7-Óscar"}, l.Select(Function(a) a.NomeAluno).ToArray())
         Assert.Equal(0, New ComparadorDTOAlunosTurma().Compare(Aluno(1, "E7-José", 1), Aluno(2, "E7-JOSE", 2)))
+        Assert.Equal("2a Fase, no 3", New Services.UtilService().StripAccents("2ª Fase, nº 3"))
 
         Dim e As New List(Of DTOAlunoTurmaParaEmail)
         For Each n In {"E7-Ze", "", "e7-alvaro", "E7-Beatriz"}

@@ -349,11 +349,12 @@ Public Class ImpressoesTests
         Assert.Equal({"2", "I6-Artur Cunha", "1", "2", "14", "--", "--", "I6X", "", "63030"}, Celulas(pauta.Rows(1)))
         Assert.Equal({"3", "I6-Carla Eça", "--", "--", "--", "--", "--", "--", "", "63032"}, Celulas(pauta.Rows(2)))
         Assert.Equal("I6X - I6-Anulada; ", pauta.Rows(2)("Legenda"))
-        ' The print of the class sheet: no grade when negatives may be entered, else each student's own module grade.
+        ' The print of the class sheet: the enrolment's module grade when negatives may be entered, else each student's own qualification grade.
         Dim linhas = Function(t As DataTable) t.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", Celulas(r))).ToArray()
-        Assert.Equal({"1|I6-Bruno Dias|--|--||--|--|TR|Transferido - 20/10/2602|63031", "2|I6-Artur Cunha|1|2||--|--|||63030", "3|I6-Carla Eça|--|--||--|--|||63032"},
+        Assert.Equal({"1|I6-Bruno Dias|--|--|8|--|--|TR|Transferido - 20/10/2602|63031", "2|I6-Artur Cunha|1|2||--|--|||63030", "3|I6-Carla Eça|--|--||--|--|||63032"},
                      linhas(imp.DaListaAvaliacoesAlunosTurma(disciplinas, 606030, 1, 2602, #9/15/2602#, #12/31/2602#, True, False, False, True)))
-        Assert.Equal({"1|I6-Bruno Dias|--|--|--|--|--|TR|Transferido - 20/10/2602|63031", "2|I6-Artur Cunha|1|2|14|--|--|||63030"},
+        ' Port B's record has a single module, so no module of the term: three dashes, whatever the subject before it had.
+        Assert.Equal({"1|I6-Bruno Dias|--|--|--|--|--|--||63031", "2|I6-Artur Cunha|1|2|14|--|--|--||63030"},
                      linhas(imp.DaListaAvaliacoesAlunosTurma(disciplinas, 606030, 1, 2602, #9/15/2602#, #12/31/2602#, True, False, False, False)))
     End Sub
 
@@ -420,14 +421,14 @@ Public Class ImpressoesTests
         Assert.Equal("", horario.Rows(0)("Disciplina_6Feira"))
     End Sub
 
-    ''' <summary>J75: the biographical record reads the student's enrolments but hands back no table (the first commit's stub); the information
+    ''' <summary>J75: the biographical record, one row per subject and one block per enrolment by lective year (empty with no enrolment); the information
     ''' sheet has a row per subject of the class with a qualification record: module grades by name, and the absences of types 1 and 4 in the range.</summary>
     <Fact>
     Public Sub J75_RegistoBiograficoEFichaInformacao()
         I6.Aluno(606100, "I6-Paulo Sé", 60100) : I6.Matricula(606100, 606100, 1) : I6.Matricula(606101, 606100, 4)
-        Assert.Null(imp.ImprimeRegistoBiograficoAluno(606100))
+        Assert.Equal(0, imp.ImprimeRegistoBiograficoAluno(606109).Rows.Count)
 
-        I6.Turma(606100, 2611, "I6-L")
+        I6.Turma(606100, 2611, "I6-L", fkAno:=606100)
         I6.Disciplina(606100, "I6-Teatro") : I6.Matriz(606100, 0, 606100) : I6.Oferta(606100, 606100, 606100) : I6.Linha(606100, 606100, 606100)
         I6.Disciplina(606101, "I6-Dança") : I6.Matriz(606101, 0, 606101) : I6.Oferta(606101, 606100, 606101) : I6.Linha(606101, 606100, 606101)
         I6.Habilitacao(606100, 606100) : I6.HabDisciplina(606100, 606100, 606100)
@@ -438,6 +439,18 @@ Public Class ImpressoesTests
         Dim ficha = imp.FichaInformacao(606100, 2611, #9/15/2611#, #11/30/2611#, 606100)
 
         Assert.Equal({"I6-Paulo Sé|60100|I6-Teatro|Mod. 1|Mod. 9|14|9|--|--|2|1"}, Linhas(ficha, "Nome", "NumProcesso", "Disciplina", "Campo1", "Campo9", "Campo23", "Campo24", "Campo25", "Campo31", "FaltasInjustificadas", "FaltasJustificadas"))
+
+        ' Teatro again the next year (enrolment 606101, given first), with its terms' module grades and final result.
+        Database.Exec("INSERT INTO D_NomeAnoEscolar (PK_NomeAnoEscolar, Designacao) VALUES (606100, 'I6-10º'), (606101, 'I6-11º')")
+        I6.Turma(606101, 2612, "I6-M", fkAno:=606101) : I6.Oferta(606102, 606101, 606100) : I6.Linha(606102, 606101, 606102)
+        For m = 1 To 3 : I6.Novo("M_LinhaMatriculaModulo (PK_LinhaMatriculaModulo, FK_LinhaMatricula, FK_Modulo, Nota)", 606102, m, 11 + m) : Next
+        Database.Exec("UPDATE M_LinhaMatricula SET ClassificacaoFinal = 13 WHERE PK_LinhaMatricula = 606102")
+
+        Dim registo = imp.ImprimeRegistoBiograficoAluno(606100)
+
+        ' Disciplina, then the first two blocks: AnoEscolar, Ano, Turma, NumeroOrdem, the three terms, ResultadoFinal, PK_Matricula.
+        Assert.Equal({"I6-Dança|2611/2612|I6-10º|I6-L|1|||||606100|||||||||", "I6-Teatro|2611/2612|I6-10º|I6-L|1|||||606100|2612/2613|I6-11º|I6-M|4|12|13|14|13|606101"},
+                     registo.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Take(19))).OrderBy(Function(x) x).ToArray())
     End Sub
 
     ''' <summary>Class with three subjects, one without hours, and teachers active and not; the pedagogical team's minutes.</summary>
@@ -527,7 +540,7 @@ Public Class ImpressoesTests
 
         Dim mapa34 = imp.ImprimirMapa34(606080, "I6-Economia (Esp. 10/11)", "1,2", "", 2605, 1)
 
-        Assert.Equal({"68080|I6-Hugo Matos|I6-E1##I6-Em curso|I6-S1", "68081|I6-Inês Nunes|--##--|I6-S1"}, Linhas(mapa34.Select("Nome IS NOT NULL").CopyToDataTable(), "Numero", "Nome", "Turma", "Sala"))
+        Assert.Equal({"68080|I6-Hugo Matos|I6-E1##I6-Em curso|I6-S1", "68081|I6-Inês Nunes|--##--|I6-S1"}, Linhas(mapa34, "Numero", "Nome", "Turma", "Sala"))
         Assert.Equal(0, imp.ImprimirMapa34(606080, "I6-Economia (Esp. 12)", "1,2", "", 2605, 1).Rows.Count)
         Dim mapa008 = imp.ImprimirMapa008(606081)
         Assert.Equal({"I6-Direito|I6-E2", "I6-Economia|11º I6-E1"}, Linhas(mapa008, "Disciplinas", "Turma").OrderBy(Function(x) x).ToArray())
