@@ -8,12 +8,13 @@ Public Class ComparadorDTODisciplinasTurmaMenuSumario
 
         ' On equal Ordem_Disciplina, an entry with FK_OfertaTurno 0 goes after the other one.
         If x.Ordem_Disciplina = y.Ordem_Disciplina Then
-            If x.FK_OfertaTurno = 0 Then
+            If x.FK_OfertaTurno = 0 AndAlso y.FK_OfertaTurno <> 0 Then
                 Return 1
             End If
-            If y.FK_OfertaTurno = 0 Then
+            If y.FK_OfertaTurno = 0 AndAlso x.FK_OfertaTurno <> 0 Then
                 Return -1
             End If
+            Return 0
         End If
 
         ' Otherwise ascending by Ordem_Disciplina, with 0 placed before every other value.
