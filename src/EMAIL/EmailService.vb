@@ -36,7 +36,7 @@ Namespace EMAIL
             sClient.EnableSsl = UsaSSL
             sClient.UseDefaultCredentials = DefaultCredencials
             sClient.DeliveryMethod = SmtpDeliveryMethod.Network
-            sClient.Credentials = New Net.NetworkCredential(LoginSMTP, PasswSMTP)
+            If Not DefaultCredencials Then sClient.Credentials = New Net.NetworkCredential(LoginSMTP, PasswSMTP)
 
             Dim message As New MailMessage(EmailDe, EmailPara, Assunto, Mensagem)
 
@@ -51,6 +51,9 @@ Namespace EMAIL
                 Return ""
             Catch ex As Exception
                 Return ex.Message
+            Finally
+                message.Dispose()
+                sClient.Dispose()
             End Try
 
         End Function
@@ -77,7 +80,7 @@ Namespace EMAIL
             sClient.EnableSsl = UsaSSL
             sClient.UseDefaultCredentials = DefaultCredencials
             sClient.DeliveryMethod = SmtpDeliveryMethod.Network
-            sClient.Credentials = New Net.NetworkCredential(LoginSMTP, PasswSMTP)
+            If Not DefaultCredencials Then sClient.Credentials = New Net.NetworkCredential(LoginSMTP, PasswSMTP)
 
             Dim message As New MailMessage(EmailDe, EmailPara, Assunto, Mensagem)
 
@@ -100,6 +103,9 @@ Namespace EMAIL
                 Return ""
             Catch ex As Exception
                 Return ex.Message
+            Finally
+                message.Dispose()
+                sClient.Dispose()
             End Try
 
         End Function
@@ -236,12 +242,12 @@ Namespace EMAIL
             Dim coll As DALIDENT.ProfessorCollection
             coll = New DALIDENT.ProfessorCollection().Where(DALIDENT.Professor.Columns.Pk_Professor, SubSonic.Comparison.In, Ps).Load()
             ' Class teachers' addresses are trimmed and de-duplicated. The secretary and president
-            ' are added after this, untrimmed, so the list is de-duplicated again below.
-            Dim LEmails As List(Of String) = coll.Select(Function(x) x.Email.Trim).Distinct.ToList
+            ' are added after this, also trimmed, so the list is de-duplicated again below.
+            Dim LEmails As List(Of String) = coll.Select(Function(x) Trim(x.Email)).Distinct.ToList
             Dim Secretario As New DALIDENT.Professor(Acta.Fk_Secretario)
             Dim Presidente As New DALIDENT.Professor(Acta.Fk_Presidente)
-            LEmails.Add(Secretario.Email)
-            LEmails.Add(Presidente.Email)
+            LEmails.Add(Trim(Secretario.Email))
+            LEmails.Add(Trim(Presidente.Email))
             ' Only addresses that pass EmailValido remain; if none do, nothing is sent.
             LEmails.RemoveAll(Function(x) Not Me.EmailValido(x))
             LEmails = LEmails.Distinct.ToList
@@ -266,8 +272,12 @@ Namespace EMAIL
             ' Failures are collected one per line, and an empty result means every send succeeded.
             For Each Email As String In LEmails
                 ' The class director's address is the sender.
-                Dim Err As String = Me.SendEmail(smtp, login, pass, "Reunião Conselho de Turma", DirTurma.Email, Email, Texto, ssl, porta.ToString)
-                If Err <> "" Then Erros = Erros & Err & vbCrLf
+                Try
+                    Dim Err As String = Me.SendEmail(smtp, login, pass, "Reunião Conselho de Turma", DirTurma.Email, Email, Texto, ssl, porta.ToString)
+                    If Err <> "" Then Erros = Erros & Err & vbCrLf
+                Catch ex As Exception
+                    Erros = Erros & ex.Message & vbCrLf
+                End Try
             Next
             Return Erros
         End Function
