@@ -25,7 +25,7 @@ Public Class GestorAvaliacoes
         MatriculasAtivas = (New LinhaMatriculaCollection).Where(LinhaMatricula.Columns.Fk_OfertaTurno, idOfertaTurno).Load.GetList.FindAll(Function(x) {6, 7}.Contains(x.Fk_SituacaoMatricula))
         ' The left outer join keeps lines with no module record. Their Pk_LinhaMatriculaModulo
         ' comes back empty and is read as 0 below.
-        Dim dt As DataTable = InovarRecorrenteDAL.DAL.DB.Select(Matricula.Columns.Fk_Aluno, LinhaMatricula.Columns.Pk_LinhaMatricula, LinhaMatriculaModulo.Columns.Pk_LinhaMatriculaModulo) _
+        Dim dt As DataTable = InovarRecorrenteDAL.DAL.DB.Select(Matricula.Columns.Fk_Aluno, LinhaMatricula.Columns.Pk_LinhaMatricula, LinhaMatriculaModulo.Columns.Pk_LinhaMatriculaModulo, LinhaMatriculaModulo.Columns.Fk_Modulo, LinhaMatriculaModulo.Columns.Nota, LinhaMatriculaModulo.Columns.Data) _
                                .From(Matricula.Schema) _
                                .InnerJoin(LinhaMatricula.Fk_MatriculaColumn, Matricula.Pk_MatriculaColumn) _
                                .LeftOuterJoin(LinhaMatriculaModulo.Fk_LinhaMatriculaColumn, LinhaMatricula.Pk_LinhaMatriculaColumn) _
@@ -34,6 +34,12 @@ Public Class GestorAvaliacoes
         Dim ListaAlunos = DataTables.Distinct(dt, Matricula.Columns.Fk_Aluno)
 
         Dim ListaEADAluno = InovarRecorrenteDAL.DALIDENT.DB.Select().From(IdentAluno.Schema).Where(IdentAluno.Columns.Pk_IdentAluno).In(ListaAlunos).ExecuteAsCollection(Of IdentAlunoCollection).GetList
+
+        Dim ComModulo As New HashSet(Of Integer)
+        For Each r As DataRow In dt.Rows
+            If DataRows.Try(r, LinhaMatriculaModulo.Columns.Fk_Modulo, 0) = nModulo Then ComModulo.Add(DataRows.Try(r, LinhaMatricula.Columns.Pk_LinhaMatricula, 0))
+        Next
+        Dim Tratadas As New HashSet(Of Integer)
 
         For Each r As DataRow In dt.Rows
             Dim PkAluno As Integer = DataRows.Try(r, Matricula.Columns.Fk_Aluno, 0)
@@ -46,6 +52,11 @@ Public Class GestorAvaliacoes
             Dim DataAval As Date = DataRows.Try(r, LinhaMatriculaModulo.Columns.Data, New Date(1900, 1, 1))
 
             If IDLM = 0 Then Continue For
+            If IDMod <> nModulo Then
+                If ComModulo.Contains(IDLM) Then Continue For
+                IDLMM = 0 : IDMod = nModulo : Nota = "" : DataAval = New Date(1900, 1, 1)
+            End If
+            If Not Tratadas.Add(IDLM) Then Continue For
 
             ' The new record's key is taken after Save, so the returned record points at the
             ' stored row.
