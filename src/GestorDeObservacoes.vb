@@ -49,7 +49,9 @@ Public Class GestorDeObservacoes
         If model Is Nothing Then
             Return ""
         Else
-            Return model.Find(Function(x) x.GuidID = id).Descricao
+            Dim obs As Observacoes = model.Find(Function(x) x.GuidID = id)
+            If obs Is Nothing Then Return ""
+            Return obs.Descricao
         End If
 
     End Function
