@@ -105,6 +105,7 @@ Public Class MigradorIdentificacao
     dt.Sort("data", False)
 
     Dim idU As List(Of Integer) = dt.Distinct("FK_Aluno")
+    If Not idU.Any Then Return
     pais = SQL.Q(BdItem.DBIdentidade, $"select pk_identaluno, codigo_socio_pai, codigo_socio_mae from i_identaluno where pk_identaluno in ({idU.ToCsv()})")
 
     For Each i In idU
@@ -187,6 +188,7 @@ Public Class MigradorIdentificacao
     dt.Sort("data", False)
 
     Dim idU As List(Of Integer) = dt.Distinct("FK_Aluno")
+    If Not idU.Any Then Return
     Dim alunoCP = SQL.Q(BdItem.DBIdentidade, $"select pk_identaluno, ID_Codigo_Postal from i_identaluno where pk_identaluno in ({idU.ToCsv()})").ToDictionary(Of Integer, Integer)("pk_identaluno", "ID_Codigo_Postal")
 
     For Each i In idU
@@ -290,6 +292,7 @@ Public Class MigradorIdentificacao
           Else
             'procura se esta no ident para poder fazer o atalho neste momento
             Dim rVI = aV.FirstOrDefault(Function(x) x.Vacina.ToUpper = rV.Vacina.ToUpper)
+            If rVI Is Nothing Then Continue For
 
             If vacina <> rVI.Pk_TipoVacina Then
 
