@@ -87,7 +87,7 @@ Public Class NewModelPersistence
     End Function
 
     Private Shared Function IsFresherThan(ByVal key As String, ByVal validity As Date) As Boolean
-        Return DataTables.FirstCell(Of Integer)(SQL.Q(BdItem.Ident, tooOldQuery.FormatWith(DataStoreName, PkField, SqlText(key), validity.To_yyyymmdd_ZeroPadded())), 0) > 0
+        Return DataTables.FirstCell(Of Integer)(SQL.Q(BdItem.Ident, tooOldQuery.FormatWith(DataStoreName, PkField, SqlText(key), validity.ToString("yyyy-MM-dd'T'HH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture))), 0) > 0
     End Function
 
     Private Shared Function Load(ByVal key As String) As String

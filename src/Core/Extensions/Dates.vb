@@ -12,12 +12,6 @@ Namespace Global.InovarMais.Core.Extensions
             Return value.ToString("dd'/'MM'/'yyyy", CultureInfo.InvariantCulture)
         End Function
 
-        ''' <summary>"yyyyMMdd", e.g. "20120305": the form SQL Server reads as the same date under any language (for SQL text).</summary>
-        <Extension()>
-        Public Function To_yyyymmdd_ZeroPadded(value As Date) As String
-            Return value.ToString("yyyyMMdd", CultureInfo.InvariantCulture)
-        End Function
-
     End Module
 
 End Namespace
