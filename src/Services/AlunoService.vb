@@ -863,9 +863,9 @@ Namespace Services
                 If lEscola.ContainsKey(idEscola) Then
                     nomeEscola = lEscola(idEscola)
                 End If
-                If desgProfissionais.ContainsKey(pkNivelEnsino) Then
-                    If lNiveisEnsino.ContainsKey(CInt(desgProfissionais(pkNivelEnsino)(0))) Then
-                        designacaoNivelEnsino = lNiveisEnsino(CInt(desgProfissionais(pkNivelEnsino)(0)))
+                If desgProfissionais.ContainsKey(fkAno) Then
+                    If lNiveisEnsino.ContainsKey(CInt(desgProfissionais(fkAno)(0))) Then
+                        designacaoNivelEnsino = lNiveisEnsino(CInt(desgProfissionais(fkAno)(0)))
                     End If
                 End If
 
