@@ -119,6 +119,7 @@ Namespace Services
         ''' keeps at most one active year for each school.
         ''' </summary>
         Public Sub ActivarAnoLectivo(ByVal IDEscola As Integer, ByVal Ano As Integer)
+            If DaPKAnoLectivoAno(IDEscola, Ano) = 0 Then Exit Sub
             Dim PK As Integer = 0
             Dim Dt As DataTable = DAL.DB.Select().From(DAL.AnoLectivo.Schema) _
                 .Where(DAL.AnoLectivo.Columns.Fk_Escola).IsEqualTo(IDEscola) _
@@ -175,7 +176,7 @@ Namespace Services
                 Dt.Rows.Add(0, IDAnoLectivo, 6, "12:35", "13:20")
                 Dt.Rows.Add(0, IDAnoLectivo, 7, "13:25", "14:10")
                 Dt.Rows.Add(0, IDAnoLectivo, 8, "14:10", "14:55")
-                Dt.Rows.Add(0, IDAnoLectivo, 9, "15:05", "15:55")
+                Dt.Rows.Add(0, IDAnoLectivo, 9, "15:05", "15:50")
                 Dt.Rows.Add(0, IDAnoLectivo, 10, "15:50", "16:35")
                 Dt.Rows.Add(0, IDAnoLectivo, 11, "16:50", "17:35")
                 Dt.Rows.Add(0, IDAnoLectivo, 12, "17:35", "18:20")
