@@ -254,7 +254,9 @@ Namespace Services
             Dim GrupoActivid As New GrupoAulasConjunta(IDGrupoAulasConjuntas)
             ' This collects the teacher offers in the same group as IDGrupoAulasConjuntas, so
             ' summaries are searched across all classes of the group.
-            Dim DTOFertas = DB.Select(ProfessorTurno.Columns.Fk_OfertaTurno).From(GrupoAulasConjunta.Schema).InnerJoin(ProfessorTurno.Pk_ProfessorTurnoColumn, GrupoAulasConjunta.Fk_OfertaTurnoProfessorColumn).WHERE(GrupoAulasConjunta.Columns.Grupo).IsEqualTo(GrupoActivid.Grupo).And(ProfessorTurno.Columns.Fk_Professor).IsEqualTo(IDProfessor).ExecuteDataSet.Tables(0)
+            Dim qOfertas As SqlQuery = DB.Select(ProfessorTurno.Columns.Fk_OfertaTurno).From(GrupoAulasConjunta.Schema).InnerJoin(ProfessorTurno.Pk_ProfessorTurnoColumn, GrupoAulasConjunta.Fk_OfertaTurnoProfessorColumn).WHERE(GrupoAulasConjunta.Columns.Grupo).IsEqualTo(GrupoActivid.Grupo)
+            If IDProfessor <> 0 Then qOfertas = qOfertas.And(ProfessorTurno.Columns.Fk_Professor).IsEqualTo(IDProfessor)
+            Dim DTOFertas = qOfertas.ExecuteDataSet.Tables(0)
 
             ' The distinct offer IDs are turned into the text of an IN list for the hand-built
             ' WHERE clause below.
