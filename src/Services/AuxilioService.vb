@@ -230,6 +230,7 @@ Public Class AuxilioService
 
                 'apaga sumario antigo
                 ProfessorSumario.Delete(sumDe.Pk_ProfessorSumario)
+                lSumarios.Remove(sumDe)
 
             Next
 
@@ -312,7 +313,9 @@ Public Class AuxilioService
            .InnerJoin(OfertaTurno.Fk_OfertaCurricularColumn, OfertaCurricular.Pk_OfertaCurricularColumn) _
            .LeftOuterJoin(ProfessorTurno.Fk_OfertaTurnoColumn, OfertaTurno.Pk_OfertaTurnoColumn) _
            .Where(OfertaCurricular.Columns.Fk_Turma).IsEqualTo(idTurma) _
-           .And(ProfessorTurno.Columns.Activo).IsNotEqualTo(0) _
+           .AndExpression(ProfessorTurno.Columns.Activo).IsNotEqualTo(0) _
+           .Or(ProfessorTurno.Columns.Pk_ProfessorTurno).IsNull() _
+           .CloseExpression() _
            .ExecuteDataSet().Tables(0)
 
         tDa.UnNullify()
@@ -393,7 +396,7 @@ Public Class AuxilioService
 
             Dim hServ As New HabilitacoesServiceNew()
 
-            hServ.CriaCurriculoNasHabilitacoes(cursoCodigo, idAl)
+            hServ.CriaCurriculoNasHabilitacoes(idCurso, idAl)
 
             Dim ld As New List(Of DTODisciplinasMatriculaNew)
 
@@ -420,9 +423,12 @@ Public Class AuxilioService
 
             Next
 
-            ' The record is looked up by student only after CriaCurriculoNasHabilitacoes has run,
-            ' so a record saved by that call is found here.
-            Dim hNew As New HabilitacoesRecorrente(HabilitacoesRecorrente.Columns.Fk_Aluno, idAl)
+            ' The record is looked up by student and official course after CriaCurriculoNasHabilitacoes
+            ' has run, so a record saved by that call is found here.
+            Dim hNew As HabilitacoesRecorrente = DB.Select().From(HabilitacoesRecorrente.Schema) _
+                                                   .Where(HabilitacoesRecorrente.Columns.Fk_Aluno).IsEqualTo(idAl) _
+                                                   .And(HabilitacoesRecorrente.Columns.Fk_Curso).IsEqualTo(idCurso) _
+                                                   .ExecuteSingle(Of HabilitacoesRecorrente)()
             lHs.Add(hNew)
 
             Dim matServ As New MatriculaService
@@ -517,6 +523,10 @@ Public Class AuxilioService
             Dim oida = CType(idAl(Matricula.Columns.Fk_Aluno), Integer)
             Dim oHb = lHabRec.FindAll(Function(x) x.Fk_Aluno = oida).FirstOrDefault()
 
+            If oHb Is Nothing Then
+                Continue For
+            End If
+
             lDiscN = lDisc.FindAll(Function(x) x.Fk_HabilitacoesRecorrente = oHb.Pk_HabilitacoesRecorrente)
 
             Dim idsdn As IEnumerable(Of Integer) = lDiscN.Distinct(HabilitacoesRecorrenteDisciplina.Columns.Pk_HabilitacoesRecorrenteDisciplinas)
@@ -598,6 +608,12 @@ Public Class AuxilioService
 
                             Next
 
+                        Else
+
+                            For Each ms As HabilitacoesRecorrenteDisciplinasModulo In lDIsnN2mod
+                                HabilitacoesRecorrenteDisciplinasModulo.Delete(ms.Pk_HabilitacoesRecorrenteDisciplinasModulos)
+                            Next
+
                         End If
 
 
@@ -607,8 +623,8 @@ Public Class AuxilioService
                         Dim ohmN As HabilitacoesRecorrenteDisciplinasModulo
 
                         ' When both subjects have the module, the higher grade wins and a tie
-                        ' keeps the kept record's grade. Source modules are deleted in every case,
-                        ' including those with no counterpart in the kept record.
+                        ' keeps the kept record's grade. Source modules are deleted in every case;
+                        ' those with no counterpart in the kept record are first copied into it.
                         For Each ms As HabilitacoesRecorrenteDisciplinasModulo In lDIsnN2mod
 
                             ohmN = lMndN.Find(Function(x) x.Fk_Modulo = ms.Fk_Modulo)
@@ -623,6 +639,19 @@ Public Class AuxilioService
                                     ohmN.Save()
 
                                 End If
+
+                            Else
+
+                                Dim nmd As New HabilitacoesRecorrenteDisciplinasModulo
+                                nmd.DataNota = ms.DataNota
+                                nmd.Fk_HabilitacoesRecorrenteDisciplinas = oDiscN2.Pk_HabilitacoesRecorrenteDisciplinas
+                                nmd.Fk_Modulo = ms.Fk_Modulo
+                                nmd.Fk_Situacao = ms.Fk_Situacao
+                                nmd.Nota = ms.Nota
+                                nmd.NotaEquivalencia = ms.NotaEquivalencia
+                                nmd.ProvaRecuperacao = ms.ProvaRecuperacao
+                                nmd.Save()
+                                lDModful.Add(nmd)
 
                             End If
 

@@ -114,6 +114,9 @@ Namespace Global.SubSonic
             Public Op As String                  ' "=", "<>", ">", "<", ">=", "<=", "LIKE", "NOT LIKE", "IN", "NOT IN", "BETWEEN", "IS NULL", "IS NOT NULL"
             Public Values As List(Of Object)
             Public SubQuery As SqlQuery
+            Public Conjunction As String = "AND"  ' how it joins the condition before it: "AND" or "OR"
+            Public Open As String = ""           ' "(" where AndExpression opens a group
+            Public Close As String = ""          ' ")" where CloseExpression ends one
         End Class
 
         Friend ReadOnly SelectItems As New List(Of Object)   ' String, TableSchema.TableColumn or Aggregate
@@ -179,6 +182,19 @@ Namespace Global.SubSonic
 
         Public Function [And](column As TableSchema.TableColumn) As Constraint
             Return New Constraint(Me, column)
+        End Function
+
+        Public Function AndExpression(columnName As String) As Constraint
+            Return New Constraint(Me, columnName, "AND", "(")
+        End Function
+
+        Public Function [Or](columnName As String) As Constraint
+            Return New Constraint(Me, columnName, "OR")
+        End Function
+
+        Public Function CloseExpression() As SqlQuery
+            Conditions.Last().Close &= ")"
+            Return Me
         End Function
 
         Public Function OrderAsc(ParamArray columns() As String) As SqlQuery
@@ -304,7 +320,7 @@ Namespace Global.SubSonic
                 Next
             End If
             For i = 0 To Conditions.Count - 1
-                sb.Append(If(i = 0, "WHERE ", "AND ")).Append(ConditionSql(Conditions(i), build)).Append(nl)
+                sb.Append(If(i = 0, "WHERE ", Conditions(i).Conjunction & " ")).Append(Conditions(i).Open).Append(ConditionSql(Conditions(i), build)).Append(Conditions(i).Close).Append(nl)
             Next
             If Not IsDelete Then
                 Dim groups = SelectItems.OfType(Of [Aggregate]).Where(Function(a) a.Function = AggregateFunction.GroupBy).ToList()
@@ -442,14 +458,18 @@ Namespace Global.SubSonic
     Public Class Constraint
         Private ReadOnly _query As SqlQuery
         Private ReadOnly _column As Object
+        Private ReadOnly _conjunction As String
+        Private ReadOnly _open As String
 
-        Friend Sub New(query As SqlQuery, column As Object)
+        Friend Sub New(query As SqlQuery, column As Object, Optional conjunction As String = "AND", Optional open As String = "")
             _query = query
             _column = column
+            _conjunction = conjunction
+            _open = open
         End Sub
 
         Private Function Add(op As String, values As IEnumerable(Of Object), Optional subQuery As SqlQuery = Nothing) As SqlQuery
-            _query.Conditions.Add(New SqlQuery.Condition With {.Column = _column, .Op = op, .Values = values.ToList(), .SubQuery = subQuery})
+            _query.Conditions.Add(New SqlQuery.Condition With {.Column = _column, .Op = op, .Values = values.ToList(), .SubQuery = subQuery, .Conjunction = _conjunction, .Open = _open})
             Return _query
         End Function
 
