@@ -82,18 +82,18 @@ Public Class AvaliacaoDTService
             'ou seja, a partir da avaliação mais recente que não tenha sido anulada do HabilitacoesRecorrente mais recente.
             Dim listaHabilitacoesRecorrente As List(Of Int32) = linhasHeva.Distinct(DAL.HabilitacoesRecorrente.Columns.Pk_HabilitacoesRecorrente)
             If listaHabilitacoesRecorrente.Count > 1 Then
-                ' Only rows of the first id in listaHabilitacoesRecorrente are kept. Rows of the
+                ' Only rows of the highest id in listaHabilitacoesRecorrente are kept. Rows of the
                 ' other ids are dropped whole, not merged subject by subject.
-                linhasHeva = dadosHEVA.Select("FK_Aluno = " & item.Pk_IdentAluno & " AND Pk_HabilitacoesRecorrente = " & listaHabilitacoesRecorrente.First)
+                linhasHeva = dadosHEVA.Select("FK_Aluno = " & item.Pk_IdentAluno & " AND Pk_HabilitacoesRecorrente = " & listaHabilitacoesRecorrente.Max)
             End If
             '-----------------------------------------------------------
 
             Dim disciplinas As IEnumerable(Of String) = linhasHeva.Select(Function(x) x.Try(DAL.HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina, 0) & "##" & x.Try(DAL.HabilitacoesRecorrenteDisciplina.Columns.Fk_GrupoOpcaoDisciplina, 0)).Distinct
 
             ' After the filter above, every row belongs to one HabilitacoesRecorrente, so the
-            ' first row's course holds for all of them. This needs at least one row: First throws
-            ' when the student has no rows in dadosHEVA.
-            Dim curso As Int32 = linhasHeva.First.Try(DAL.HabilitacoesRecorrente.Columns.Fk_Curso, 0)
+            ' first row's course holds for all of them. When the student has no rows in dadosHEVA
+            ' the course is 0 and no subjects follow.
+            Dim curso As Int32 = If(linhasHeva.Length > 0, linhasHeva.First.Try(DAL.HabilitacoesRecorrente.Columns.Fk_Curso, 0), 0)
 
             For Each disc As String In disciplinas
                 ' The key from linhasHeva is split back into its two ids, for example "12##0"
@@ -121,11 +121,11 @@ Public Class AvaliacaoDTService
                     avaliacaoDisciplina.Situacao = New SituacaoMatricula(dadosAvaliacao.First.Try(DAL.LinhaMatricula.Columns.Fk_SituacaoMatricula, 0)).Abreviatura
                 End If
 
-                ' The row count for the subject stands in for the module count: with 4 rows,
-                ' modules 1 to 4 are read. Each k must have a row with that Fk_Modulo, since First
-                ' throws on an empty sequence.
-                For k As Int32 = 1 To dadosDisciplinabilitacoes.Count
+                ' Modules 1 to 9 are read. A module number with no row for the subject is
+                ' skipped.
+                For k As Int32 = 1 To 9
                     Dim dadosModulos As IEnumerable(Of DataRow) = dadosDisciplinabilitacoes.Where(Function(x) x.Try(DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Modulo, 0) = k)
+                    If Not dadosModulos.Any Then Continue For
                     Dim dtNota As DateTime = dadosModulos.First.Try(DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.DataNota, New Date(1900, 1, 1))
                     Dim notaEquiv As Boolean = dadosModulos.First.Try(DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.NotaEquivalencia, False)
 
