@@ -36,14 +36,17 @@ Public Class AvaliacaoERecuperacaoService
             nomeLimpo = disciplina.Replace(" (Esp. 12)", "")
         End If
         Dim disciplinaInovar As New DAL.Disciplina(DAL.Disciplina.Columns.NomeExtenso, nomeLimpo)
-        ' An unknown subject name returns an empty list, and no exam lookup is made.
-        If disciplinaInovar.Pk_Disciplina = 0 Then
+        ' An unknown subject name or season returns an empty list, and no exam lookup is made.
+        If disciplinaInovar.Pk_Disciplina = 0 OrElse epoca Is Nothing Then
             Return listaAlunos
         End If
         Dim exameRecuperacao As DAL.ExameRecuperacao = DAL.DB.Select().From(DAL.ExameRecuperacao.Schema) _
                                           .Where(DAL.ExameRecuperacao.Columns.IDsModulos).IsEqualTo(modulo).And(DAL.ExameRecuperacao.Columns.Fk_Disciplina).IsEqualTo(disciplinaInovar.Pk_Disciplina) _
                                           .And(DAL.ExameRecuperacao.Columns.Fk_EpocaRecuperacao).IsEqualTo(epoca.Pk_EpocaRecuperacao).And(DAL.ExameRecuperacao.Columns.Fk_GrupoOpcaoDisciplinar).IsEqualTo(idGrupoOpcao) _
                                           .ExecuteAsCollection(Of DAL.ExameRecuperacaoCollection).FirstOrDefault
+        If exameRecuperacao Is Nothing Then
+            Return listaAlunos
+        End If
         Dim dtAlunos As DataTable = DAL.DB.Select().From(DAL.InscricaoExame.Schema).Where(DAL.InscricaoExame.Columns.Fk_ExameRecuperacao).IsEqualTo(exameRecuperacao.Pk_ExameRecuperacao).ExecuteDataSet.Tables(0)
         ' Distinct student ids let every name be fetched in one query instead of one per row.
         Dim schemaNames As List(Of Integer) = dtAlunos.Distinct(DAL.InscricaoExame.Columns.Fk_Aluno)
@@ -79,19 +82,26 @@ Public Class AvaliacaoERecuperacaoService
             nomeLimpo = disciplina.Replace(" (Esp. 12)", "")
         End If
         Dim disciplinaInovar As New DAL.Disciplina(DAL.Disciplina.Columns.NomeExtenso, nomeLimpo)
-        If disciplinaInovar.Pk_Disciplina = 0 Then
+        If disciplinaInovar.Pk_Disciplina = 0 OrElse epoca Is Nothing Then
             Return
         End If
         Dim exameRecuperacao As DAL.ExameRecuperacao = DAL.DB.Select().From(DAL.ExameRecuperacao.Schema) _
                                   .Where(DAL.ExameRecuperacao.Columns.IDsModulos).IsEqualTo(modulo).And(DAL.ExameRecuperacao.Columns.Fk_Disciplina).IsEqualTo(disciplinaInovar.Pk_Disciplina) _
                                   .And(DAL.ExameRecuperacao.Columns.Fk_EpocaRecuperacao).IsEqualTo(epoca.Pk_EpocaRecuperacao).And(DAL.ExameRecuperacao.Columns.Fk_GrupoOpcaoDisciplinar).IsEqualTo(idGrupoOpcao) _
                                   .ExecuteAsCollection(Of DAL.ExameRecuperacaoCollection).FirstOrDefault
+        If exameRecuperacao Is Nothing Then
+            Return
+        End If
         ' The student is identified by process number, so the DTO must carry the same Processo
         ' that the listing returned.
         Dim aluno As New DALIDENT.IdentAluno(DALIDENT.IdentAluno.Columns.NumeroProcesso, inscricao.Processo)
         Dim inscricoes As DAL.InscricaoExame = DAL.DB.Select().From(DAL.InscricaoExame.Schema).Where(DAL.InscricaoExame.Columns.Fk_Aluno).IsEqualTo(aluno.Pk_IdentAluno).And(DAL.InscricaoExame.Columns.Fk_ExameRecuperacao).IsEqualTo(exameRecuperacao.Pk_ExameRecuperacao).ExecuteAsCollection(Of DAL.InscricaoExameCollection).FirstOrDefault
         inscricoes.DataAvaliacao = inscricao.DataAvaliacao
-        inscricoes.Nota = inscricao.Nota
+        If IsNumeric(inscricao.Nota) Then
+            inscricoes.Nota = inscricao.Nota
+        Else
+            inscricoes.NotaHasValue = False
+        End If
         inscricoes.Save()
     End Sub
 
@@ -116,13 +126,16 @@ Public Class AvaliacaoERecuperacaoService
             nomeLimpo = disciplina.Replace(" (Esp. 12)", "")
         End If
         Dim disciplinaInovar As New DAL.Disciplina(DAL.Disciplina.Columns.NomeExtenso, nomeLimpo)
-        If disciplinaInovar.Pk_Disciplina = 0 Then
+        If disciplinaInovar.Pk_Disciplina = 0 OrElse epoca Is Nothing Then
             Return
         End If
         Dim exameRecuperacao As DAL.ExameRecuperacao = DAL.DB.Select().From(DAL.ExameRecuperacao.Schema) _
                           .Where(DAL.ExameRecuperacao.Columns.IDsModulos).IsEqualTo(modulo).And(DAL.ExameRecuperacao.Columns.Fk_Disciplina).IsEqualTo(disciplinaInovar.Pk_Disciplina) _
                           .And(DAL.ExameRecuperacao.Columns.Fk_EpocaRecuperacao).IsEqualTo(epoca.Pk_EpocaRecuperacao).And(DAL.ExameRecuperacao.Columns.Fk_GrupoOpcaoDisciplinar).IsEqualTo(idGrupoOpcao) _
                           .ExecuteAsCollection(Of DAL.ExameRecuperacaoCollection).FirstOrDefault
+        If exameRecuperacao Is Nothing Then
+            Return
+        End If
         Dim aluno As New DALIDENT.IdentAluno(DALIDENT.IdentAluno.Columns.NumeroProcesso, inscricao.Processo)
         Dim inscricoes As DAL.InscricaoExame = DAL.DB.Select().From(DAL.InscricaoExame.Schema).Where(DAL.InscricaoExame.Columns.Fk_Aluno).IsEqualTo(aluno.Pk_IdentAluno).And(DAL.InscricaoExame.Columns.Fk_ExameRecuperacao).IsEqualTo(exameRecuperacao.Pk_ExameRecuperacao).ExecuteAsCollection(Of DAL.InscricaoExameCollection).FirstOrDefault
         inscricoes.DataAvaliacao = inscricao.DataAvaliacao
@@ -316,13 +329,16 @@ Public Class AvaliacaoERecuperacaoService
             nomeLimpo = disciplina.Replace(" (Esp. 12)", "")
         End If
         Dim disciplinaInovar As New DAL.Disciplina(DAL.Disciplina.Columns.NomeExtenso, nomeLimpo)
-        If disciplinaInovar.Pk_Disciplina = 0 Then
+        If disciplinaInovar.Pk_Disciplina = 0 OrElse epoca Is Nothing Then
             Return
         End If
         Dim exameRecuperacaoOriginal As DAL.ExameRecuperacao = DAL.DB.Select().From(DAL.ExameRecuperacao.Schema) _
           .Where(DAL.ExameRecuperacao.Columns.IDsModulos).IsEqualTo(modulo).And(DAL.ExameRecuperacao.Columns.Fk_Disciplina).IsEqualTo(disciplinaInovar.Pk_Disciplina) _
           .And(DAL.ExameRecuperacao.Columns.Fk_EpocaRecuperacao).IsEqualTo(epoca.Pk_EpocaRecuperacao).And(DAL.ExameRecuperacao.Columns.Fk_GrupoOpcaoDisciplinar).IsEqualTo(idGrupoOpcao) _
           .ExecuteAsCollection(Of DAL.ExameRecuperacaoCollection).FirstOrDefault
+        If exameRecuperacaoOriginal Is Nothing Then
+            Return
+        End If
         ' This is the same lookup as the previous query but with the group passed in, not the one
         ' read from the subject suffix.
         Dim exameDaClassificacaoFinal As DAL.ExameRecuperacao = DAL.DB.Select().From(DAL.ExameRecuperacao.Schema) _
