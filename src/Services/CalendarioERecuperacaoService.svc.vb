@@ -38,6 +38,10 @@ Public Class CalendarioERecuperacaoService
         listaExames.Where(DAL.ExameRecuperacao.Columns.Fk_EpocaRecuperacao, epoca.Pk_EpocaRecuperacao)
         listaExames.Load()
 
+        If (listaExames.Count = 0) Then
+            Return listaComDTO
+        End If
+
         'Obter as disciplinas
         Dim ids = Lists.Distinct(listaExames, DAL.ExameRecuperacao.Columns.Fk_Disciplina)
         Dim idsExames = Lists.Distinct(listaExames, DAL.ExameRecuperacao.Columns.Pk_ExameRecuperacao)
@@ -51,9 +55,12 @@ Public Class CalendarioERecuperacaoService
 
         Dim idsProfessores = Lists.Distinct(listaProfMarcados, DAL.ProfessorExameRecuperacao.Columns.Fk_Professor)
 
-        Dim listaProfessores = New DALIDENT.ProfessorCollection() _
-             .Where(DALIDENT.Professor.Columns.Pk_Professor, [SubSonic].Comparison.In, idsProfessores) _
-            .Load().GetList()
+        Dim listaProfessores = New List(Of DALIDENT.Professor)()
+        If (idsProfessores.Count > 0) Then
+            listaProfessores = New DALIDENT.ProfessorCollection() _
+                 .Where(DALIDENT.Professor.Columns.Pk_Professor, [SubSonic].Comparison.In, idsProfessores) _
+                .Load().GetList()
+        End If
 
 
         Dim listaSalasAssociadas = New SalaNoExameCollection() _
@@ -62,9 +69,12 @@ Public Class CalendarioERecuperacaoService
 
         Dim idsSalas = Lists.Distinct(listaSalasAssociadas, DAL.SalaNoExame.Columns.Fk_SalaParaExame)
 
-        Dim listaSalas = New SalaParaExameCollection() _
-             .Where(DAL.SalaParaExame.Columns.Pk_SalaParaExame, [SubSonic].Comparison.In, idsSalas) _
-            .Load().GetList()
+        Dim listaSalas = New List(Of DAL.SalaParaExame)()
+        If (idsSalas.Count > 0) Then
+            listaSalas = New SalaParaExameCollection() _
+                 .Where(DAL.SalaParaExame.Columns.Pk_SalaParaExame, [SubSonic].Comparison.In, idsSalas) _
+                .Load().GetList()
+        End If
 
 
         'Para cada exame - completar a informação na app client
@@ -146,8 +156,8 @@ Public Class CalendarioERecuperacaoService
             .And(DAL.EpocaRecuperacao.Columns.NomeEpoca).IsEqualTo(nomeEpoca) _
             .ExecuteAsCollection(Of DAL.EpocaRecuperacaoCollection)().FirstOrDefault()
 
-        ' When the subject is unknown, nothing is changed.
-        If (disc.Pk_Disciplina = 0) Then
+        ' When the subject or the season is unknown, nothing is changed.
+        If (epoca Is Nothing OrElse disc.Pk_Disciplina = 0) Then
             Return
         End If
 
@@ -269,7 +279,7 @@ Public Class CalendarioERecuperacaoService
             .And(DAL.EpocaRecuperacao.Columns.NomeEpoca).IsEqualTo(nomeEpoca) _
             .ExecuteAsCollection(Of DAL.EpocaRecuperacaoCollection)().FirstOrDefault()
 
-        If (disc.Pk_Disciplina = 0) Then
+        If (epoca Is Nothing OrElse disc.Pk_Disciplina = 0) Then
             Return New List(Of DALIDENT.IdentAluno)()
         End If
 
@@ -371,7 +381,7 @@ Public Class CalendarioERecuperacaoService
             .And(DAL.EpocaRecuperacao.Columns.NomeEpoca).IsEqualTo(nomeEpoca) _
             .ExecuteAsCollection(Of DAL.EpocaRecuperacaoCollection)().FirstOrDefault()
 
-        If (disc.Pk_Disciplina = 0) Then
+        If (epoca Is Nothing OrElse disc.Pk_Disciplina = 0) Then
             Return ""
         End If
 
