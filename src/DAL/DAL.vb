@@ -4730,6 +4730,10 @@ Public Class ModuloDisciplina
             SetColumnValue("FK_ModuloCurricular", Value)
         End Set
     End Property
+
+    Public Class Columns
+        Public Const Fk_MatrizCurricular As String = "FK_MatrizCurricular"
+    End Class
 End Class
 
 Public Class ModuloDisciplinaCollection

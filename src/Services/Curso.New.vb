@@ -161,7 +161,7 @@ Public Class CursoServiceNew
     End Function
 
     ''' <summary>
-    ''' Deletes children before parents: distributions, then matrices, then the course. It does not
+    ''' Deletes children before parents: distributions and module links, then matrices, then the course. It does not
     ''' check offers itself; VerificaPodeApagarCurso does that.
     ''' </summary>
     Public Sub ApagaCurso(idCurso As Integer)
@@ -169,14 +169,16 @@ Public Class CursoServiceNew
         Dim lMatrizOf As MatrizCurricularCollection = New MatrizCurricularCollection().Where(MatrizCurricular.Columns.Fk_Curso, idCurso).Load()
         Dim idsDisciplinasOf As IEnumerable(Of Integer) = Lists.Distinct(lMatrizOf, MatrizCurricular.Columns.Pk_MatrizCurricular)
         DB.Delete().From(DistribuicaoCurricular.Schema).Where(DistribuicaoCurricular.Columns.Fk_MatrizCurricular).In(idsDisciplinasOf).Execute()
+        DB.Delete().From(ModuloDisciplina.Schema).Where(ModuloDisciplina.Columns.Fk_MatrizCurricular).In(idsDisciplinasOf).Execute()
         SubSonic.ActiveRecord(Of MatrizCurricular).Delete(MatrizCurricular.Columns.Fk_Curso, idCurso)
         SubSonic.ActiveRecord(Of Curso).Delete(idCurso)
 
     End Sub
 
     Public Sub ApagaDisciplinaDoCurso(idMatriz As Integer)
-        ' Distributions go first so that none is left pointing at the deleted matrix.
+        ' Distributions and module links go first so that none is left pointing at the deleted matrix.
         SubSonic.ActiveRecord(Of DistribuicaoCurricular).Delete(DistribuicaoCurricular.Columns.Fk_MatrizCurricular, idMatriz)
+        SubSonic.ActiveRecord(Of ModuloDisciplina).Delete(ModuloDisciplina.Columns.Fk_MatrizCurricular, idMatriz)
         SubSonic.ActiveRecord(Of MatrizCurricular).Delete(idMatriz)
     End Sub
 
@@ -270,9 +272,9 @@ Public Class CursoServiceNew
                 nDistr.Ano = distri.Ano
                 nDistr.Ordem = distri.Ordem
                 nDistr.Save()
-                ' Gets the new distribution key, not the matrix key, even though the property is
-                ' named FK_MatrizCurricular.
-                distri.FK_MatrizCurricular = nDistr.Pk_DistribuicaoCurricular
+                ' Gets the key of the new matrix and the distribution's own new key.
+                distri.FK_MatrizCurricular = matriz.Pk_MatrizCurricular
+                distri.PK_DistribuicaoCurricular = nDistr.Pk_DistribuicaoCurricular
             Next
 
             For modInt As Integer = 1 To 9 Step 1
