@@ -51,6 +51,7 @@ Public Class CursoRecorrenteService
         ' prior qualifications are stored against that course.
         Dim curso = DAL.DB.Select().From(DAL.Curso.Schema).Where(DAL.Curso.Columns.CodigoInterno).IsEqualTo(idCursoCodigoInterno) _
         .And(DAL.Curso.Columns.CursoOficial).IsNotEqualTo(0).ExecuteSingle(Of DAL.Curso)()
+        If curso Is Nothing Then Return menuList
         Dim habilitacao = DAL.DB.Select().From(DAL.HabilitacoesRecorrente.Schema).Where(DAL.HabilitacoesRecorrente.Columns.Fk_Aluno).IsEqualTo(matricula.FK_Aluno) _
             .And(DAL.HabilitacoesRecorrente.Columns.Fk_Curso).IsEqualTo(curso.Pk_Curso).ExecuteSingle(Of DAL.HabilitacoesRecorrente)()
         ' A student with no prior qualification in this course gets an empty list.
@@ -209,9 +210,9 @@ Public Class CursoRecorrenteService
         modulo2.Fk_Situacao = sit2
         Dim modulo3 As New DAL.HabilitacoesRecorrenteDisciplinasModulo(id3)
         modulo3.Fk_Situacao = sit3
-        c.Add(modulo1)
-        c.Add(modulo2)
-        c.Add(modulo3)
+        If id1 <> 0 Then c.Add(modulo1)
+        If id2 <> 0 Then c.Add(modulo2)
+        If id3 <> 0 Then c.Add(modulo3)
         c.BatchSave()
 
     End Sub
