@@ -116,8 +116,8 @@ Namespace Services
 				nomeDisc = nomeDisciplina.Replace(" (Esp. 12)", "")
 			End If
 			Dim disc As New DAL.Disciplina(DAL.Disciplina.Columns.NomeExtenso, nomeDisc)
-			' With no matching discipline or exam, the method returns without changing anything.
-			If disc.Pk_Disciplina = 0 Then
+			' With no matching discipline, period or exam, the method returns without changing anything.
+			If disc.Pk_Disciplina = 0 OrElse epocaRecup Is Nothing Then
 				Return
 			End If
 			' The exam matches on the whole Modulos string, the discipline, the period and the
