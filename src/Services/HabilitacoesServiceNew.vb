@@ -395,12 +395,12 @@ Public Class HabilitacoesServiceNew
                     Next
 
 
-                ' With three distributions this proposes every ModuloCurricular row, not only
-                ' Numero 1 to 9 as in the creation methods.
+                ' With three distributions this proposes Numero 1 to 9, as in the creation
+                ' methods.
                 Case 3
                     ''TRIMESTRAL
                     ''POR ENQUANTO SÃO TRES MODULOS
-                    For Each b In lModulos
+                    For Each b In lModulos.FindAll(Function(x) x.Numero = 1 Or x.Numero = 2 Or x.Numero = 3 Or x.Numero = 4 Or x.Numero = 5 Or x.Numero = 6 Or x.Numero = 7 Or x.Numero = 8 Or x.Numero = 9)
                         lModDTOS.Add(New DTOHabilitacaoDisciplinaModulo(0, 0, b.Pk_ModuloCurricular, 0.0, New Date(1900, 1, 1), False, False, b.Designacao, b.Codigo, 0, False))
 
                     Next
@@ -493,9 +493,10 @@ Public Class HabilitacoesServiceNew
             For Each modulo As HabilitacoesRecorrenteDisciplinasModulo In lDM
 
                 Dim idModulo As Integer = modulo.Fk_Modulo
-                ' There is no Nothing check here, so every stored Fk_Modulo must exist in
-                ' ModuloCurricular, or building the DTO throws.
+                ' Modules whose ModuloCurricular row is missing are left out of the result,
+                ' as in DaListaHabilitacoesDoAluno.
                 Dim mCurr As ModuloCurricular = lM.Find(Function(x) x.Pk_ModuloCurricular = idModulo)
+                If mCurr Is Nothing Then Continue For
                 lModulosDTO.Add(New DTOHabilitacaoDisciplinaModulo(modulo.Pk_HabilitacoesRecorrenteDisciplinasModulos, modulo.Fk_HabilitacoesRecorrenteDisciplinas, idModulo, modulo.Nota, modulo.DataNota, modulo.ProvaRecuperacao, modulo.NotaEquivalencia, mCurr.Designacao, mCurr.Codigo, modulo.Fk_Situacao, modulo.AprovacaoAdministrativa))
 
             Next
