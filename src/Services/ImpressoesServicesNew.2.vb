@@ -148,10 +148,10 @@ Namespace Services
                         dictAnoTempoLectivo.Add(CInt(drSum("Pk_AnoLectivoTempoLectivo")), ATempoLec.Tempo)
                     End If
                 End If
-                tempoL = dictAnoTempoLectivo(CInt(drSum("Pk_AnoLectivoTempoLectivo")))
+                Dim temTempo As Boolean = dictAnoTempoLectivo.TryGetValue(CInt(drSum("Pk_AnoLectivoTempoLectivo")), tempoL)
                 ' Absences are matched to a summary by offer and period number. The date is then
                 ' compared separately, through CDateMinha on both values.
-                For Each drFalta As DataRow In objDSLinhaMatriculaFalta.Tables(0).Select("FK_OfertaTurno = " & CInt(drSum("FK_OfertaTurno")) & " AND Tempo = " & tempoL & "")
+                For Each drFalta As DataRow In If(temTempo, objDSLinhaMatriculaFalta.Tables(0).Select("FK_OfertaTurno = " & CInt(drSum("FK_OfertaTurno")) & " AND Tempo = " & tempoL & ""), New DataRow() {})
                     If UtilService.CDateMinha(CStr(drFalta("DataFalta"))) = UtilService.CDateMinha(CStr(drSum("DataSumario"))) Then
                         If Not dictAlunos.ContainsKey(CInt(drFalta("FK_Aluno"))) Then
                             Dim oAluno As New DALIDENT.IdentAluno(CInt(drFalta("FK_Aluno")))
