@@ -96,12 +96,12 @@ Namespace Services
                            .OrderAsc(DALIDENT.IdentAluno.Columns.Nome) _
                         .ExecuteAsCollection(Of DALIDENT.IdentAlunoCollection).GetList()
 
-            ' The bound is a Double, so the loop runs once more than the number of full pages. For
-            ' example, 50 subjects give 50 / 23 = 2.17, so j takes 0, 1 and 2, which makes three
+            ' The bound is the number of pages, rounded up, less one. For
+            ' example, 50 subjects give Ceiling(50 / 23) = 3, so j takes 0, 1 and 2, which makes three
             ' pages of 23, 23 and 4.
-            Dim tamAux As Double = listaOrdenadaDisc.Count / 23
+            Dim tamAux As Double = Math.Ceiling(listaOrdenadaDisc.Count / 23)
 
-            For j = 0 To tamAux
+            For j = 0 To tamAux - 1
                 Dim listaAuxDisc As New List(Of MatrizCurricular)
                 listaAuxDisc = listaOrdenadaDisc.Take(Math.Min(23, listaOrdenadaDisc.Count)).ToList
                 ' The list is consumed page by page, so each pass of the loop takes the next 23
