@@ -56,14 +56,17 @@ Namespace Services
             Dim dtLinhasMatFinal As DataTable = dtLinhasMatricula.ExecuteDataSet().Tables(0)
             Dim listIdsLinhaDisciplina = DataTables.Distinct(dtLinhasMatFinal, LinhaMatricula.Columns.Pk_LinhaMatricula)
 
-            ' All module entries for the selected lines are loaded in one query. Unlike the
-            ' student ids below, this list is not passed through GetSplitList.
-            Dim lModulosLinha As List(Of LinhaMatriculaModulo) = (From f In
+            ' All module entries for the selected lines are loaded once per sublist from
+            ' GetSplitList, like the student ids below.
+            Dim lModulosLinha As New List(Of LinhaMatriculaModulo)
+            For Each splLinList As List(Of Integer) In UtilService.GetSplitList(listIdsLinhaDisciplina.ToList())
+                lModulosLinha.AddRange((From f In
                                                                (
                                                                    New LinhaMatriculaModuloCollection()).Where _
                                                                            (LinhaMatriculaModulo.Columns.Fk_LinhaMatricula, SubSonic.Comparison.In,
-                                                                             listIdsLinhaDisciplina).Load()
-                                                               Select f).ToList()
+                                                                             splLinList).Load()
+                                                               Select f).ToList())
+            Next
 
             ' Each query on these ids runs once per sublist from GetSplitList, and the results are
             ' appended into one list.
@@ -74,9 +77,8 @@ Namespace Services
             Dim datatableTemposFalta = New Data.DataTable()
             ' This counts TempoTipoFalta rows, one per absent time slot, for each enrolment within
             ' this matrix, with both inicio and fim included. For example, two absence records
-            ' covering three slots give 3. The dates are written with ToShortDateString but read
-            ' by SQL style 105 (dd-mm-yyyy), so the thread culture must write dates in that
-            ' day-month-year form.
+            ' covering three slots give 3. The dates are written as dd-MM-yyyy, the form SQL style
+            ' 105 reads.
             Dim strQueryFaltas As String = DAL.DB.Select(LinhaMatricula.Columns.Fk_Matricula,
                                                          "COUNT(" & TempoTipoFaltum.Columns.Pk_TempoTipoFalta & ")") _
                                  .From(LinhaMatricula.Schema) _
@@ -86,8 +88,8 @@ Namespace Services
                                  .InnerJoin(OfertaCurricular.Pk_OfertaCurricularColumn, OfertaTurno.Fk_OfertaCurricularColumn) _
                                  .BuildSqlStatement() &
                                  " Where " & LinhaMatricula.Columns.Fk_Matricula & " IN " & UtilService.BuildIN(idsMatricula, "") &
-                                 " AND " & LinhaMatriculaFaltum.Columns.DataFalta & " >= CONVERT(DATETIME, '" & inicio.ToShortDateString() & "', 105) AND " &
-                                  LinhaMatriculaFaltum.Columns.DataFalta & " <= CONVERT(DATETIME, '" & fim.ToShortDateString() & "', 105) AND " &
+                                 " AND " & LinhaMatriculaFaltum.Columns.DataFalta & " >= CONVERT(DATETIME, '" & inicio.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', 105) AND " &
+                                  LinhaMatriculaFaltum.Columns.DataFalta & " <= CONVERT(DATETIME, '" & fim.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', 105) AND " &
                                   OfertaCurricular.Columns.Fk_MatrizCurricular & " = " & disc.IDMatriz &
                                         " GROUP BY " & LinhaMatricula.Columns.Fk_Matricula
             datatableTemposFalta = servicoUtil.GetDataSet(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, strQueryFaltas).Tables(0)
@@ -184,6 +186,7 @@ Namespace Services
 
                         Dim codSitEntrada As String = "0"
                         Dim ano As Integer = 0
+                        dataNota = Nothing
                         ' The branch depends on how many habilitation module records match. With 3
                         ' records, Modulo is the period itself. With 6 or 9, Modulo comes from the
                         ' class year (Fk_Ano 14, 15 or 16) and the period. For 9 records, ano =
