@@ -36,9 +36,8 @@ Namespace Services
                 .InnerJoin(HabilitacoesRecorrenteDisciplina.Fk_HabilitacoesRecorrenteColumn, HabilitacoesRecorrente.Pk_HabilitacoesRecorrenteColumn) _
                 .InnerJoin(HabilitacoesRecorrenteDisciplinasModulo.Fk_HabilitacoesRecorrenteDisciplinasColumn, HabilitacoesRecorrenteDisciplina.Pk_HabilitacoesRecorrenteDisciplinasColumn) _
                 .BuildSqlStatement() _
-                & " WHERE " & HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina & " = " & idDisciplina & " AND " & HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Modulo & " = " & idMod & " AND " & HabilitacoesRecorrenteDisciplinasModulo.Columns.DataNota & " = CONVERT(DATETIME, '" & data.ToShortDateString & "', 105)"
-            ' Style 105 reads the date as dd-mm-yyyy, so the current culture's short date format
-            ' must produce day-month-year or the filter will miss or fail.
+                & " WHERE " & HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina & " = " & idDisciplina & " AND " & HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Modulo & " = " & idMod & " AND " & HabilitacoesRecorrenteDisciplinasModulo.Columns.DataNota & " = CONVERT(DATETIME, '" & data.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', 105)"
+            ' Style 105 reads the date as dd-mm-yyyy, the form it is written in.
             Dim dtHabRec As DataTable = New UtilService().GetDataSet(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, sql).Tables(0)
 
             Dim alunosSql As String = ""
@@ -55,8 +54,8 @@ Namespace Services
                         .LeftOuterJoin(LinhaMatriculaFaltum.Fk_LinhaMatriculaColumn, LinhaMatricula.Pk_LinhaMatriculaColumn) _
                         .LeftOuterJoin(TempoTipoFaltum.Fk_LinhaMatriculaFaltaColumn, LinhaMatriculaFaltum.Pk_LinhaMatriculaFaltaColumn) _
                         .BuildSqlStatement() & " WHERE " & MatrizCurricular.Columns.Fk_Disciplina & " = " & idDisciplina & " AND " & TempoTipoFaltum.Columns.Fk_TipoFalta & " IN (1, 4) AND " _
-                & Matricula.Columns.Fk_Aluno & " IN " & UtilService.BuildIN(listaIds, "") & " AND (" & LinhaMatriculaFaltum.Columns.DataFalta & " >= CONVERT(DATETIME, '" & dataInicioPeriodo.ToShortDateString & "', 105) AND " & _
-                LinhaMatriculaFaltum.Columns.DataFalta & " <= CONVERT(DATETIME, '" & data.ToShortDateString & "', 105)  OR " & LinhaMatriculaFaltum.Columns.DataFalta & " IS NULL)"
+                & Matricula.Columns.Fk_Aluno & " IN " & UtilService.BuildIN(listaIds, "") & " AND (" & LinhaMatriculaFaltum.Columns.DataFalta & " >= CONVERT(DATETIME, '" & dataInicioPeriodo.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', 105) AND " & _
+                LinhaMatriculaFaltum.Columns.DataFalta & " <= CONVERT(DATETIME, '" & data.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', 105)  OR " & LinhaMatriculaFaltum.Columns.DataFalta & " IS NULL)"
 
             ' Zero means no class filter, so absences from every class that offers the subject are
             ' counted.

@@ -72,10 +72,9 @@ Partial Public Class ImpressoesServicesNew
                .InnerJoin(TempoTipoFaltum.Fk_LinhaMatriculaFaltaColumn, LinhaMatriculaFaltum.Pk_LinhaMatriculaFaltaColumn) _
                .BuildSqlStatement() & " Where " & LinhaMatricula.Columns.Fk_Matricula & " IN " & UtilService.BuildIN(lIDMatriculas, "")
         If Not faltasacumuladas Then
-            ' Dates are embedded as short-date text and read back with SQL Server style 105
-            ' (dd-mm-yyyy). This works only while the current culture's short date is
-            ' day-month-year.
-            qFaltas &= " AND " & LinhaMatriculaFaltum.Columns.DataFalta & " >= CONVERT(DATETIME, '" & inicio.ToShortDateString & "', 105) AND " & LinhaMatriculaFaltum.Columns.DataFalta & " <= CONVERT(DATETIME, '" & fim.ToShortDateString & "', 105)"
+            ' Dates are embedded as dd-MM-yyyy text and read back with SQL Server style 105
+            ' (dd-mm-yyyy).
+            qFaltas &= " AND " & LinhaMatriculaFaltum.Columns.DataFalta & " >= CONVERT(DATETIME, '" & inicio.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', 105) AND " & LinhaMatriculaFaltum.Columns.DataFalta & " <= CONVERT(DATETIME, '" & fim.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', 105)"
         End If
         ' Only absence types 1 and 4 are counted. Grouping by line and type gives at most one row
         ' per pair, so the FJ and FI lookups below read column 2 (the COUNT) from the first row.

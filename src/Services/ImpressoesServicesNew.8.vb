@@ -13,6 +13,7 @@ Imports InovarMais.Core.Extensions.Collections
 Imports RecorrenteService.Services.Classes
 Imports InovarServices.Utils
 Imports System.Transactions
+Imports System.Globalization
 Imports RecorrenteService.Services.Utils.RelatoriosNew
 Imports InovarMais.Core.Extensions.Strings
 Imports InovarRecorrenteDAL.ItemsDAL
@@ -231,15 +232,15 @@ Partial Public Class ImpressoesServicesNew
                                                    .Where(Matricula.Columns.Pk_Matricula).In(DistinctMatriculas) _
                                                    .ExecuteAsCollection(Of MatriculaCollection)
 
-        ' CONVERT style 105 reads day-month-year, so the current culture's short date must put the
-        ' day first. Only the date part of inicio and fim is sent, so a DataFalta on the fim day
+        ' CONVERT style 105 reads day-month-year, so the dates are sent as dd-MM-yyyy whatever the
+        ' culture. Only the date part of inicio and fim is sent, so a DataFalta on the fim day
         ' counts only if it carries no later time. Only absence types 1 and 4 are counted.
         Dim sqlFaltas As String = DB.Select(LinhaMatricula.Columns.Pk_LinhaMatricula, TempoTipoFaltum.Columns.Fk_TipoFalta, $"COUNT({LinhaMatriculaFaltum.Columns.Pk_LinhaMatriculaFalta})") _
             .From(LinhaMatricula.Schema) _
             .InnerJoin(LinhaMatriculaFaltum.Fk_LinhaMatriculaColumn, LinhaMatricula.Pk_LinhaMatriculaColumn) _
             .InnerJoin(TempoTipoFaltum.Fk_LinhaMatriculaFaltaColumn, LinhaMatriculaFaltum.Pk_LinhaMatriculaFaltaColumn).BuildSqlStatement() _
          & $" Where {LinhaMatricula.Columns.Fk_Matricula} IN {UtilService.BuildIN(DistinctMatriculas, "")}" _
-         & $" AND {LinhaMatriculaFaltum.Columns.DataFalta} >= CONVERT(DATETIME, '{inicio.ToShortDateString()}', 105) AND {LinhaMatriculaFaltum.Columns.DataFalta} <= CONVERT(DATETIME, '{fim.ToShortDateString()}', 105) AND {TempoTipoFaltum.Columns.Fk_TipoFalta} IN (1, 4)" _
+         & $" AND {LinhaMatriculaFaltum.Columns.DataFalta} >= CONVERT(DATETIME, '{inicio.ToString("dd-MM-yyyy", CultureInfo.InvariantCulture)}', 105) AND {LinhaMatriculaFaltum.Columns.DataFalta} <= CONVERT(DATETIME, '{fim.ToString("dd-MM-yyyy", CultureInfo.InvariantCulture)}', 105) AND {TempoTipoFaltum.Columns.Fk_TipoFalta} IN (1, 4)" _
          & $" GROUP BY {LinhaMatricula.Columns.Pk_LinhaMatricula}, {TempoTipoFaltum.Columns.Fk_TipoFalta}"
 
         ' Obtem as faltas da grelha de matricula
