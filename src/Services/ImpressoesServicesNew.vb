@@ -63,11 +63,11 @@ Namespace Services
             For i As Integer = 0 To Disciplinas.Count - 1
                 ' This counts periods, not days. Two periods missed in one subject on the same day
                 ' count as 2.
-                Dim TotalFaltas As Integer = dsFaltas.Tables(0).Select("Disciplina = '" & Disciplinas(i) & "'").Length
-                Dim FaltasInjustificadas As Integer = dsFaltas.Tables(0).Select("Disciplina = '" & Disciplinas(i) & "' AND Falta = 'I'").Length
+                Dim TotalFaltas As Integer = dsFaltas.Tables(0).Select("Disciplina = '" & Disciplinas(i).Replace("'", "''") & "'").Length
+                Dim FaltasInjustificadas As Integer = dsFaltas.Tables(0).Select("Disciplina = '" & Disciplinas(i).Replace("'", "''") & "' AND Falta = 'I'").Length
                 Dim DiasFalta As String = ""
 
-                For Each l As DataRow In dsFaltas.Tables(0).Select("Disciplina = '" & Disciplinas(i) & "'")
+                For Each l As DataRow In dsFaltas.Tables(0).Select("Disciplina = '" & Disciplinas(i).Replace("'", "''") & "'")
                     ' The first entry has no separator. Later ones are joined with " ; ", for
                     ' example "date1[I] ; date2[J]".
                     If Trim(DiasFalta) = "" Then
