@@ -70,9 +70,9 @@ Namespace Services
             Dim lldMa As List(Of Integer) = dtAlunos.Distinct(DAL.Matricula.Columns.Pk_Matricula)
 
             ' Each enrolment's absences are the number of TempoTipoFalta rows joined to its
-            ' absence records for this matrix within the range. The dates are written with the
-            ' current short date format and parsed with style 105 (dd-mm-yyyy), so this relies on
-            ' a day-month-year culture. Both bounds are whole days at midnight.
+            ' absence records for this matrix within the range. The dates are written as
+            ' dd-MM-yyyy and parsed with style 105 (dd-mm-yyyy). Both bounds are whole days at
+            ' midnight.
             sql = DAL.DB.Select(DAL.LinhaMatricula.Columns.Fk_Matricula, "COUNT(" & DAL.TempoTipoFaltum.Columns.Pk_TempoTipoFalta & ")") _
                             .From(DAL.LinhaMatricula.Schema) _
                             .InnerJoin(DAL.LinhaMatriculaFaltum.Fk_LinhaMatriculaColumn, DAL.LinhaMatricula.Pk_LinhaMatriculaColumn) _
@@ -82,8 +82,8 @@ Namespace Services
                             .BuildSqlStatement _
                         & " Where " & DAL.LinhaMatricula.Columns.Fk_Matricula _
                         & " IN " & UtilService.BuildIN(lldMa, "") _
-                        & " AND " & DAL.LinhaMatriculaFaltum.Columns.DataFalta & " >= CONVERT(DATETIME, '" & inicio.ToShortDateString() & "', 105)" _
-                        & " AND " & DAL.LinhaMatriculaFaltum.Columns.DataFalta & " <= CONVERT(DATETIME, '" & fim.ToShortDateString() & "', 105)" _
+                        & " AND " & DAL.LinhaMatriculaFaltum.Columns.DataFalta & " >= CONVERT(DATETIME, '" & inicio.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', 105)" _
+                        & " AND " & DAL.LinhaMatriculaFaltum.Columns.DataFalta & " <= CONVERT(DATETIME, '" & fim.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', 105)" _
                         & " AND " & DAL.OfertaCurricular.Columns.Fk_MatrizCurricular & " = " & disc.IDMatriz _
                         & " GROUP BY " & DAL.LinhaMatricula.Columns.Fk_Matricula
 
@@ -166,7 +166,7 @@ Namespace Services
                 ' unless inicio is that early.
                 Dim nota As String = "0"
                 Dim imod As Integer = 0
-                Dim dtNota As Date
+                Dim dtNota As Date = Nothing
                 ' The first true case wins. With 3 modules, module 12 is read for every period and
                 ' imod equals periodo. With 6 or 9 modules, the class year and the period pick one
                 ' module id, 13 to 21 or 22 to 30. Example: 9 modules, Fk_Ano 16 and periodo 2
