@@ -755,7 +755,7 @@ Public Class MatriculaService
             idAluno = New IdentAluno(IdentAluno.Columns.NArquivoMorto, txtProcesso)
         End If
 
-        If idAluno Is Nothing Then
+        If idAluno Is Nothing OrElse idAluno.IsNew Then
             Return Nothing
         Else
             Return idAluno
@@ -967,7 +967,8 @@ Public Class MatriculaService
                                         .And(Curso.Columns.CursoOficial).IsNotEqualTo(0) _
                                         .ExecuteSingle(Of Curso)()
 
-        ' Requires an official course for that code.
+        ' With no official course for that code there is no record to show.
+        If oCurso Is Nothing Then Return listaNova
         Dim habCurso As HabilitacoesRecorrente = DB.Select().From(HabilitacoesRecorrente.Schema) _
                                                             .Where(HabilitacoesRecorrente.Columns.Fk_Aluno).IsEqualTo(matricula.FK_Aluno) _
                                                             .And(HabilitacoesRecorrente.Columns.Fk_Curso).IsEqualTo(oCurso.Pk_Curso) _
