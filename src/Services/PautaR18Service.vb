@@ -80,10 +80,10 @@ Public Class PautaR18Service
                 Dim fkSitHab As Integer = lLinhas.First.Try(DAL.LinhaMatricula.Columns.Fk_SituacaoMatricula, 0)
                 Dim dataSitHab As DateTime = lLinhas.First.Try(Of DateTime)(DAL.LinhaMatricula.Columns.DataSituacao)
 
-                ' An enrolment line in situation 10 dated on or before the period end adds no
-                ' cells for this subject. Situation 10 is the same code EMTAverbamento tests for
+                ' An enrolment line in situation 10 dated on or before the period end shows "--"
+                ' in every cell for this subject. Situation 10 is the same code EMTAverbamento tests for
                 ' the class-change note.
-                If fkSitHab = 10 AndAlso dataSitHab <= dataFimPeriodo Then Continue For
+                If fkSitHab = 10 AndAlso dataSitHab <= dataFimPeriodo Then lc.AddRange({"--", "--", "--"}) : Continue For
                 Dim lh As IEnumerable(Of DataRow) = lhr.Where(Function(x) x.Try(DAL.HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina, 0) = fkDisc And x.Try(DAL.HabilitacoesRecorrenteDisciplina.Columns.Fk_GrupoOpcaoDisciplina, 0) = fkGo)
 
                 If lh.Count = 0 And lLinhas.Count = 0 Then
@@ -241,9 +241,8 @@ Public Class PautaR18Service
             .InnerJoin(DAL.TempoTipoFaltum.Fk_LinhaMatriculaFaltaColumn, DAL.LinhaMatriculaFaltum.Pk_LinhaMatriculaFaltaColumn).BuildSqlStatement() &
             " Where " & DAL.LinhaMatricula.Columns.Fk_Matricula & " IN " & UtilService.BuildIN(lIdMatricula, "")
         ' Without accumulation, only absences between inicio and termo count, with both ends
-        ' included. Style 105 reads dd-mm-yyyy, so the current culture's short date must be in
-        ' that order.
-        If Not faltasAcumuladas Then query &= " AND " & DAL.LinhaMatriculaFaltum.Columns.DataFalta & " >= CONVERT(DATETIME, '" & inicio.ToShortDateString & "', 105) AND " & DAL.LinhaMatriculaFaltum.Columns.DataFalta & " <= CONVERT(DATETIME, '" & termo.ToShortDateString & "', 105)"
+        ' included. Style 105 reads dd-mm-yyyy, the form the dates are sent in.
+        If Not faltasAcumuladas Then query &= " AND " & DAL.LinhaMatriculaFaltum.Columns.DataFalta & " >= CONVERT(DATETIME, '" & inicio.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', 105) AND " & DAL.LinhaMatriculaFaltum.Columns.DataFalta & " <= CONVERT(DATETIME, '" & termo.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "', 105)"
         ' Grouping by enrolment line and absence type gives at most one row per line and type.
         query &= " AND " & DAL.TempoTipoFaltum.Columns.Fk_TipoFalta & " IN (1, 4) GROUP BY " & DAL.LinhaMatricula.Columns.Pk_LinhaMatricula & ", " & DAL.TempoTipoFaltum.Columns.Fk_TipoFalta
         Return InovarMais.Core.SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, query)
