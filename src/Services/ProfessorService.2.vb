@@ -43,6 +43,7 @@ Namespace Services
             For Each dr As DataRow In ds.Tables(0).Rows
                 ' The year designation must hold numeric text, or CInt throws. Only 10, 11 and 12
                 ' get a prefix. For example, year 11 with class "A" gives "2(11) A".
+                Ano = ""
                 Select Case CInt(dr("Ano"))
                     Case 10
                         Ano = "1(10) "
@@ -73,6 +74,7 @@ Namespace Services
                    .Where(DAL.ProfessorTurno.Columns.Fk_Professor).IsEqualTo(IDProfessor) _
                    .And(DAL.Turma.Columns.AnoLectivo).IsEqualTo(AnoLectivo).ExecuteDataSet
             For Each dr As DataRow In ds.Tables(0).Rows
+                Ano = ""
                 Select Case CInt(dr("Ano"))
                     Case 10
                         Ano = "1(10) "
@@ -110,6 +112,7 @@ Namespace Services
                    .And(DAL.ProfessorTurno.Columns.Activo).IsEqualTo(1) _
                    .And(DAL.Turma.Columns.AnoLectivo).IsEqualTo(AnoLectivo).ExecuteDataSet
             For Each dr As DataRow In ds.Tables(0).Rows
+                Ano = ""
                 Select Case CInt(dr("Ano"))
                     Case 10
                         Ano = "1(10) "
@@ -145,6 +148,7 @@ Namespace Services
                    .Where(DAL.Turma.Columns.Fk_ProfessorDirectorTurma).IsEqualTo(IDProfessor) _
                    .And(DAL.Turma.Columns.AnoLectivo).IsEqualTo(AnoLectivo).ExecuteDataSet
             For Each dr As DataRow In ds.Tables(0).Rows
+                Ano = ""
                 Select Case CInt(dr("Ano"))
                     Case 10
                         Ano = "1(10) "
@@ -179,6 +183,7 @@ Namespace Services
                    .Where(DAL.Turma.Columns.Fk_ProfessorDirectorCurso).IsEqualTo(IDProfessor) _
                    .And(DAL.Turma.Columns.AnoLectivo).IsEqualTo(AnoLectivo).ExecuteDataSet
             For Each dr As DataRow In ds.Tables(0).Rows
+                Ano = ""
                 Select Case CInt(dr("Ano"))
                     Case 10
                         Ano = "1(10) "
