@@ -163,7 +163,7 @@ Partial Public Class ProfessorService
     Public Function DaListaProfessores(IDEscola As Integer) As List(Of RecorrenteService.DALDTOs.DTOProfessores)
         Dim u As UtilService = New UtilService
         Dim lp As New List(Of RecorrenteService.DALDTOs.DTOProfessores)
-        Dim cp As Generic.List(Of DALIDENT.Professor) = New DALIDENT.ProfessorCollection().Where(DALIDENT.Professor.Columns.Apagado, False).Load.GetList()
+        Dim cp As Generic.List(Of DALIDENT.Professor) = New DALIDENT.ProfessorCollection().Where(DALIDENT.Professor.Columns.Apagado, False).Where(DALIDENT.Professor.Columns.Fk_Escola, IDEscola).Load.GetList()
         For Each p As DALIDENT.Professor In cp
             lp.Add(New RecorrenteService.DALDTOs.DTOProfessores(If(p.Nome Is Nothing, "", p.Nome), If(p.NomeReduzido Is Nothing, "", p.NomeReduzido), p.NumeroContribuinte, If(p.Email Is Nothing, "", p.Email), p.Fk_Escola, p.Pk_Professor, p.Telefone, p.NumID, "", "", p.ProfessorExternoEscola))
         Next
