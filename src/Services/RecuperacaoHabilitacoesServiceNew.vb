@@ -79,9 +79,9 @@ Namespace Services
 
             For Each objMat As Matricula In oColMat
                 Dim nAl As Integer = objMat.Fk_Aluno
-                ' The indexer throws KeyNotFoundException if the enrolment has no line joining
-                ' through to a course.
-                Dim nCt As Integer = dCursoDaMatricula(objMat.Pk_Matricula)
+                ' An enrolment with no line joining through to a course is skipped.
+                Dim nCt As Integer
+                If Not dCursoDaMatricula.TryGetValue(objMat.Pk_Matricula, nCt) Then Continue For
                 ' lHab is read once before the loop, so records created in this loop are not found
                 ' here.
                 Dim objHabAluno = lHab.Find(Function(x) x.Fk_Aluno = nAl)
