@@ -25,9 +25,25 @@ Public Class Sige3Service
         Dim Versao As String
         Mysige3Ws.Endpoint.Address = New System.ServiceModel.EndpointAddress(url)
 
-        Versao = Mysige3Ws.GetDatabaseVersion()
+        Try
+            Versao = Mysige3Ws.GetDatabaseVersion()
+        Finally
+            FechaWs(Mysige3Ws)
+        End Try
         Return InStr(Versao, ".35.", CompareMethod.Text) = 0
     End Function
+
+    Private Shared Sub FechaWs(ByVal ws As SIGE3WebServiceSoapClient)
+        If ws.State = System.ServiceModel.CommunicationState.Faulted Then
+            ws.Abort()
+        Else
+            Try
+                ws.Close()
+            Catch ex As Exception
+                ws.Abort()
+            End Try
+        End If
+    End Sub
 
 
     ''' <summary>
@@ -69,9 +85,13 @@ Public Class Sige3Service
         Dim ws As New SIGE3WebServiceSoapClient
         ws.Endpoint.Address = New System.ServiceModel.EndpointAddress(url)
         Dim lista As New List(Of WSEscalao)
-        For Each a As WSEscalao In ws.GetAllEscalao
-            lista.Add(a)
-        Next
+        Try
+            For Each a As WSEscalao In ws.GetAllEscalao
+                lista.Add(a)
+            Next
+        Finally
+            FechaWs(ws)
+        End Try
         Return lista
     End Function
     ''' <summary>
@@ -130,6 +150,7 @@ Public Class Sige3Service
 
         Dim ws As New SIGE3WebServiceSoapClient
         ws.Endpoint.Address = New System.ServiceModel.EndpointAddress(url)
+        Try
         Dim ObjU As WSUtilizador
         Dim LoginSige As Boolean = False
         ' Probe call: any exception only leaves LoginSige False, which skips the lookup of
@@ -287,6 +308,9 @@ Public Class Sige3Service
         Next
 
         Return NumTotalAlunos
+        Finally
+            FechaWs(ws)
+        End Try
 
     End Function
 
@@ -301,6 +325,7 @@ Public Class Sige3Service
 
         Dim ws As New SIGE3WebServiceSoapClient
         ws.Endpoint.Address = New System.ServiceModel.EndpointAddress(url)
+        Try
         AnosSige = DaListaAnosSige(ws)
         TurmasSige = DaListaTurmasSige(ws)
         EscaloesSige = DaListaEscaloesSige(url)
@@ -413,6 +438,9 @@ Public Class Sige3Service
         End If
 
         Return NumTotalAlunos
+        Finally
+            FechaWs(ws)
+        End Try
 
     End Function
     ''' <summary>
@@ -423,12 +451,16 @@ Public Class Sige3Service
         Dim US As New UtilService
         Dim ws As New SIGE3WebServiceSoapClient
         ws.Endpoint.Address = New System.ServiceModel.EndpointAddress(url)
+        Try
         If ws.PassarTodasParaSemTurma() Then
             US.GravaLOGSige(0, AnoLectivo, "ANULAR TURMAS", Utilizador, EnderecoIP)
             Return True
         Else
             Return False
         End If
+        Finally
+            FechaWs(ws)
+        End Try
     End Function
 
     ''' <summary>
@@ -443,6 +475,8 @@ Public Class Sige3Service
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            FechaWs(ws)
         End Try
     End Function
 
@@ -492,7 +526,7 @@ Public Class Sige3Service
                     ' Remote names are compared with "Escalão"/"Escalao" removed and trimmed, so
                     ' "Escalão A" becomes "A" and matches a local "A".
                     varel_esc = Trim(Replace(Replace(EscS.Nome, "Escalão", ""), "Escalao", ""))
-                    If UCase(varel_esc) = Trim(Escalao) Then
+                    If UCase(varel_esc) = UCase(Trim(Escalao)) Then
                         Return EscS
                     End If
                 Next
@@ -500,7 +534,7 @@ Public Class Sige3Service
                 Dim varel_esc As String
                 For Each EscS As WSEscalao In Me.EscaloesSige
                     varel_esc = Trim(Replace(Replace(EscS.Nome, "Escalão", ""), "Escalao", ""))
-                    If UCase(varel_esc) = "NORMAL" Or UCase(varel_esc) = "ORDINÁRIO" Or UCase(varel_esc) = "ORDINARIO" And EscS.ID = IDEscalaoNormalSIGE3 Then
+                    If (UCase(varel_esc) = "NORMAL" Or UCase(varel_esc) = "ORDINÁRIO" Or UCase(varel_esc) = "ORDINARIO") And EscS.ID = IDEscalaoNormalSIGE3 Then
                         Return EscS
                     End If
                 Next
