@@ -34,6 +34,18 @@ Namespace Services
         Dim TurmasSige As List(Of WSTurma)
         Dim EscaloesSige As List(Of WSEscalao)
 
+        Private Sub FechaCliente(ByVal ws As SIGE3WebServiceSoapClient)
+            Try
+                If ws.State = CommunicationState.Faulted Then
+                    ws.Abort()
+                Else
+                    ws.Close()
+                End If
+            Catch ex As Exception
+                ws.Abort()
+            End Try
+        End Sub
+
         ''' <summary>
         ''' Any error while updating the key is swallowed so one student does not stop the run.
         ''' </summary>
@@ -177,7 +189,7 @@ Namespace Services
                     For Each escalao_i In EscaloesSige
                         'Tentativa de identificar apenas o nome do escalao removendo a palavra 'escalao'
                         Dim NomeEscalaoSige As String = Trim(Replace(Replace(escalao_i.Nome, "Escalão", ""), "Escalao", ""))
-                        If UCase(NomeEscalaoSige) = Trim(Escalao) Then Return escalao_i
+                        If UCase(NomeEscalaoSige) = UCase(Trim(Escalao)) Then Return escalao_i
                     Next
                 Case Else
 
@@ -299,12 +311,16 @@ Namespace Services
 
             ' The log entry is written only when the server reports success. Turma 0 marks an
             ' action over all classes.
+            Try
             If ws.PassarTodasParaSemTurma Then
                 UTILSERV.GravaLOGSige(0, AnoLectivo, "ANULAR TURMAS", Utilizador, EnderecoIP)
                 Return True
             Else
                 Return False
             End If
+            Finally
+                FechaCliente(ws)
+            End Try
 
         End Function
 
@@ -345,6 +361,7 @@ Namespace Services
             Dim ws As New SIGE3WebServiceSoapClient()
             ws.Endpoint.Address = New System.ServiceModel.EndpointAddress(url)
 
+            Try
             Dim listaciclos() As WSCiclo = ws.GetAllCiclo
             Dim CicloSecID As Integer = GetCicloSige(listaciclos, "SECUND")
             Dim CicloRecID As Integer = GetCicloSige(listaciclos, "REC")
@@ -433,6 +450,9 @@ Namespace Services
             End If
 
             Return nrcreatedusers
+            Finally
+                FechaCliente(ws)
+            End Try
 
         End Function
 
@@ -459,6 +479,7 @@ Namespace Services
             Dim ws As New SIGE3WebServiceSoapClient()
             ws.Endpoint.Address = New System.ServiceModel.EndpointAddress(url)
 
+            Try
             Dim listaciclos() As WSCiclo = ws.GetAllCiclo
             Dim CicloSecID As Integer = GetCicloSige(listaciclos, "SECUND")
             Dim CicloRecID As Integer = GetCicloSige(listaciclos, "REC")
@@ -636,6 +657,9 @@ Namespace Services
 
 
             Return i
+            Finally
+                FechaCliente(ws)
+            End Try
 
         End Function
 
@@ -659,6 +683,8 @@ Namespace Services
                 Return True
             Catch ex As Exception
                 Return False
+            Finally
+                FechaCliente(ws)
             End Try
 
         End Function
