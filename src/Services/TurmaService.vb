@@ -246,12 +246,13 @@ Public Class TurmaService
             cOferta.Fk_Turma = turma.PK_Turma
             cOferta.Save()
 
-            ' A shift numbered 1 is saved for every item in the list, whether the offer was new or
-            ' existing.
-            Dim cOfertaTurnoDefault As New OfertaTurno
-            cOfertaTurnoDefault.Fk_OfertaCurricular = cOferta.Pk_OfertaCurricular
-            cOfertaTurnoDefault.Numero = 1
-            cOfertaTurnoDefault.Save()
+            ' A shift numbered 1 is saved only for items whose offer was new.
+            If disciplina.PK_OfertaCurricular = 0 Then
+                Dim cOfertaTurnoDefault As New OfertaTurno
+                cOfertaTurnoDefault.Fk_OfertaCurricular = cOferta.Pk_OfertaCurricular
+                cOfertaTurnoDefault.Numero = 1
+                cOfertaTurnoDefault.Save()
+            End If
 
             ' Writes the saved key back into the caller's items; the same list instance is
             ' returned.
@@ -884,7 +885,7 @@ Public Class TurmaService
             Dim cDirectorTurma As DALIDENT.Professor = lista.Find(Function(x) x.Pk_Professor = directorTurmaID)
             Dim nomeDAT As String = ""
             If cDirectorTurma IsNot Nothing Then nomeDAT = cDirectorTurma.Nome
-            res.Add(New DTODirectorTurma(directorTurmaID, nomeDAT, CInt(dr("DTDiaSemanaAtende")), DTDiaSemanaAtende, CInt(dr("Fk_TempoLectivoDTTempoAtende")), horario))
+            res.Add(New DTODirectorTurma(directorTurmaID, nomeDAT, dr.Try("DTDiaSemanaAtende", 0), DTDiaSemanaAtende, dr.Try("Fk_TempoLectivoDTTempoAtende", 0), horario))
         Next
 
         Return res
