@@ -38,7 +38,7 @@ Public Class UtilService
 
         Dim result As String = ""
         For Each x In values
-            result &= ", '" & x & "'"
+            result &= ", '" & x.Replace("'", "''") & "'"
         Next
         Return "(" & result.Substring(2) & ")"
     End Function
@@ -574,21 +574,23 @@ Public Class UtilService
 
     Public Shared Sub ExecuteSQL(connectionString As String, query As String)
         Dim command As SqlCommand
-        Dim connection As New SqlConnection(connectionString)
-        command = New SqlCommand(query, connection)
-        connection.Open()
-        command.ExecuteNonQuery()
-        connection.Close()
+        Using connection As New SqlConnection(connectionString)
+            command = New SqlCommand(query, connection)
+            connection.Open()
+            command.ExecuteNonQuery()
+            connection.Close()
+        End Using
     End Sub
 
     Public Shared Sub ExecuteSQL(connectionString As String, query As String, TimeOut As Integer)
         Dim command As SqlCommand
-        Dim connection As New SqlConnection(connectionString)
-        command = New SqlCommand(query, connection)
-        connection.Open()
-        command.CommandTimeout = TimeOut
-        command.ExecuteNonQuery()
-        connection.Close()
+        Using connection As New SqlConnection(connectionString)
+            command = New SqlCommand(query, connection)
+            connection.Open()
+            command.CommandTimeout = TimeOut
+            command.ExecuteNonQuery()
+            connection.Close()
+        End Using
     End Sub
 
     Public Function DaFormatoDataCorrecto(Dia As Date) As String
@@ -840,7 +842,7 @@ Public Class UtilService
         Dim Texto As String = Txt
         Texto = Replace(Texto, "'", "' + chr(39) + '")
         Texto = Replace(Texto, """", "' + chr(34) + '")
-        Texto = Replace(Texto, vbCrLf, "' + chr(10) + chr(13) + '")
+        Texto = Replace(Texto, vbCrLf, "' + chr(13) + chr(10) + '")
         Return Texto
     End Function
 
@@ -848,7 +850,7 @@ Public Class UtilService
         Dim Texto As String = Txt
         Texto = Replace(Texto, "'", "' + char(39) + '")
         Texto = Replace(Texto, """", "' + char(34) + '")
-        Texto = Replace(Texto, vbCrLf, "' + char(10) + char(13) + '")
+        Texto = Replace(Texto, vbCrLf, "' + char(13) + char(10) + '")
         Return Texto
     End Function
 
@@ -912,7 +914,7 @@ Public Class UtilService
         Catch ex As Exception
             Dim Resultado As Date
             Dim Partes As String() = Split(Data, " ")
-            If UBound(Partes) <> 2 Then
+            If UBound(Partes) < 1 Then
                 Resultado = CDateMinha(Data)
             Else
                 Resultado = CDate(CDateMinha(Data) & " " & Partes(1))
@@ -1036,7 +1038,7 @@ Public Class UtilService
 
             Else
 
-                Select Case CDbl(Decimal_)
+                Select Case CDbl(Left(Decimal_, 2))
                     Case Is >= 50
                         ValorArredondado = 5
                     Case Is < 50
