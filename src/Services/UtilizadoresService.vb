@@ -63,9 +63,9 @@ Public Class UtilizadoresService
 
     Public Function VerificaPodeGravarLoginPassw(ByVal IDEscola As Integer, ByVal PKUtilizador As Integer, ByVal Login As String, ByVal Password As String) As Boolean
         Dim objDados As New DataSet()
-        objDados = DB.Select(Utilizador.Columns.Pk_Utilizador).From(Utilizador.Schema).Where(Utilizador.Columns.Pk_Utilizador).IsNotEqualTo(PKUtilizador).And(Utilizador.Columns.Login).Like(Login).ExecuteDataSet
+        objDados = DB.Select(Utilizador.Columns.Pk_Utilizador).From(Utilizador.Schema).Where(Utilizador.Columns.Pk_Utilizador).IsNotEqualTo(PKUtilizador).And(Utilizador.Columns.Login).IsEqualTo(Login).ExecuteDataSet
         If objDados.Tables(0).Rows.Count = 0 Then
-            objDados = DB.Select(Utilizador.Columns.Pk_Utilizador).From(Utilizador.Schema).Where(Utilizador.Columns.Pk_Utilizador).IsNotEqualTo(PKUtilizador).And(Utilizador.Columns.Login).Like(Login).And(Utilizador.Columns.Password).Like(Password).ExecuteDataSet
+            objDados = DB.Select(Utilizador.Columns.Pk_Utilizador).From(Utilizador.Schema).Where(Utilizador.Columns.Pk_Utilizador).IsNotEqualTo(PKUtilizador).And(Utilizador.Columns.Login).IsEqualTo(Login).And(Utilizador.Columns.Password).IsEqualTo(Password).ExecuteDataSet
             If objDados.Tables(0).Rows.Count = 0 Then
                 Return True
             Else
