@@ -162,6 +162,8 @@ Public Class UtilizadorService
         Dim dsn = System.Configuration.ConfigurationManager.AppSettings("ConexaoUtilizadores")
         Dim dt = SQL.Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Ident, "SELECT FK_Professor FROM D_LigacaoUtilizadorProfessor WHERE FK_Utilizador = " & idUtilizador)
         If dt.Rows.Count = 0 Then
+            dt = SQL.Q(dsn, "SELECT FK_Utilizador, Nome FROM NomesUtilizadores WHERE FK_Utilizador = " & idUtilizador)
+            If dt.Rows.Count > 0 Then Return dt.Rows(0).Try("Nome", "")
             Return ""
         Else
             dt = SQL.Q(dsn, "SELECT FK_Utilizador, Nome FROM NomesUtilizadores WHERE FK_Utilizador = " & idUtilizador)
@@ -197,6 +199,11 @@ Public Class UtilizadorService
                 Dim idProf As Integer = dr.Try("FK_Professor", 0)
                 Dim prof = profs.Find(Function(p) p.Pk_Professor = idProf)
                 If prof IsNot Nothing Then res(idu) = prof.Nome
+            Next
+            Dim dtNomes = SQL.Q(dsn, "SELECT FK_Utilizador, Nome FROM NomesUtilizadores WHERE FK_Utilizador IN " & lIDUtilizador.BuildIN(""))
+            For Each drN As DataRow In dtNomes.Rows
+                Dim idn As Integer = drN.Try("FK_Utilizador", 0)
+                If Not res.ContainsKey(idn) Then res(idn) = drN.Try("Nome", "")
             Next
             Return res
         End If

@@ -93,10 +93,10 @@ Public Class UtilizadoresTests
         IM("UpdateUser", docente)
         Assert.Equal("u8.novo@escola.pt", IM("GetUser", "U8-docente").Email)
 
-        ' Names: the users' own name table, but only for users linked to a teacher; a list of linked users takes the teachers' names.
+        ' Names: the users' own name table for every user; a list takes the teachers' names for users linked to a teacher.
         Assert.Equal("U8-Maria Nome", IM("GetUserName", Key(docente)))
         Assert.Equal("U8-Maria Nome", svc.GetNomeUtilizador(Key(docente)))
-        Assert.Equal("", svc.GetNomeUtilizador(Key(administrativo)))
+        Assert.Equal("U8-Joao Nome", svc.GetNomeUtilizador(Key(administrativo)))
         Assert.Equal("U8-Joao Nome", svc.GetListNomeUtilizador({Key(administrativo)}.ToList())(Key(administrativo)))
         Dim nomes = svc.GetListNomeUtilizador({Key(docente), Key(orfaoLigado)}.ToList())
         Assert.Equal("U8-Maria Professora", nomes(Key(docente)))
