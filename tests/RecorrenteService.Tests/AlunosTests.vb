@@ -55,6 +55,7 @@ Public Class AlunosTests
         Assert.Empty(svc.DaAnoTurmaAluno(ana, 2102))
         Assert.Equal(rui, New MatriculaService().DaIDPorProcesso("101002", True).Pk_IdentAluno)
         Assert.Null(New MatriculaService().DaIDPorProcesso(" ", True))
+        Assert.Null(New MatriculaService().DaIDPorProcesso("101099", True))
     End Sub
 
     <Fact>
@@ -258,7 +259,7 @@ Public Class AlunosTests
 
         ' The whole history: basic-school enrolments, then the stored history of the other years, then these.
         Database.Exec("INSERT INTO basico.M_Turma (PK_Turma, AnoLectivo, FK_Escola) VALUES (108001, 2102, 108)")
-        Database.Exec("INSERT INTO basico.M_Matricula (PK_Matricula, FK_Turma, FK_Aluno, FK_Nivel, FK_AnoNaTurma) VALUES (108001, 108001, @p0, 108009, 108009)", aluno)
+        Database.Exec("INSERT INTO basico.M_Matricula (PK_Matricula, FK_Turma, FK_Aluno, FK_Nivel, FK_AnoNaTurma) VALUES (108001, 108001, @p0, 108003, 108009)", aluno)
         Database.Exec("INSERT INTO basico.M_LinhaMatricula (FK_Matricula, TransitaAno) VALUES (108001, 1)")
         Database.Exec("INSERT INTO D_NomeAnoEscolar (PK_NomeAnoEscolar, Designacao, FK_NivelEnsino) VALUES (108009, 'A1-9.º ano', 108003)")
         Database.Exec("INSERT INTO NivelEnsino (PK_NivelEnsino, Designacao) VALUES (108003, 'A1-Básico')")

@@ -34,6 +34,9 @@ Public Class EscolaTests
         Assert.Equal(Date.Now.Year - 1, svc.DaUltimoAnoLectivo(119))
         Assert.Equal(pk12, svc.DaPKAnoLectivoAno(111, 2112))
         Assert.Equal(0, svc.DaPKAnoLectivoAno(111, 2113))
+        ' Activating a year not stored for the school changes nothing.
+        svc.ActivarAnoLectivo(111, 2113)
+        Assert.Equal(pk12, svc.DaPKAnoLectivoActivo(111))
     End Sub
 
     <Fact>
@@ -250,6 +253,7 @@ Public Class EscolaTests
         Assert.Equal({1, 2}, NewModelPersistence.DeSerializeModel(Of List(Of Integer))("A1-chave").ToArray())
         Assert.Equal({1, 2}, NewModelPersistence.DeSerializeModel(Of List(Of Integer))("A1-chave", Date.Today.AddDays(-1)).ToArray())
         Assert.Null(NewModelPersistence.DeSerializeModel(Of List(Of Integer))("A1-chave", Date.Today.AddDays(1)))
+        Assert.Null(NewModelPersistence.DeSerializeModel(Of List(Of Integer))("A1-chave", Date.Now.AddHours(1)))
         Assert.Null(NewModelPersistence.DeSerializeModel(Of List(Of Integer))("A1-nenhuma"))
     End Sub
 End Class

@@ -200,6 +200,7 @@ Public Class ExportacoesTests
         Assert.Equal(2.78, u.F_Truncate(2.789, 2))
         Assert.Equal({"C. Cid.", "Passaporte", ""}, {UtilService.DaTipoIdentificacao(5, True), UtilService.DaTipoIdentificacao(3, False), UtilService.DaTipoIdentificacao(9, True)})
         Assert.Equal({12.0, 12.5, 12.5, 7.0}, {u.ArredondaParaValoresFSE(12.37), u.ArredondaParaValoresFSE(12.5), u.ArredondaParaValoresFSE(12.73), u.ArredondaParaValoresFSE(7)})
+        Assert.Equal(12.0, u.ArredondaParaValoresFSE(12.123))
         Assert.Equal({12345678, 0}, {u.ConvertCartaoCidadaoEmBI("12345678 9ZZ4"), u.ConvertCartaoCidadaoEmBI("ZZ1")})
         Assert.Equal({"-", "07/03/2717"}, {u.IfDefaultDataReturnVal(#1/1/1900#, "-"), u.IfDefaultDataReturnVal(#3/7/2717#, "-")})
         Assert.Equal({"", "15", "-", "4"}, {u.TrataAvaliacao(15, #1/1/1900#), u.TrataAvaliacao(15, #3/7/2717#), u.IfZeroReturnVal(0, "-"), u.IfZeroReturnVal(4, "-")})
@@ -208,6 +209,7 @@ Public Class ExportacoesTests
         Assert.Equal({3, 5}, {u.TryGetValue(DBNull.Value, 3), u.TryGetValue(CObj(5L), 0)})
         Assert.Equal("' + char(39) + 'a' + char(34) + '", u.FazTextoSQL("'a"""))
         Assert.Equal("' + chr(39) + 'b", u.FazTexto("'b"))
+        Assert.Equal({"a' + char(13) + char(10) + 'b", "a' + chr(13) + chr(10) + 'b"}, {u.FazTextoSQL("a" & vbCrLf & "b"), u.FazTexto("a" & vbCrLf & "b")})
 
         Dim hora = "9.5"
         Assert.True(UtilService.EHora(hora))

@@ -153,6 +153,7 @@ Public Class UtilizadoresTests
         ' Login (and login with password) must be unique among the other users; names are compared likewise.
         Assert.False(svc.VerificaPodeGravarLoginPassw(802, 0, "808131", "nova"))
         Assert.True(svc.VerificaPodeGravarLoginPassw(802, beatriz, "808131", "nova"))
+        Assert.True(svc.VerificaPodeGravarLoginPassw(802, 0, "80813_", "nova"))
         Assert.True(svc.VerificaNomeUtilizadorJaExiste(802, 0, "U8-Carlos"))
         Assert.False(svc.VerificaNomeUtilizadorJaExiste(802, beatriz, "U8-Beatriz"))
 
