@@ -67,6 +67,8 @@ Public Class ProfessoresTests
         Dim meus = s.DaListaProfessores(201).Where(Function(p) p.Nome.StartsWith("T2-Carla") OrElse p.Nome.StartsWith("T2-Duarte")).OrderBy(Function(p) p.Nome).ToList()
         Assert.Equal({"T2BI202120", "T2BI202121"}, meus.Select(Function(p) p.NumBI).ToArray())
         Assert.True(meus(1).Professor_Externo)
+        Database.Exec("INSERT INTO D_Professor (PK_Professor, Nome, FK_Escola, Apagado) VALUES (202125, 'T2-Outra Escola', 202, 0)")
+        Assert.DoesNotContain(s.DaListaProfessores(201), Function(p) p.Pk_Professor = 202125)
         Dim logins = Database.Query("SELECT Login, Password, Email FROM Utilizador WHERE Login IN ('T2BI202120', 't2duarte') ORDER BY Login").Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1) & ":" & r(2)).ToArray()
         Assert.Equal({"T2BI202120:T2BI202120:carla@t2.pt", "t2duarte:segredo:duarte@t2.pt"}, logins)
         Assert.Equal({"Pessoal Docente"}, Web.Security.Roles.GetRolesForUser("t2duarte"))
@@ -118,6 +120,15 @@ Public Class ProfessoresTests
         Assert.Equal(1, s.DaListaCargosDoProfessor(2213, 202130, 201).Count)
         Assert.True(New EpocasRecuperacaoService().VerificaDT(202130, 2212))
         Assert.False(New EpocasRecuperacaoService().VerificaDT(202130, 2213))
+
+        ' A year-9 class after the year-10 one gets no year prefix.
+        Database.Exec("INSERT INTO D_NomeAnoEscolar (PK_NomeAnoEscolar, Designacao) VALUES (202135, '9')")
+        Turma(202135, 2212, "T2-P9", 202135) : Oferta(202135, 202135, 202130, 60) : ProfessorTurno(202135, 202135, 202130)
+        Database.Exec("UPDATE M_Turma SET FK_ProfessorDirectorTurma = 202130 WHERE PK_Turma = 202135")
+        Assert.Equal({"1(10) T2-P202130", "T2-P9"}, nomes(s.DaListaTurmasProfessor(202130, 2212), "Turma"))
+        Assert.Equal({"1(10) T2-P202130", "T2-P9"}, nomes(s.DaListaTurmasProfessorActivo(202130, 2212), "Turma"))
+        Assert.Equal({"1(10) T2-P202130", "T2-P9"}, nomes(s.DaListaTurmasDirectorTurma(202130, 2212), "Turma"))
+        Assert.Equal("", s.DaListaTurmasProfessor(202130).Single(Function(t) t.PK_Turma = 202135).Ano_Turma)
     End Sub
 
     ''' <summary>J27: chosen students' lines and the chosen subject's summaries move to the same subject in the other class.</summary>
@@ -129,6 +140,8 @@ Public Class ProfessoresTests
         Oferta(202150, 202150, 202150, 30) : Oferta(202151, 202150, 202151, 30) : Oferta(202152, 202151, 202150, 30) : Oferta(202153, 202151, 202151, 30)
         Professor(202150, "T2-Hugo")
         For i = 0 To 3 : ProfessorTurno(202150 + i, 202150 + i, 202150) : Next
+        ' A second active teacher on the source and target offers of T2-TIC.
+        Professor(202154, "T2-Iva") : ProfessorTurno(202154, 202150, 202154) : ProfessorTurno(202155, 202152, 202154)
         Aluno(202150, 202150, "T2-Muda", 1) : LinhaMatricula(202150, 202151) : Aluno(202151, 202150, "T2-Fica", 2)
         Dim sumario = "INSERT INTO P_ProfessorSumario (PK_ProfessorSumario, FK_Turma, FK_OfertaTurno, FK_Professor, FK_Disciplina, NumeroSumario, DescricaoSumario, DataSumario) VALUES (@p0, 202150, @p1, 202150, @p2, 1, 'T2-aula', '2025-10-01')"
         Database.Exec(sumario, 202150, 202150, 202150) : Database.Exec(sumario, 202151, 202151, 202151)
@@ -141,6 +154,13 @@ Public Class ProfessoresTests
         Dim sums = Database.Query("SELECT FK_Turma, FK_OfertaTurno, DescricaoSumario FROM P_ProfessorSumario WHERE FK_Professor = 202150 ORDER BY FK_OfertaTurno").Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1) & ":" & r(2)).ToArray()
         Assert.Equal({"202150:202151:T2-aula", "202151:202152:T2-aula"}, sums)
         Assert.Equal("t2user", CStr(Database.Query("SELECT CreatedBy FROM M_Log WHERE Assuntos = 'Mudança de Turma de:202150 para 202151'").Rows(0)(0)))
+        Assert.Equal(1, Database.Query("SELECT * FROM P_ProfessorSumario WHERE FK_Turma = 202151").Rows.Count)
+
+        ' A target offer with no teacher at all still takes the enrolment line.
+        Disciplina(202152, "T2-SO") : Matriz(202152, 202150, 202152, 3) : Oferta(202154, 202150, 202152, 30) : Oferta(202155, 202151, 202152, 30)
+        ProfessorTurno(202156, 202154, 202150) : Aluno(202152, 202154, "T2-Sem", 3)
+        Call New AuxilioService().FazMudanca(New List(Of Integer) From {202152}, 202150, 202151, New List(Of Integer), "t2user")
+        Assert.Equal({202155}, turnos(202152))
     End Sub
 
     ''' <summary>J30: a teacher's shifts of the year with their hourly load, saved and read back.</summary>

@@ -133,6 +133,9 @@ Public Class TurmasTests
         Assert.Equal({202071, 202072}, New CursoServiceNew().DaListaDisciplinasParaAdicionarDoCurso(tt).Select(Function(d) d.FK_Disciplina).ToArray())
         s.GuardaDisciplinasNaTurma(tt, novas)
         Assert.All(novas, Sub(d) Assert.NotEqual(0, d.PK_OfertaCurricular))
+        ' Saving the list again, its offers now stored, adds no second shift.
+        s.GuardaDisciplinasNaTurma(tt, novas)
+        Assert.Equal({1, 1}, novas.Select(Function(d) s.DaNumerosTurnosDisciplina(d.PK_OfertaCurricular)).ToArray())
 
         s.GeraTurnosParaDisciplinas(novas(0), 3)
         Assert.Equal(3, s.DaNumerosTurnosDisciplina(novas(0).PK_OfertaCurricular))
@@ -175,6 +178,9 @@ Public Class TurmasTests
         Assert.Equal(202080, s.DaIDTurmaPelaMatricula(202081))
         Dim dt = s.DaDadosDirectorTurma(202080).Single()
         Assert.Equal({"T2-Director", "quarta-feira", "10:00 às 10:50 horas"}, {dt.NomeDirectorTurma, dt.DiaSemanaTexto, dt.Horario})
+        ' A director with no attendance day or time set.
+        Turma(202082, 2209, "T2-S") : Database.Exec("UPDATE M_Turma SET FK_ProfessorDirectorTurma = 202080 WHERE PK_Turma = 202082")
+        Assert.Equal({"T2-Director", "", ""}, s.DaDadosDirectorTurma(202082).Select(Function(d) {d.NomeDirectorTurma, d.DiaSemanaTexto, d.Horario}).Single())
     End Sub
 End Class
 
