@@ -91,7 +91,7 @@ Public Class AvaliacoesTests
 
     <Fact>
     Public Sub J56_ClassResultsListEachStudentWithModulesAndSituation()
-        Dim c = NovaTurma(2502, Nothing, {6, 7}, {12, 0}, {10, 14})
+        Dim c = NovaTurma(2502, Nothing, {6, 7, 6}, {12, 0}, {10, 14})
         Database.Exec("UPDATE M_HabilitacoesRecorrenteDisciplinas SET ClassificacaoFinal=12 WHERE PK_HabilitacoesRecorrenteDisciplinas=@p0", c.HabDisc(1))
 
         Dim alunos = New AvaliacaoDTService().LoadTurmaData(c.Turma)
@@ -101,6 +101,8 @@ Public Class AvaliacoesTests
         Assert.Equal({c.Nome, "12", "", "10/01/2025", Abrev(6)}, {a0.Disciplina, a0.M1, a0.M2, a0.M1Data, a0.Situacao})
         Assert.Equal({"10", "14", "12", Abrev(7)}, {a1.M1, a1.M2, a1.Final, a1.Situacao})
         Assert.Equal(3, a1.Ordem)
+        ' The third student has no prior results: listed with no subjects.
+        Assert.Empty(alunos(2).Avaliacoes)
     End Sub
 
     <Fact>
@@ -288,6 +290,11 @@ Public Class AvaliacoesTests
         Assert.Equal("456", svc.AlteraCodigoExame(e12, "V5-Cal", 2510, "456"))
         Assert.Equal("456", Valor("SELECT IDsModulos FROM M_ExameRecuperacao WHERE PK_ExameRecuperacao=@p0", esp12))
         Assert.Equal("", svc.AlteraCodigoExame(e12, "V5-Cal", 2510, "789"))
+        ' An unknown season finds nothing and changes nothing.
+        Assert.Empty(svc.CarregaAlunosDoExame(e12.Disciplina, e12, "V5-Nenhuma", 2510))
+        Assert.Equal("", svc.AlteraCodigoExame(e12, "V5-Nenhuma", 2510, "789"))
+        svc.GuardaAlteracoesExame(e12.Disciplina, e12, "V5-Nenhuma", 2510)
+        Call New GestaoSalasService().GuardaSalasNoExame(New DTOExamesRecuperacaoDisciplina("456", Nothing, "", "", "", Nothing, Nothing, "", "", True, salas), New DTOEpocaRecuperacao("V5-Nenhuma", False, False), 2510, e12.Disciplina)
 
         svc.ApagaExamesSemInscricoes()
         Assert.Equal(2L, Valor("SELECT COUNT(*) FROM M_ExameRecuperacao WHERE FK_EpocaRecuperacao=@p0", epoca))
@@ -326,6 +333,10 @@ Public Class AvaliacoesTests
         lidos(1).Nota = "11"
         svc.GuardaClassificacaoFinal(c.Nome, "123", "V5-Rec", 2511, lidos(1))
         Assert.Equal(11, Valor("SELECT Nota FROM M_InscricaoExame WHERE FK_Aluno=@p0", c.Alunos(1)))
+        ' An empty grade clears it.
+        lidos(1).Nota = ""
+        svc.GuardaClassificacaoFinal(c.Nome, "123", "V5-Rec", 2511, lidos(1))
+        Assert.Equal(DBNull.Value, Valor("SELECT Nota FROM M_InscricaoExame WHERE FK_Aluno=@p0", c.Alunos(1)))
 
         ' The third student's grade belongs to the general group 21: a copy of the exam is made for it.
         svc.ActualizaExameNaInscricao(c.Nome, "123", "V5-Rec", 2511, lidos(2), 21)

@@ -297,6 +297,12 @@ Public Class MatriculasTests
         Assert.Equal(3, SituacaoModuloService.GetSitacao(c.AlunoA, c.Disc(1), 0, 14, 2))
         Assert.Equal(6, SituacaoModuloService.GetSitacao(c.AlunoA, c.Disc(1), 0, 14, 1))
 
+        ' The 10th-year slots of a 3-module subject are placeholders (key 0): saving them inserts no module row.
+        Dim semDisciplina = "SELECT COUNT(*) FROM M_HabilitacoesRecorrenteDisciplinasModulos WHERE FK_HabilitacoesRecorrenteDisciplinas IS NULL OR FK_HabilitacoesRecorrenteDisciplinas = 0"
+        Dim vazios = M4.Valor(semDisciplina)
+        Call New CursoRecorrenteService(c.Copia).GuardaSituacaoHabilitacoes(grelha(0), 14)
+        Assert.Equal(vazios, M4.Valor(semDisciplina))
+
         grelha(0).Modulo10_1 = grelha(0).Modulo12_1
         grelha(0).Modulo10_2 = grelha(0).Modulo12_2
         grelha(0).Modulo10_3 = grelha(0).Modulo12_3
@@ -395,7 +401,14 @@ Public Class MatriculasTests
         Next
         Registo(c.AlunoA, 3, c.Disc(0), 14, {14, 0, 11})
         Registo(c.AlunoA, 3, c.Disc(1), 0, {0, 16, 0})
-        Registo(c.AlunoA, 3, c.Disc(1) + 1000000, 0, {0, 0, 0})
+        Dim semNotas = Registo(c.AlunoA, 3, c.Disc(1) + 1000000, 0, {0, 0, 0})
+        ' Another student's source subject has module 2, which the kept one lacks; a student with no course-20 record is skipped.
+        Dim alunoC = M4.Aluno("M4-Carla"), alunoD = M4.Aluno("M4-Duarte")
+        For Each aluno As Integer In {alunoC, alunoD}
+            Database.Exec("INSERT INTO M_LinhaMatricula (FK_Matricula, FK_OfertaTurno) VALUES (@p0, @p1)", Database.Exec("INSERT INTO M_Matricula (FK_Aluno) VALUES (@p0)", aluno), turno)
+        Next
+        Registo(alunoC, 20, c.Disc(0), 10, {10})
+        Registo(alunoC, 3, c.Disc(0), 10, {0, 13})
 
         Call New AuxilioService().Unificacao()
 
@@ -406,7 +419,9 @@ Public Class MatriculasTests
         Assert.Equal({14, 0, 12}, hab.ListaDisciplinasHabilitacao(0).ListaModulos.Select(Function(x) x.Nota).ToArray())
         Assert.Equal({0, 16, 0}, hab.ListaDisciplinasHabilitacao(1).ListaModulos.Select(Function(x) x.Nota).ToArray())
         Assert.Equal(0L, M4.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrenteDisciplinas d LEFT" & M4.Hab & "WHERE h.PK_HabilitacoesRecorrente IS NULL AND d.NomeDisciplina = 'M4-Disciplina'"))
+        Assert.Equal(0L, M4.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrenteDisciplinasModulos WHERE FK_HabilitacoesRecorrenteDisciplinas = @p0", semNotas))
         Assert.Equal({10, 0, 12}, New HabilitacoesServiceNew().DaListaHabilitacoesDoAluno(c.AlunoB).Single().ListaDisciplinasHabilitacao(0).ListaModulos.Select(Function(x) x.Nota).ToArray())
+        Assert.Equal({10, 13}, New HabilitacoesServiceNew().DaListaHabilitacoesDoAluno(alunoC).Single().ListaDisciplinasHabilitacao(0).ListaModulos.Select(Function(x) x.Nota).ToArray())
     End Sub
 
     ''' <summary>A qualification record with one subject whose modules 1..n carry the given grades.</summary>
