@@ -47,6 +47,14 @@ Public Class EmailTests
                                  Assert.EndsWith(vbCrLf & vbCrLf & "1 - Avaliação intercalar" & vbCrLf & "2 - Outros assuntos" & vbCrLf, m.Body)
                              End Sub)
         End Using
+
+        ' A class teacher with no e-mail stored (NULL) is left out; the others still get the mail.
+        Dim semEmail = CriaActa(808130, {Nothing, "u8.n2@escola.pt"}, "u8.nsec@escola.pt", "u8.n2@escola.pt")
+        Using s As New SmtpStandIn.SmtpServer(Nothing)
+            s.Start(0)
+            Assert.Equal("", New EmailService().EnviaConvocatoriaAosProfsDaTurma(semEmail, "127.0.0.1", "u8login", "u8pass", False, s.Port.ToString()))
+            Assert.Equal({"u8.n2@escola.pt", "u8.nsec@escola.pt"}, s.Messages.SelectMany(Function(m) m.Recipients).OrderBy(Function(x) x).ToArray())
+        End Using
     End Sub
 
     <Fact>

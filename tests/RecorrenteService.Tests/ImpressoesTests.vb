@@ -121,6 +121,10 @@ Public Class ImpressoesTests
 
         Assert.Equal({"I6-Biologia C|1|1|06/10/2608[I]",
                       "I6-Química C|3|2|05/10/2608[I] ; 05/10/2608[I] ; 07/10/2608[J]"}, Linhas(comunicado, "Disciplina", "TotalFaltas", "FaltasInjustificadas", "DiasFaltas"))
+        ' A subject name with an apostrophe.
+        Database.Exec("UPDATE C_Disciplina SET NomeExtenso = @p0 WHERE PK_Disciplina = 606111", "I6-Biologia d'C")
+        Assert.Equal({"I6-Biologia d'C|1|1|06/10/2608[I]", "I6-Química C|3|2|05/10/2608[I] ; 05/10/2608[I] ; 07/10/2608[J]"},
+                     Linhas(imp.ImprimirComunicadoFaltasAluno(606110, 606110, #10/1/2608#, #10/31/2608#), "Disciplina", "TotalFaltas", "FaltasInjustificadas", "DiasFaltas"))
     End Sub
 
     ''' <summary>J69: a class's summaries in the range, newest first, with the absent students' process numbers, the shift of a split subject and the year label; by teacher and by subject.</summary>
@@ -152,6 +156,10 @@ Public Class ImpressoesTests
         Assert.Equal({"I6-Prof Lia|I6-Física D|2(11) I6-D|08/10/2609|2|2|I6-Energia|61121", "I6-Prof Lia|I6-Física D|2(11) I6-D|06/10/2609|1|1|I6-Forças|61120"},
                      Linhas(disciplina, "Docente", "Disciplina", "Turma", "Data", "NumSumario", "NumTempo", "TextoSumario", "FaltasAlunos"))
         Assert.Equal(3, imp.ImprimirSumariosDisciplina(606120, #10/1/2609#, #10/31/2609#, 0, False).Rows.Count)
+        ' A summary whose lesson period has no Tempo stored is listed, with no absences.
+        Database.Exec("INSERT INTO D_AnoLectivoTempoLectivo (PK_AnoLectivoTempoLectivo, Tempo) VALUES (606122, NULL)")
+        Database.Exec(sumario, 606120, 606120, 606120, #12/3/2609#, 606122, 4, "I6-Sem tempo") : I6.Falta(606124, 606120, #12/3/2609#, 606120)
+        Assert.Equal({"03/12/2609|I6-Sem tempo|"}, Linhas(imp.ImprimirSumariosDocente(606120, #12/1/2609#, #12/31/2609#, 0, False), "Data", "TextoSumario", "FaltasAlunos"))
     End Sub
 
     ''' <summary>J71: the students of a school year with modules below 10 in the situation, a column per subject in curricular order, names sorted; other situations, passed modules and other years are left out.</summary>
@@ -356,6 +364,11 @@ Public Class ImpressoesTests
         ' Port B's record has a single module, so no module of the term: three dashes, whatever the subject before it had.
         Assert.Equal({"1|I6-Bruno Dias|--|--|--|--|--|--||63031", "2|I6-Artur Cunha|1|2|14|--|--|--||63030"},
                      linhas(imp.DaListaAvaliacoesAlunosTurma(disciplinas, 606030, 1, 2602, #9/15/2602#, #12/31/2602#, True, False, False, False)))
+        ' Another class of the year: Diana's Mat A line changed class (situation 10) before the term's end; her cells stay in their columns.
+        I6.Turma(606035, 2602, "I6-R2") : I6.Oferta(606035, 606035, 606030)
+        I6.Aluno(606035, "I6-Diana Reis", 63035) : I6.Matricula(606035, 606035, 1) : I6.Linha(606035, 606035, 606035, 10, #12/1/2602#)
+        Assert.Equal({"1", "I6-Diana Reis", "--", "--", "--", "--", "--", "--", "Mudou de Turma  - 01/12/2602", "63035"},
+                     Celulas(New PautaR18Service().DaCenas(disciplinas, 606035, 1, 2602, #9/15/2602#, #12/31/2602#, True, False, False, True).Rows(0)))
     End Sub
 
     ''' <summary>Term 2 reads module 2, accumulated absences count before the start, no negatives leaves out students without qualification, order by name.</summary>

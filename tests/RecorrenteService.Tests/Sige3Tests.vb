@@ -75,7 +75,7 @@ Public Class Sige3Tests
 
     <Fact>
     Public Sub J82_CreateUserSendsOneStudentToSige36()
-        Turma(707504, 15, 2714, "E7-11D", 707041, "E7-Sara", "", 707042, "E7-Tomas", "")
+        Turma(707504, 15, 2714, "E7-11D", 707041, "E7-Sara", "b", 707042, "E7-Tomas", "")
         Dim s As New Sige3Server With {.DatabaseVersion = "3.36.4.1"}
         s.Start(0)
         Try
@@ -85,6 +85,9 @@ Public Class Sige3Tests
             Assert.Equal({"707042", "E7-Tomas", "3"}, {u("ExternalID"), u("Nome"), u("Escalao")})
             Assert.Equal({Assert.Single(s.Turmas).ID}, u.Turmas)
             Assert.Equal({"ACTUALIZAR ALUNO"}, Logs(707504))
+            ' A tier stored in lower case ("b") still goes by its letter.
+            Assert.Equal(1, Sige3Service.getWs(s.Url).CreateUser(s.Url, 707504, 707041, Escola, 2714, equiv, "E7-user", "127.0.0.1"))
+            Assert.Equal("2", s.Utilizadores.Single(Function(x) x("Nome") = "E7-Sara")("Escalao"))
         Finally
             s.Stop()
         End Try
@@ -115,6 +118,10 @@ Public Class Sige3Tests
             Assert.Equal(3, ws.CreateUsers(s.Url, {t}.ToList(), False, Escola, 2712, New DTOConfigEscalaoSIGE3(0, 3, "Normal", New List(Of DTOEquivaEscalaoSIGE3)), "E7-user", "127.0.0.1"))
             Assert.Equal({"2", "3", "2"}, {"E7-Eva", "E7-Luis", "E7-Ines"}.Select(Function(n) s.Utilizadores.Single(Function(u) u("Nome") = n)("Escalao")).ToArray())
             Assert.Equal({"ACTUALIZAR ALUNOS E TURMAS", "ACTUALIZAR ALUNO", "ACTUALIZAR ALUNOS E TURMAS"}, Logs(707502))
+            ' A tier stored in lower case ("b") still goes by its letter.
+            Turma(707505, 16, 2712, "E7-12E", 707051, "E7-Vera", "b")
+            Assert.Equal(1, ws.CreateUser(s.Url, 707505, 707051, Escola, 2712, equiv, "E7-user", "127.0.0.1"))
+            Assert.Equal("2", s.Utilizadores.Single(Function(u) u("Nome") = "E7-Vera")("Escalao"))
         Finally
             s.Stop()
         End Try
