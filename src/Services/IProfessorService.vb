@@ -1,7 +1,7 @@
 Namespace Services
     ''' <summary>
     ''' The teacher operations on class minutes, director summaries and teacher assignments, as
-    ''' ProfessorService implements them (Services/ProfessorService.4.vb).
+    ''' ProfessorService implements them (Services/ProfessorService.ActasEDirectores.vb).
     ''' </summary>
     Public Interface IProfessorService
 

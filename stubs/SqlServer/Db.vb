@@ -162,7 +162,7 @@ Namespace Global.SqlServerStandIn
         ' ISNULL(a, b) -> IFNULL(a, b): T-SQL's ISNULL always takes two arguments (MatriculaService.vb:194...).
         Private ReadOnly IsNullRx As New Regex("\bISNULL\s*\(", Opts)
         ' CONVERT(DATETIME, x, 105|103) -> STR_TO_DATE: x is dd-MM-yyyy or, by the pt-PT culture's ToShortDateString
-        ' and Date.ToString, dd/MM/yyyy [HH:mm:ss] (ProfessorService.6.vb, EventosService.vb, PautaR18Service.vb, ...).
+        ' and Date.ToString, dd/MM/yyyy [HH:mm:ss] (ProfessorService.SumariosEFaltas.vb, EventosService.vb, PautaR18Service.vb, ...).
         Private ReadOnly ConvertDateRx As New Regex("\bCONVERT\s*\(\s*(?:SMALL)?DATETIME\s*,\s*([^,()]+?)\s*,\s*(?:103|105)\s*\)", Opts)
         ' CAST(x AS VARCHAR[(n)]) -> CAST(x AS CHAR) (SintesesServiceNew.vb:140).
         Private ReadOnly CastVarcharRx As New Regex("(\bAS\s+)N?VARCHAR\s*(?:\(\s*(?:\d+|MAX)\s*\))?(?=\s*\))", Opts)

@@ -6,7 +6,7 @@ Imports System
 Namespace Sige3ws36
     
     ''' <summary>
-    ''' The rest of the generated proxy of the SIGE3 web service, beside Reference.vb, Reference.2.vb and
+    ''' The rest of the generated proxy of the SIGE3 web service, beside Reference.vb, Reference.HorarioEImagens.vb and
     ''' SIGE3WebServiceSoap.vb: the base class of the data types, the data types, results and enums
     ''' that the contract and the Sige3 services use, and the client. Each data type carries only the
     ''' members that the code reads or writes; XmlSerializer ignores any other element the server sends.
