@@ -4,7 +4,7 @@ Imports RecorrenteService.Services
 
 ''' <summary>J01 to J10: students (search, identity, record, parents, vaccines, photos, documents, history,
 ''' transfer, general list). Rows use school ids 101-109, lective years 2101-2109, names "A1-...".</summary>
-Friend Module DadosA1
+Friend Module Tabelas
     ''' <summary>A column of a DataTable (or of a DataSet's first table) as an array.</summary>
     Function Coluna(Of T)(dados As Object, nome As String) As T()
         Dim dt As DataTable = If(TypeOf dados Is DataSet, DirectCast(dados, DataSet).Tables(0), dados)
@@ -60,25 +60,25 @@ Public Class AlunosTests
 
     <Fact>
     Public Sub EntidadeSearchesFilterBySchoolNamePatternAndNumber()
-        Dim ana = Aluno("A1-Bia Silva", 101005, 101, 101900105)
+        Dim bia = Aluno("A1-Bia Silva", 101005, 101, 101900105)
         Dim rui = Aluno("A1-Rui Bia", 101006, 101, Nothing, "A1-Bia Pai")
         Dim outra = Aluno("A1-Bia Outra Escola", 101007, 102)
         Dim estranho = Aluno("_A1-Estranho", 101004, 101)
         Dim ent As New Entidade
 
         Assert.Equal({rui, 0}, {ent.DaPKAlunoPeloProcesso(101006, 101), ent.DaPKAlunoPeloProcesso(101007, 101)})
-        Assert.Equal({ana, outra}, ent.DaListaPKAlunosFiltroNome("A1-Bia%").OrderBy(Function(x) x))
+        Assert.Equal({bia, outra}, ent.DaListaPKAlunosFiltroNome("A1-Bia%").OrderBy(Function(x) x))
         Dim ds = ent.DaListaAlunosFiltroNome("A1-Bia%")
         Assert.Equal({"A1-Bia Outra Escola", "A1-Bia Silva"}, Coluna(Of String)(ds, "Nome").OrderBy(Function(x) x))
-        Assert.Equal(101005, ds.Tables(0).Select("PK_Aluno = " & ana)(0)("Processo"))
+        Assert.Equal(101005, ds.Tables(0).Select("PK_Aluno = " & bia)(0)("Processo"))
         Assert.Equal(1, ent.DaListaAlunosFiltroNome("A1-Bia%", 2, 1).Tables(0).Rows.Count)
         Dim estranhos = Coluna(Of Integer)(ent.DaListaAlunosFiltroNomeCaractEstranhos(), "PK_Aluno")
         Assert.Contains(estranho, estranhos)
-        Assert.DoesNotContain(ana, estranhos)
+        Assert.DoesNotContain(bia, estranhos)
 
         ' Words are matched in order in the name or the parents' names, in the school only.
-        Assert.Equal({ana, rui}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroTexto("A1 Bia", 101), "FK_Aluno").OrderBy(Function(x) x))
-        Assert.Equal({ana}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroTexto("Bia Sil", 101), "FK_Aluno"))
+        Assert.Equal({bia, rui}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroTexto("A1 Bia", 101), "FK_Aluno").OrderBy(Function(x) x))
+        Assert.Equal({bia}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroTexto("Bia Sil", 101), "FK_Aluno"))
         Assert.Equal({rui}, Coluna(Of Integer)(ent.DaDataSetListaPK_AlunosFiltroNumero(101006, 101), "FK_Aluno"))
     End Sub
 
