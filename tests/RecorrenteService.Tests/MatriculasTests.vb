@@ -7,7 +7,7 @@ Imports RecorrenteService.Services
 ''' has one distribution (3 modules), subject 2 two (6 modules); each offer has shifts 1 and 2. Two students.
 ''' Keys are the database's own (auto-increment), so no other area's rows can clash.
 ''' </summary>
-Friend Class M4
+Friend Class CenarioMatricula
     Private Shared processo As Integer = 404000
     Public Ano, Oficial, Copia, Turma, AlunoA, AlunoB As Integer
     Public Disc(1), MatrizOficial(1), Oferta(1), Turno1(1), Turno2(1) As Integer
@@ -92,31 +92,31 @@ Public Class MatriculasTests
     ''' <summary>J43: two students enrolled in a class; lines, guardian and qualification record are created, then a subject is dropped and an enrolment deleted.</summary>
     <Fact>
     Public Sub J43_MatriculaNaTurmaCriaLinhasEncarregadoEHabilitacoes()
-        Dim c As New M4()
+        Dim c As New CenarioMatricula()
         Dim srv As New MatriculaService
         Dim a = c.Matricula(c.AlunoA)
         Dim b = c.Matricula(c.AlunoB)
 
-        Assert.Equal({"6", "6"}, M4.Coluna("SELECT FK_SituacaoMatricula FROM M_LinhaMatricula WHERE FK_Matricula = @p0", a.PK_Matricula))
-        Assert.Equal("M4-Beatriz", M4.Valor("SELECT e.Nome FROM M_Matricula m JOIN D_EncarregadoEducacao e ON e.PK_EncarregadoEducacao = m.EncarregadoEducacao WHERE m.PK_Matricula = @p0", a.PK_Matricula))
-        Assert.Equal(c.Oficial.ToString, M4.Valor("SELECT FK_Curso FROM M_HabilitacoesRecorrente WHERE FK_Aluno = @p0", c.AlunoB).ToString)
+        Assert.Equal({"6", "6"}, CenarioMatricula.Coluna("SELECT FK_SituacaoMatricula FROM M_LinhaMatricula WHERE FK_Matricula = @p0", a.PK_Matricula))
+        Assert.Equal("M4-Beatriz", CenarioMatricula.Valor("SELECT e.Nome FROM M_Matricula m JOIN D_EncarregadoEducacao e ON e.PK_EncarregadoEducacao = m.EncarregadoEducacao WHERE m.PK_Matricula = @p0", a.PK_Matricula))
+        Assert.Equal(c.Oficial.ToString, CenarioMatricula.Valor("SELECT FK_Curso FROM M_HabilitacoesRecorrente WHERE FK_Aluno = @p0", c.AlunoB).ToString)
         Assert.True(srv.VerificaAlunoJaMatriculaNaTurma(c.AlunoA, c.Turma))
         Assert.False(srv.VerificaAlunoJaMatricula(c.AlunoA, c.Ano, c.Turma))
 
         a.ListaDisciplinasMatricula(1).FK_Situacao = 0
         Dim alterada = srv.CriaMatriculaNaTurma(c.TurmaDTO, c.AlunoA, New List(Of DTODisciplinasMatriculaNew) From {a.ListaDisciplinasMatricula(1)}, a, "M4-secretaria")
         Assert.Single(alterada.ListaDisciplinasMatricula)
-        Assert.Equal(1L, M4.Valor("SELECT COUNT(*) FROM M_LinhaMatricula WHERE FK_Matricula = @p0", a.PK_Matricula))
+        Assert.Equal(1L, CenarioMatricula.Valor("SELECT COUNT(*) FROM M_LinhaMatricula WHERE FK_Matricula = @p0", a.PK_Matricula))
 
         srv.ApagaMatricula(b, "M4-secretaria")
-        Assert.Equal(0L, M4.Valor("SELECT COUNT(*) FROM M_Matricula WHERE PK_Matricula = @p0", b.PK_Matricula))
-        Assert.Equal(0L, M4.Valor("SELECT COUNT(*) FROM M_LinhaMatricula WHERE FK_Matricula = @p0", b.PK_Matricula))
+        Assert.Equal(0L, CenarioMatricula.Valor("SELECT COUNT(*) FROM M_Matricula WHERE PK_Matricula = @p0", b.PK_Matricula))
+        Assert.Equal(0L, CenarioMatricula.Valor("SELECT COUNT(*) FROM M_LinhaMatricula WHERE FK_Matricula = @p0", b.PK_Matricula))
     End Sub
 
     ''' <summary>J44: the class's and the student's enrolments, and the id lookups, which for an 11th-year class reach back to the 10th-year line.</summary>
     <Fact>
     Public Sub J44_ListaMatriculasDaTurmaEDoAluno()
-        Dim c As New M4(fkAno:=15)
+        Dim c As New CenarioMatricula(fkAno:=15)
         Dim srv As New MatriculaService
         Dim a = c.Matricula(c.AlunoA)
         c.Matricula(c.AlunoB)
@@ -144,7 +144,7 @@ Public Class MatriculasTests
     ''' <summary>J45: the subject's enrolled students and their shift; one is moved to shift 2.</summary>
     <Fact>
     Public Sub J45_TurnosDosAlunosNaDisciplina()
-        Dim c As New M4()
+        Dim c As New CenarioMatricula()
         Dim srv As New MatriculaService
         Dim a = c.Matricula(c.AlunoA)
         c.Matricula(c.AlunoB)
@@ -161,35 +161,35 @@ Public Class MatriculasTests
     ''' <summary>J46: date, class change ('MT') and back, situation dates, transfer and its removal, annulment down to the modules.</summary>
     <Fact>
     Public Sub J46_SituacoesDaMatricula()
-        Dim c As New M4()
+        Dim c As New CenarioMatricula()
         Dim srv As New MatriculaService
         Dim a = c.Matricula(c.AlunoA)
         Dim linhas = "SELECT FK_SituacaoMatricula FROM M_LinhaMatricula WHERE FK_Matricula = @p0 ORDER BY PK_LinhaMatricula"
 
         srv.GuardaDatasMatricula(a.PK_Matricula, "2024-09-15")
-        Assert.Equal(New Date(2024, 9, 15), M4.Valor("SELECT DataMatricula FROM M_Matricula WHERE PK_Matricula = @p0", a.PK_Matricula))
+        Assert.Equal(New Date(2024, 9, 15), CenarioMatricula.Valor("SELECT DataMatricula FROM M_Matricula WHERE PK_Matricula = @p0", a.PK_Matricula))
         srv.PassaAMT(a.PK_Matricula, New Date(2025, 1, 10))
-        Assert.Equal({"10", "10"}, M4.Coluna(linhas, a.PK_Matricula))
+        Assert.Equal({"10", "10"}, CenarioMatricula.Coluna(linhas, a.PK_Matricula))
         Assert.Empty(srv.DaTurmasAlunoDoAno(c.AlunoA, c.Ano))
         srv.LimpaMT(a.PK_Matricula)
         srv.RefreshDataSit(a.PK_Matricula, New Date(2025, 2, 1))
-        Assert.Equal({"6", "6"}, M4.Coluna(linhas, a.PK_Matricula))
-        Assert.Equal(2L, M4.Valor("SELECT COUNT(*) FROM M_LinhaMatricula WHERE FK_Matricula = @p0 AND DataSituacao = '2025-02-01'", a.PK_Matricula))
+        Assert.Equal({"6", "6"}, CenarioMatricula.Coluna(linhas, a.PK_Matricula))
+        Assert.Equal(2L, CenarioMatricula.Valor("SELECT COUNT(*) FROM M_LinhaMatricula WHERE FK_Matricula = @p0 AND DataSituacao = '2025-02-01'", a.PK_Matricula))
 
         srv.GuardaTransferencia(0, a.PK_Matricula, 2, 404123, "M4-Escola destino")
-        Assert.Equal({"3", "3"}, M4.Coluna(linhas, a.PK_Matricula))
+        Assert.Equal({"3", "3"}, CenarioMatricula.Coluna(linhas, a.PK_Matricula))
         Assert.Equal("M4-Escola destino", srv.CarregaTransicao(a.PK_Matricula).NomeEscola)
-        srv.ApagaTransferencia(CInt(M4.Valor("SELECT PK_MatriculaTransferida FROM M_MatriculaTransferida WHERE FK_Matricula = @p0", a.PK_Matricula)))
+        srv.ApagaTransferencia(CInt(CenarioMatricula.Valor("SELECT PK_MatriculaTransferida FROM M_MatriculaTransferida WHERE FK_Matricula = @p0", a.PK_Matricula)))
         Assert.True(srv.CarregaTransicao(a.PK_Matricula).IsNew)
 
         Dim d = a.ListaDisciplinasMatricula(0)
         d.FK_Situacao = 4 : d.DataSituacao = New Date(2025, 3, 1)
         srv.GuardaAnulacaoMatricula(New List(Of DTODisciplinasMatriculaNew) From {d}, a)
-        Assert.Equal({"4", "3"}, M4.Coluna(linhas, a.PK_Matricula))
-        Assert.Equal({"4"}, M4.Coluna("SELECT DISTINCT m.FK_Situacao FROM M_HabilitacoesRecorrenteDisciplinasModulos m" & M4.ModHab & "WHERE h.FK_Aluno = @p0 AND d.FK_Disciplina = @p1", c.AlunoA, c.Disc(0)))
+        Assert.Equal({"4", "3"}, CenarioMatricula.Coluna(linhas, a.PK_Matricula))
+        Assert.Equal({"4"}, CenarioMatricula.Coluna("SELECT DISTINCT m.FK_Situacao FROM M_HabilitacoesRecorrenteDisciplinasModulos m" & CenarioMatricula.ModHab & "WHERE h.FK_Aluno = @p0 AND d.FK_Disciplina = @p1", c.AlunoA, c.Disc(0)))
         d.FK_Situacao = 6
         srv.GuardaSituacoesMatricula(New List(Of DTODisciplinasMatriculaNew) From {d})
-        Assert.Equal({"6", "3"}, M4.Coluna(linhas, a.PK_Matricula))
+        Assert.Equal({"6", "3"}, CenarioMatricula.Coluna(linhas, a.PK_Matricula))
     End Sub
 
     <Fact>
@@ -204,29 +204,29 @@ Public Class MatriculasTests
     ''' <summary>J47: the class numbered alphabetically, then one number set by hand.</summary>
     <Fact>
     Public Sub J47_NumerosDeOrdemNaTurma()
-        Dim c As New M4()
+        Dim c As New CenarioMatricula()
         Dim srv As New MatriculaService
         Dim a = c.Matricula(c.AlunoA)
         Dim b = c.Matricula(c.AlunoB)
         Dim ordem = "SELECT NumeroOrdemTurma FROM M_Matricula WHERE PK_Matricula = @p0"
 
         srv.OrdenaAlfabeticamente(c.TurmaDTO)
-        Assert.Equal(1, M4.Valor(ordem, b.PK_Matricula))
-        Assert.Equal(2, M4.Valor(ordem, a.PK_Matricula))
+        Assert.Equal(1, CenarioMatricula.Valor(ordem, b.PK_Matricula))
+        Assert.Equal(2, CenarioMatricula.Valor(ordem, a.PK_Matricula))
         srv.GuardaOrdemNaTurma(7, a.PK_Matricula)
-        Assert.Equal(7, M4.Valor(ordem, a.PK_Matricula))
+        Assert.Equal(7, CenarioMatricula.Valor(ordem, a.PK_Matricula))
     End Sub
 
     ''' <summary>J48: guardian edited in place and read back, remarks, supplementary and statistical data; a second enrolment copies the guardian.</summary>
     <Fact>
     Public Sub J48_DadosComplementaresDaMatricula()
-        Dim c As New M4()
+        Dim c As New CenarioMatricula()
         Dim srv As New MatriculaService
         Dim a = c.Matricula(c.AlunoA)
-        Dim ee = CInt(M4.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", a.PK_Matricula))
+        Dim ee = CInt(CenarioMatricula.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", a.PK_Matricula))
 
         srv.GravaDadosMatriculaEncEdu(a.PK_Matricula, 2, "M4-Maria", "M4-Rua 1", 0, "210000000", "910000000", "", "maria@m4.pt", 123456789, 620, 620, 0, 0, 0, 13, 9998, 8)
-        Assert.Equal(ee, M4.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", a.PK_Matricula))
+        Assert.Equal(ee, CenarioMatricula.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", a.PK_Matricula))
         Dim dados = srv.DaDadosEncarregadoEducacao(ee)
         Assert.Equal(20, dados.Count)
         Assert.Equal({"2", "M4-Maria", "M4-Rua 1"}, dados.Take(3).ToArray())
@@ -249,14 +249,14 @@ Public Class MatriculasTests
         Database.Exec("INSERT INTO M_LinhaMatricula (FK_Matricula, FK_OfertaTurno, FK_SituacaoMatricula) VALUES (@p0, @p1, 6)", segunda, c.Turno2(1))
         Dim novo = srv.TentaCriarEE(segunda, c.Ano)
         Assert.NotEqual(ee, novo)
-        Assert.Equal("M4-Maria", M4.Valor("SELECT Nome FROM D_EncarregadoEducacao WHERE PK_EncarregadoEducacao = @p0", novo))
+        Assert.Equal("M4-Maria", CenarioMatricula.Valor("SELECT Nome FROM D_EncarregadoEducacao WHERE PK_EncarregadoEducacao = @p0", novo))
         Assert.Equal(novo, srv.TentaCriarEE(segunda, c.Ano))
     End Sub
 
     ''' <summary>J49: the batch gives every enrolment of the year without a guardian the student's mother.</summary>
     <Fact>
     Public Sub J49_CriaEECriaAMaeComoEncarregadoDasMatriculasSemEE()
-        Dim c As New M4(ano:=2401)
+        Dim c As New CenarioMatricula(ano:=2401)
         Dim semEE As New List(Of Integer)
         For Each aluno As Integer In {c.AlunoA, c.AlunoB}
             Dim m = CInt(Database.Exec("INSERT INTO M_Matricula (FK_Aluno, EncarregadoEducacao) VALUES (@p0, @p1)", aluno, If(aluno = c.AlunoA, 0, CType(Nothing, Object))))
@@ -276,7 +276,7 @@ Public Class MatriculasTests
     ''' <summary>J50: the enrolment screen's module grid and the per-term module situations, read and saved.</summary>
     <Fact>
     Public Sub J50_GrelhaDeModulosESituacoesPorPeriodo()
-        Dim c As New M4()
+        Dim c As New CenarioMatricula()
         Dim a = c.Matricula(c.AlunoA)
 
         Dim grelha = New MatriculaService().DaRegistosDaMatriculaHabilitacao(a)
@@ -299,9 +299,9 @@ Public Class MatriculasTests
 
         ' The 10th-year slots of a 3-module subject are placeholders (key 0): saving them inserts no module row.
         Dim semDisciplina = "SELECT COUNT(*) FROM M_HabilitacoesRecorrenteDisciplinasModulos WHERE FK_HabilitacoesRecorrenteDisciplinas IS NULL OR FK_HabilitacoesRecorrenteDisciplinas = 0"
-        Dim vazios = M4.Valor(semDisciplina)
+        Dim vazios = CenarioMatricula.Valor(semDisciplina)
         Call New CursoRecorrenteService(c.Copia).GuardaSituacaoHabilitacoes(grelha(0), 14)
-        Assert.Equal(vazios, M4.Valor(semDisciplina))
+        Assert.Equal(vazios, CenarioMatricula.Valor(semDisciplina))
 
         grelha(0).Modulo10_1 = grelha(0).Modulo12_1
         grelha(0).Modulo10_2 = grelha(0).Modulo12_2
@@ -314,17 +314,17 @@ Public Class MatriculasTests
         a.ListaDisciplinasMatricula(0).FK_Situacao = 7
         Call New MatriculaService().ActualizaHabilitacoes(c.AlunoA, HabDoAluno(c.AlunoA), a.ListaDisciplinasMatricula, 14, "M4-secretaria")
         Assert.Equal(7, SituacaoModuloService.GetSitacao(c.AlunoA, c.Disc(0), 0, 14, 3))
-        Assert.Equal(14, M4.Valor("SELECT ClassificacaoFinal FROM M_HabilitacoesRecorrenteDisciplinas WHERE FK_HabilitacoesRecorrente = @p0 AND FK_Disciplina = @p1", HabDoAluno(c.AlunoA), c.Disc(0)))
+        Assert.Equal(14, CenarioMatricula.Valor("SELECT ClassificacaoFinal FROM M_HabilitacoesRecorrenteDisciplinas WHERE FK_HabilitacoesRecorrente = @p0 AND FK_Disciplina = @p1", HabDoAluno(c.AlunoA), c.Disc(0)))
     End Sub
 
     Private Shared Function HabDoAluno(aluno As Integer) As Integer
-        Return CInt(M4.Valor("SELECT PK_HabilitacoesRecorrente FROM M_HabilitacoesRecorrente WHERE FK_Aluno = @p0", aluno))
+        Return CInt(CenarioMatricula.Valor("SELECT PK_HabilitacoesRecorrente FROM M_HabilitacoesRecorrente WHERE FK_Aluno = @p0", aluno))
     End Function
 
     ''' <summary>J51: a record built from the curriculum, read, graded, trimmed, extended and deleted.</summary>
     <Fact>
     Public Sub J51_HabilitacoesDoAluno()
-        Dim c As New M4()
+        Dim c As New CenarioMatricula()
         Dim srv As New HabilitacoesServiceNew
         srv.CriaCurriculoNasHabilitacoes(c.Oficial, c.AlunoA)
         srv.CriaCurriculoNasHabilitacoes(c.Oficial, c.AlunoB)
@@ -357,7 +357,7 @@ Public Class MatriculasTests
         srv.GuardaEDevolveDisciplinasAdicionadas(lida, fora, "M4-secretaria")
         Assert.Equal({2, 6}, srv.DaHabilitacaoDoAluno(hab.PK_HabilitacoesRecorrente).ListaDisciplinasHabilitacao.Select(Function(d) d.ListaModulos.Count).ToArray())
 
-        Dim outro As New M4()
+        Dim outro As New CenarioMatricula()
         Dim extra = srv.AdicionaDisciplinasDeOutroCurso(hab.PK_HabilitacoesRecorrente, outro.Oficial, New List(Of DTODisciplinasMatriculaNew) From {New DTODisciplinasMatriculaNew(outro.Disc(1), 0, 0, 0, 0, Nothing, 0, "", 0, 1)})
         Assert.Equal(6, extra.Single().ListaModulos.Count)
         Assert.Equal(3, srv.DaListaHabilitacoesDoAluno(c.AlunoA).Single().ListaDisciplinasHabilitacao.Count)
@@ -370,7 +370,7 @@ Public Class MatriculasTests
     ''' <summary>J52: the batch builds one record per student from the year's enrolments, with the enrolment grades; a second run adds none.</summary>
     <Fact>
     Public Sub J52_CriaHabilitacoesDasMatriculasDoAno()
-        Dim c As New M4(ano:=2402)
+        Dim c As New CenarioMatricula(ano:=2402)
         For Each aluno As Integer In {c.AlunoA, c.AlunoB}
             Dim m = CInt(Database.Exec("INSERT INTO M_Matricula (FK_Aluno, EncarregadoEducacao) VALUES (@p0, 0)", aluno))
             Database.Exec("INSERT INTO M_LinhaMatricula (FK_Matricula, FK_OfertaTurno, FK_SituacaoMatricula, ClassificacaoFinal) VALUES (@p0, @p1, 6, 12), (@p0, @p2, 7, 0)", m, c.Turno1(0), c.Turno1(1))
@@ -390,7 +390,7 @@ Public Class MatriculasTests
     ''' <summary>J53: a student of class 38 has his course-3 record folded into his course-20 one (higher grades win, ungraded subjects dropped), then deleted.</summary>
     <Fact>
     Public Sub J53_UnificacaoJuntaHabilitacoesDoCurso3NasDoCurso20()
-        Dim c As New M4()
+        Dim c As New CenarioMatricula()
         Dim oferta = CInt(Database.Exec("INSERT INTO M_OfertaCurricular (FK_Turma, FK_MatrizCurricular) VALUES (38, @p0)", c.MatrizOficial(0)))
         Dim turno = CInt(Database.Exec("INSERT INTO M_OfertaTurno (FK_OfertaCurricular, Numero) VALUES (@p0, 1)", oferta))
         Dim disc(3) As Integer
@@ -403,7 +403,7 @@ Public Class MatriculasTests
         Registo(c.AlunoA, 3, c.Disc(1), 0, {0, 16, 0})
         Dim semNotas = Registo(c.AlunoA, 3, c.Disc(1) + 1000000, 0, {0, 0, 0})
         ' Another student's source subject has module 2, which the kept one lacks; a student with no course-20 record is skipped.
-        Dim alunoC = M4.Aluno("M4-Carla"), alunoD = M4.Aluno("M4-Duarte")
+        Dim alunoC = CenarioMatricula.Aluno("M4-Carla"), alunoD = CenarioMatricula.Aluno("M4-Duarte")
         For Each aluno As Integer In {alunoC, alunoD}
             Database.Exec("INSERT INTO M_LinhaMatricula (FK_Matricula, FK_OfertaTurno) VALUES (@p0, @p1)", Database.Exec("INSERT INTO M_Matricula (FK_Aluno) VALUES (@p0)", aluno), turno)
         Next
@@ -418,8 +418,8 @@ Public Class MatriculasTests
         Assert.Equal({14, 0}, hab.ListaDisciplinasHabilitacao.Select(Function(d) d.ClassificacaoFinal).ToArray())
         Assert.Equal({14, 0, 12}, hab.ListaDisciplinasHabilitacao(0).ListaModulos.Select(Function(x) x.Nota).ToArray())
         Assert.Equal({0, 16, 0}, hab.ListaDisciplinasHabilitacao(1).ListaModulos.Select(Function(x) x.Nota).ToArray())
-        Assert.Equal(0L, M4.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrenteDisciplinas d LEFT" & M4.Hab & "WHERE h.PK_HabilitacoesRecorrente IS NULL AND d.NomeDisciplina = 'M4-Disciplina'"))
-        Assert.Equal(0L, M4.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrenteDisciplinasModulos WHERE FK_HabilitacoesRecorrenteDisciplinas = @p0", semNotas))
+        Assert.Equal(0L, CenarioMatricula.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrenteDisciplinas d LEFT" & CenarioMatricula.Hab & "WHERE h.PK_HabilitacoesRecorrente IS NULL AND d.NomeDisciplina = 'M4-Disciplina'"))
+        Assert.Equal(0L, CenarioMatricula.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrenteDisciplinasModulos WHERE FK_HabilitacoesRecorrenteDisciplinas = @p0", semNotas))
         Assert.Equal({10, 0, 12}, New HabilitacoesServiceNew().DaListaHabilitacoesDoAluno(c.AlunoB).Single().ListaDisciplinasHabilitacao(0).ListaModulos.Select(Function(x) x.Nota).ToArray())
         Assert.Equal({10, 13}, New HabilitacoesServiceNew().DaListaHabilitacoesDoAluno(alunoC).Single().ListaDisciplinasHabilitacao(0).ListaModulos.Select(Function(x) x.Nota).ToArray())
     End Sub
@@ -439,7 +439,7 @@ Public Class MatriculasTests
     ''' in the old model's module grades (*_tmp), each with its line's final grade and its modules' grades.</summary>
     <Fact>
     Public Sub J54_ImportaHabilitacoesDasTabelasTmpUmaSoVez()
-        Dim c As New M4()
+        Dim c As New CenarioMatricula()
         Database.Exec("INSERT INTO M_Log (Assuntos, ProgressKey) VALUES ('M4-Importação', '0984d6fe-0490-42cb-9cff-69a92e03cc21')")
         ' The import reads every M_Habilitacao row: those that other tests left (enrolments of courses not in C_Curso) are taken out.
         Database.Exec("DELETE FROM M_Habilitacao")
@@ -451,37 +451,37 @@ Public Class MatriculasTests
             Dim dm = Database.Exec("INSERT INTO M_DistribuicaoModulo_tmp (FK_ModuloCurricular) VALUES (@p0)", n(3))
             Database.Exec("INSERT INTO M_LinhaMatriculaModulo_tmp (FK_LinhaMatricula, FK_DistribuicaoModulo, Nota, DataNota, NotaPorEquivalencia) VALUES (@p0, @p1, @p2, '2025-01-10', @p3)", linha, dm, n(4), n(5))
         Next
-        Dim logs = M4.Valor("SELECT COUNT(*) FROM M_Log")
+        Dim logs = CenarioMatricula.Valor("SELECT COUNT(*) FROM M_Log")
         Dim srv As New RecuperacaoHabilitacoesServiceNew()
 
         srv.CallStuff("M4-secretaria")
-        Assert.Equal(logs, M4.Valor("SELECT COUNT(*) FROM M_Log"))
-        Assert.Equal(0L, M4.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrente WHERE FK_Aluno IN (@p0, @p1)", c.AlunoA, c.AlunoB))
+        Assert.Equal(logs, CenarioMatricula.Valor("SELECT COUNT(*) FROM M_Log"))
+        Assert.Equal(0L, CenarioMatricula.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrente WHERE FK_Aluno IN (@p0, @p1)", c.AlunoA, c.AlunoB))
 
         Dim importados = "SELECT CONCAT(h.FK_Curso, ':', d.FK_Disciplina, ':', d.ClassificacaoFinal, ':', m.FK_Modulo, ':', m.Nota, ':', m.NotaEquivalencia, ':', DATE(m.DataNota))" &
-            " FROM M_HabilitacoesRecorrenteDisciplinasModulos m" & M4.ModHab & "WHERE h.FK_Aluno = @p0 AND m.FK_Situacao = 6"
+            " FROM M_HabilitacoesRecorrenteDisciplinasModulos m" & CenarioMatricula.ModHab & "WHERE h.FK_Aluno = @p0 AND m.FK_Situacao = 6"
         srv.Recupera("M4-secretaria")
-        Assert.Equal({c.Copia & ":" & c.Disc(0) & ":13:2:15:1:2025-01-10"}, M4.Coluna(importados, c.AlunoA))
-        Assert.Empty(M4.Coluna(importados, c.AlunoB))
+        Assert.Equal({c.Copia & ":" & c.Disc(0) & ":13:2:15:1:2025-01-10"}, CenarioMatricula.Coluna(importados, c.AlunoA))
+        Assert.Empty(CenarioMatricula.Coluna(importados, c.AlunoB))
         srv.Recupera2("M4-secretaria")
-        Assert.Equal({c.Copia & ":" & c.Disc(1) & ":11:5:10:0:2025-01-10"}, M4.Coluna(importados, c.AlunoB))
-        Assert.Equal(2L, M4.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrente WHERE FK_Aluno IN (@p0, @p1)", c.AlunoA, c.AlunoB))
+        Assert.Equal({c.Copia & ":" & c.Disc(1) & ":11:5:10:0:2025-01-10"}, CenarioMatricula.Coluna(importados, c.AlunoB))
+        Assert.Equal(2L, CenarioMatricula.Valor("SELECT COUNT(*) FROM M_HabilitacoesRecorrente WHERE FK_Aluno IN (@p0, @p1)", c.AlunoA, c.AlunoB))
     End Sub
 
     ''' <summary>J43 rules: only situations 6 and 7 give lines and record subjects; a subject added later gets its modules from the
     ''' course's distributions with the year's block in the line's situation; the record's grade is only ever raised.</summary>
     <Fact>
     Public Sub CriaMatriculaNaTurma_SoSituacoes6e7ContamENotaDasHabilitacoesSoSobe()
-        Dim c As New M4()
+        Dim c As New CenarioMatricula()
         Dim srv As New MatriculaService
         Dim discs = srv.ConverteDisciplinasTurmaParaMatricula(c.TurmaDTO, c.AlunoA, c.Ano)
         discs(0).FK_Situacao = 6 : discs(0).ClassificacaoFinal = 12
         discs(1).FK_Situacao = 1
         Dim a = srv.CriaMatriculaNaTurma(c.TurmaDTO, c.AlunoA, discs, Nothing, "M4-secretaria")
         Dim linhas = "SELECT COUNT(*) FROM M_LinhaMatricula WHERE FK_Matricula = @p0"
-        Dim final = "SELECT d.ClassificacaoFinal FROM M_HabilitacoesRecorrenteDisciplinas d" & M4.Hab & "WHERE h.FK_Aluno = @p0 AND d.FK_Disciplina = @p1"
-        Assert.Equal(1L, M4.Valor(linhas, a.PK_Matricula))
-        Assert.Equal(12, M4.Valor(final, c.AlunoA, c.Disc(0)))
+        Dim final = "SELECT d.ClassificacaoFinal FROM M_HabilitacoesRecorrenteDisciplinas d" & CenarioMatricula.Hab & "WHERE h.FK_Aluno = @p0 AND d.FK_Disciplina = @p1"
+        Assert.Equal(1L, CenarioMatricula.Valor(linhas, a.PK_Matricula))
+        Assert.Equal(12, CenarioMatricula.Valor(final, c.AlunoA, c.Disc(0)))
         Assert.Empty(Database.Query(final, c.AlunoA, c.Disc(1)).Rows)
 
         For Each nota As Integer In {9, 15}
@@ -489,17 +489,17 @@ Public Class MatriculasTests
             novas(0).FK_Situacao = 6 : novas(0).ClassificacaoFinal = nota
             novas(1).FK_Situacao = 7 : novas(1).ClassificacaoFinal = 11
             srv.CriaMatriculaNaTurma(c.TurmaDTO, c.AlunoA, novas, srv.DaMatriculasAluno(a.PK_Matricula), "M4-secretaria")
-            Assert.Equal(If(nota = 9, 12, 15), M4.Valor(final, c.AlunoA, c.Disc(0)))
+            Assert.Equal(If(nota = 9, 12, 15), CenarioMatricula.Valor(final, c.AlunoA, c.Disc(0)))
         Next
-        Assert.Equal(2L, M4.Valor(linhas, a.PK_Matricula))
-        Assert.Equal(11, M4.Valor(final, c.AlunoA, c.Disc(1)))
-        Assert.Equal({"1:7", "2:7", "3:7", "4:0", "5:0", "6:0"}, M4.Coluna("SELECT CONCAT(m.FK_Modulo, ':', m.FK_Situacao) FROM M_HabilitacoesRecorrenteDisciplinasModulos m" & M4.ModHab & "WHERE h.FK_Aluno = @p0 AND d.FK_Disciplina = @p1 ORDER BY m.FK_Modulo", c.AlunoA, c.Disc(1)))
+        Assert.Equal(2L, CenarioMatricula.Valor(linhas, a.PK_Matricula))
+        Assert.Equal(11, CenarioMatricula.Valor(final, c.AlunoA, c.Disc(1)))
+        Assert.Equal({"1:7", "2:7", "3:7", "4:0", "5:0", "6:0"}, CenarioMatricula.Coluna("SELECT CONCAT(m.FK_Modulo, ':', m.FK_Situacao) FROM M_HabilitacoesRecorrenteDisciplinasModulos m" & CenarioMatricula.ModHab & "WHERE h.FK_Aluno = @p0 AND d.FK_Disciplina = @p1 ORDER BY m.FK_Modulo", c.AlunoA, c.Disc(1)))
     End Sub
 
     ''' <summary>J43/J50 rule: in an 11th-year class (15) the enrolment marks the second block of a 6-module subject and the only block of a 3-module one.</summary>
     <Fact>
     Public Sub MatriculaNo11AnoMarcaOSegundoBlocoDeModulos()
-        Dim c As New M4(fkAno:=15)
+        Dim c As New CenarioMatricula(fkAno:=15)
         c.Matricula(c.AlunoA)
         For periodo As Integer = 1 To 3
             Assert.Equal(6, SituacaoModuloService.GetSitacao(c.AlunoA, c.Disc(0), 0, 15, periodo))
@@ -511,8 +511,8 @@ Public Class MatriculasTests
     ''' <summary>J48 rule: with no guardian this year, one from an earlier year is copied; with none at all, the student becomes his own guardian.</summary>
     <Fact>
     Public Sub TentaCriarEECopiaOdeAnosAnterioresOuUsaOProprioAluno()
-        Dim antes As New M4(ano:=2417)
-        Dim c As New M4(ano:=2418)
+        Dim antes As New CenarioMatricula(ano:=2417)
+        Dim c As New CenarioMatricula(ano:=2418)
         Dim a = antes.Matricula(antes.AlunoA)
         Database.Exec("UPDATE D_EncarregadoEducacao e JOIN M_Matricula m ON m.EncarregadoEducacao = e.PK_EncarregadoEducacao SET e.Nome = 'M4-Pai' WHERE m.PK_Matricula = @p0", a.PK_Matricula)
         Dim srv As New MatriculaService
@@ -521,8 +521,8 @@ Public Class MatriculasTests
             Dim m = CInt(Database.Exec("INSERT INTO M_Matricula (FK_Aluno, EncarregadoEducacao) VALUES (@p0, 0)", aluno))
             Database.Exec("INSERT INTO M_LinhaMatricula (FK_Matricula, FK_OfertaTurno) VALUES (@p0, @p1)", m, c.Turno1(0))
             Dim ee = srv.TentaCriarEE(m, c.Ano)
-            Assert.Equal(ee, M4.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", m))
-            nomes.Add(M4.Valor("SELECT CONCAT(Nome, ':', Tipo) FROM D_EncarregadoEducacao WHERE PK_EncarregadoEducacao = @p0", ee).ToString)
+            Assert.Equal(ee, CenarioMatricula.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", m))
+            nomes.Add(CenarioMatricula.Valor("SELECT CONCAT(Nome, ':', Tipo) FROM D_EncarregadoEducacao WHERE PK_EncarregadoEducacao = @p0", ee).ToString)
         Next
         Assert.Equal({"M4-Pai:9", "M4-Alberto:9"}, nomes.ToArray())
     End Sub
@@ -530,11 +530,11 @@ Public Class MatriculasTests
     ''' <summary>J44 rules: an enrolment whose student is gone from the identification database is left out; the record's grade wins over the line's.</summary>
     <Fact>
     Public Sub DaMatriculasDaTurmaOmiteAlunoInexistenteEUsaNotaDasHabilitacoes()
-        Dim c As New M4()
+        Dim c As New CenarioMatricula()
         Dim a = c.Matricula(c.AlunoA)
         Dim b = c.Matricula(c.AlunoB)
         Database.Exec("UPDATE M_LinhaMatricula SET ClassificacaoFinal = 8 WHERE FK_Matricula = @p0", a.PK_Matricula)
-        Database.Exec("UPDATE M_HabilitacoesRecorrenteDisciplinas d" & M4.Hab & "SET d.ClassificacaoFinal = 17 WHERE h.FK_Aluno = @p0 AND d.FK_Disciplina = @p1", c.AlunoA, c.Disc(0))
+        Database.Exec("UPDATE M_HabilitacoesRecorrenteDisciplinas d" & CenarioMatricula.Hab & "SET d.ClassificacaoFinal = 17 WHERE h.FK_Aluno = @p0 AND d.FK_Disciplina = @p1", c.AlunoA, c.Disc(0))
         Database.Exec("DELETE FROM I_IdentAluno WHERE PK_IdentAluno = @p0", c.AlunoB)
 
         Dim lista = New MatriculaService().DaMatriculasDaTurma(c.TurmaDTO)
@@ -545,7 +545,7 @@ Public Class MatriculasTests
     ''' <summary>J49 rules: the father and the student's own guardian kinds; an enrolment that has a guardian is left alone.</summary>
     <Fact>
     Public Sub CriaEEPaiOuProprioSoNasMatriculasSemEEDoAno()
-        Dim c As New M4(ano:=2403)
+        Dim c As New CenarioMatricula(ano:=2403)
         Dim ms As New List(Of Integer)
         For Each ee As Integer In {0, 404999, 0}
             Dim m = CInt(Database.Exec("INSERT INTO M_Matricula (FK_Aluno, EncarregadoEducacao) VALUES (@p0, @p1)", If(ms.Count = 2, c.AlunoB, c.AlunoA), ee))
@@ -558,6 +558,6 @@ Public Class MatriculasTests
 
         Dim ee0 = Database.Query("SELECT e.Nome, e.Tipo FROM M_Matricula m JOIN D_EncarregadoEducacao e ON e.PK_EncarregadoEducacao = m.EncarregadoEducacao WHERE m.PK_Matricula IN (@p0, @p1) ORDER BY m.PK_Matricula", ms(0), ms(2)).Rows
         Assert.Equal({"M4-Beatriz Pai:1", "M4-Alberto:9"}, ee0.Cast(Of DataRow).Select(Function(r) r("Nome") & ":" & r("Tipo")).ToArray())
-        Assert.Equal(404999, M4.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", ms(1)))
+        Assert.Equal(404999, CenarioMatricula.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", ms(1)))
     End Sub
 End Class
