@@ -1,7 +1,7 @@
 Imports RecorrenteService.Services
 
 ''' <summary>Rows of courses, classes and teachers (ids 202000-202999, years 2201-2219, names "T2-").</summary>
-Friend Module T2
+Friend Module DadosTurmas
     Sub Curso(id As Integer, nome As String, Optional oficial As Boolean = False)
         Database.Exec("INSERT INTO C_Curso (PK_Curso, Nome, CodigoInterno, FK_Escola, CursoOficial) VALUES (@p0, @p1, @p2, 201, @p3)", id, nome, "C" & id, oficial)
     End Sub
@@ -41,7 +41,7 @@ End Module
 
 <Collection("db")>
 Public Class TurmasTests
-    ''' <summary>J22 (issue 5): classes, offers and teachers of two years; only the asked year's classes come back.</summary>
+    ''' <summary>J22: classes, offers and teachers of two years; only the asked year's classes come back.</summary>
     <Fact>
     Public Sub J22_ListaTurmasDoAnoLectivoDaSoAsDoAnoComDisciplinas()
         Curso(202000, "T2-Informática")
