@@ -14,7 +14,7 @@ Public Class UtilizadoresTests
     End Function
 
     ' InovarMembership's members are called late-bound: MembershipUser lives in System.Web.ApplicationServices, which this project does not reference.
-    Private Shared Function IM(name As String, ParamArray args() As Object) As Object
+    Private Shared Function ChamaInovarMembership(name As String, ParamArray args() As Object) As Object
         Return GetType(InovarMembership).InvokeMember(name, Reflection.BindingFlags.InvokeMethod Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static, Nothing, Nothing, args)
     End Function
 
@@ -74,10 +74,10 @@ Public Class UtilizadoresTests
 
     <Fact>
     Public Sub J85_MembershipUsersNamesTeacherLinksAndOrphanCleanup()
-        Dim docente = IM("CreateUser", "U8-docente", "p1", "u8.docente@escola.pt")
-        Dim administrativo = IM("CreateUser", "U8-admin", "p2", Nothing)
-        Dim orfao = IM("CreateUser", "U8-orfao", "p3", "")
-        Dim orfaoLigado = IM("CreateUser", "U8-orfao-ligado", "p4", "")
+        Dim docente = ChamaInovarMembership("CreateUser", "U8-docente", "p1", "u8.docente@escola.pt")
+        Dim administrativo = ChamaInovarMembership("CreateUser", "U8-admin", "p2", Nothing)
+        Dim orfao = ChamaInovarMembership("CreateUser", "U8-orfao", "p3", "")
+        Dim orfaoLigado = ChamaInovarMembership("CreateUser", "U8-orfao-ligado", "p4", "")
         Roles.AddUserToRole(docente.UserName, "Pessoal Docente")
         Database.Exec("INSERT INTO NomesUtilizadores (FK_Utilizador, Nome) VALUES (@p0, 'U8-Maria Nome'), (@p1, 'U8-Joao Nome')", Key(docente), Key(administrativo))
         Database.Exec("INSERT INTO D_Professor (PK_Professor, Nome, Apagado) VALUES (808011, 'U8-Maria Professora', 0), (808012, 'U8-Luis Professor', 0)")
@@ -86,15 +86,15 @@ Public Class UtilizadoresTests
 
         Assert.True(New DocenteService().VerificaSeLoginExistente("U8-docente"))
         Assert.False(New DocenteService().VerificaSeLoginExistente("U8-ninguem"))
-        Assert.Equal("U8-docente", IM("GetUser", Key(docente)).UserName)
-        Assert.Contains("U8-docente", LoginsDe(IM("GetAllUsersInRole", "Pessoal Docente")))
-        Assert.DoesNotContain("U8-admin", LoginsDe(IM("GetAllUsersInRole", "Pessoal Docente")))
+        Assert.Equal("U8-docente", ChamaInovarMembership("GetUser", Key(docente)).UserName)
+        Assert.Contains("U8-docente", LoginsDe(ChamaInovarMembership("GetAllUsersInRole", "Pessoal Docente")))
+        Assert.DoesNotContain("U8-admin", LoginsDe(ChamaInovarMembership("GetAllUsersInRole", "Pessoal Docente")))
         docente.Email = "u8.novo@escola.pt"
-        IM("UpdateUser", docente)
-        Assert.Equal("u8.novo@escola.pt", IM("GetUser", "U8-docente").Email)
+        ChamaInovarMembership("UpdateUser", docente)
+        Assert.Equal("u8.novo@escola.pt", ChamaInovarMembership("GetUser", "U8-docente").Email)
 
         ' Names: the users' own name table for every user; a list takes the teachers' names for users linked to a teacher.
-        Assert.Equal("U8-Maria Nome", IM("GetUserName", Key(docente)))
+        Assert.Equal("U8-Maria Nome", ChamaInovarMembership("GetUserName", Key(docente)))
         Assert.Equal("U8-Maria Nome", svc.GetNomeUtilizador(Key(docente)))
         Assert.Equal("U8-Joao Nome", svc.GetNomeUtilizador(Key(administrativo)))
         Assert.Equal("U8-Joao Nome", svc.GetListNomeUtilizador({Key(administrativo)}.ToList())(Key(administrativo)))
@@ -105,14 +105,14 @@ Public Class UtilizadoresTests
 
         ' Orphans (no role, no name) go unless a teacher is linked to them.
         svc.DeleteOrphanUsers("U8-teste", "10.8.0.9")
-        Dim logins = LoginsDe(IM("GetAllUsers"))
+        Dim logins = LoginsDe(ChamaInovarMembership("GetAllUsers"))
         Assert.DoesNotContain("U8-orfao", logins)
         Assert.Contains("U8-orfao-ligado", logins)
         Assert.Contains("U8-admin", logins)
         Assert.Contains("U8-docente", logins)
 
-        IM("DeleteUser", Key(administrativo))
-        Assert.Null(IM("GetUser", "U8-admin"))
+        ChamaInovarMembership("DeleteUser", Key(administrativo))
+        Assert.Null(ChamaInovarMembership("GetUser", "U8-admin"))
         Assert.False(New DocenteService().VerificaSeLoginExistente("U8-admin"))
     End Sub
 
