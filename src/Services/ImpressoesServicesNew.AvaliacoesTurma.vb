@@ -138,7 +138,7 @@ Partial Public Class ImpressoesServicesNew
             Dim celulas As New List(Of String)
             Dim F As Integer = r.Item(Matricula.Columns.Fk_Aluno)
             Dim M As Integer = r.Item(Matricula.Columns.Pk_Matricula)
-            Dim NOO As Integer = r.Item(Matricula.Columns.NumeroOrdemTurma)
+            Dim numeroOrdem As Integer = r.Item(Matricula.Columns.NumeroOrdemTurma)
 
             Dim adaptacao As HabilitacoesRecorrente = listAdaptacao.Find(Function(M1) M1.Fk_Aluno = F)
             'MANDA ESTE ALUNO FORA!!!
@@ -151,7 +151,7 @@ Partial Public Class ImpressoesServicesNew
             Dim Iden As DALIDENT.IdentAluno = listProcessos.Find(Function(M1) M1.Pk_IdentAluno = F)
 
             'Adiciona celulas à linha preenchida
-            celulas.Add(NOO)
+            celulas.Add(numeroOrdem)
             celulas.Add(Iden.Nome)
 
             'Tratar transferencia
@@ -289,19 +289,18 @@ Partial Public Class ImpressoesServicesNew
                 '
                 'Obter as faltas
                 '
-                Dim qFJ() As DataRow = dtFaltas.Select(LinhaMatricula.Columns.Pk_LinhaMatricula & " = " & lineamatricula & " AND " & TempoTipoFaltum.Columns.Fk_TipoFalta & " = 1")
-                ' Type 1 feeds FJ and type 4 feeds FI.
-                Dim qFI() As DataRow = dtFaltas.Select(LinhaMatricula.Columns.Pk_LinhaMatricula & " = " & lineamatricula & " AND " & TempoTipoFaltum.Columns.Fk_TipoFalta & " = 4")
-                Dim FJ As Integer = 0
+                Dim qFI() As DataRow = dtFaltas.Select(LinhaMatricula.Columns.Pk_LinhaMatricula & " = " & lineamatricula & " AND " & TempoTipoFaltum.Columns.Fk_TipoFalta & " = 1")
+                Dim qFJ() As DataRow = dtFaltas.Select(LinhaMatricula.Columns.Pk_LinhaMatricula & " = " & lineamatricula & " AND " & TempoTipoFaltum.Columns.Fk_TipoFalta & " = 4")
                 Dim FI As Integer = 0
-                If qFJ.Length > 0 Then
-                    FJ = qFJ(0).Item(2)
-                End If
+                Dim FJ As Integer = 0
                 If qFI.Length > 0 Then
                     FI = qFI(0).Item(2)
                 End If
-                celulas.Add(uService.IfZeroReturnVal(FI, "--"))
+                If qFJ.Length > 0 Then
+                    FJ = qFJ(0).Item(2)
+                End If
                 celulas.Add(uService.IfZeroReturnVal(FJ, "--"))
+                celulas.Add(uService.IfZeroReturnVal(FI, "--"))
 
                 '
                 'Adiciona as notas às colunas
@@ -330,10 +329,10 @@ Partial Public Class ImpressoesServicesNew
             Next
 
             '
-            '2012.02.03 INC0017068 - AVERBAMENTOS DO NR
+            'AVERBAMENTOS DO NR
             '
-            Dim APL As Boolean = EAnulacaoAverbamento(M, fim.Date)
-            Dim EFLT As Boolean = EExcluidoPorFaltasAverbamento(M, fim.Date)
+            Dim anulou As Boolean = EAnulacaoAverbamento(M, fim.Date)
+            Dim excluidoFaltas As Boolean = EExcluidoPorFaltasAverbamento(M, fim.Date)
 
             'preenche com transferido, ainda que isto tb aconteça quando entra outro aluno quando o aluno se desloca para outro sitio, mas neste caso khá outros campos
             Dim temtrf As String = New UtilService().IfDefaultDataReturnVal(daTrf, "")
@@ -346,9 +345,9 @@ Partial Public Class ImpressoesServicesNew
             ' over exclusion.
             If aluTRF Then
                 celulas.Add("Transferido" & infoTransf)
-            ElseIf APL Then
+            ElseIf anulou Then
                 celulas.Add("Anulou Matricula" & infoTransf)
-            ElseIf EFLT Then
+            ElseIf excluidoFaltas Then
                 celulas.Add("Excluido Faltas" & infoTransf)
             Else
                 celulas.Add("")
