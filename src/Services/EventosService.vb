@@ -101,10 +101,10 @@ Namespace Services
                         .Where(OfertaCurricular.Columns.Fk_Turma).IsEqualTo(pkTurma) _
                         .ExecuteDataSet
 
+            Dim faltaMaterial As Integer
             Dim faltaInjust As Integer
             Dim faltaJust As Integer
-            Dim faltaMFD As Integer
-            Dim faltaAtras As Integer
+            Dim faltaDisciplinar As Integer
 
             Dim tempoInicio As String = ""
             Dim tempoFim As String = ""
@@ -206,15 +206,14 @@ Namespace Services
                 ' same totals.
                 tiposFaltaAAnalisar = dsFaltas.Tables(0).Select("Fk_Aluno = " & CInt(r("Fk_Aluno")) & " AND PK_MatrizCurricular = " & CInt(r("PK_MatrizCurricular")))
 
-                faltaJust = (From x As DataRow In tiposFaltaAAnalisar Where CInt(x("TipoFalta")) = 1).Count
-                faltaMFD = (From x As DataRow In tiposFaltaAAnalisar Where CInt(x("TipoFalta")) = 4).Count
-                faltaInjust = (From x As DataRow In tiposFaltaAAnalisar Where CInt(x("TipoFalta")) = 2).Count
-                faltaAtras = (From x As DataRow In tiposFaltaAAnalisar Where CInt(x("TipoFalta")) = 3).Count
+                faltaInjust = (From x As DataRow In tiposFaltaAAnalisar Where CInt(x("TipoFalta")) = 1).Count
+                faltaJust = (From x As DataRow In tiposFaltaAAnalisar Where CInt(x("TipoFalta")) = 4).Count
+                faltaMaterial = (From x As DataRow In tiposFaltaAAnalisar Where CInt(x("TipoFalta")) = 2).Count
+                faltaDisciplinar = (From x As DataRow In tiposFaltaAAnalisar Where CInt(x("TipoFalta")) = 3).Count
 
-                ' The labels do not follow code order: code 1 is shown as I, 4 as J, 2 as M and 3
-                ' as D. For example, 2 rows of type 1, 0 of type 4, 3 of type 2, 1 of type 3 and
-                ' NumMaximoFaltas 30 give " (2I - 0J - 3M - 1D - 30MX)".
-                tituloCurto = tituloCurto & " (" & faltaJust & "I - " & faltaMFD & "J - " & faltaInjust & "M - " & faltaAtras & "D - " & r("NumMaximoFaltas") & "MX)"
+                ' For example, 2 unjustified (type 1), 0 justified (type 4), 3 material (type 2) and
+                ' 1 disciplinary (type 3) absences with NumMaximoFaltas 30 give " (2I - 0J - 3M - 1D - 30MX)".
+                tituloCurto = tituloCurto & " (" & faltaInjust & "I - " & faltaJust & "J - " & faltaMaterial & "M - " & faltaDisciplinar & "D - " & r("NumMaximoFaltas") & "MX)"
 
                 Dim e As New DTOEvento(UtilService.CDateMinha(r("DataFalta")), pkTempoLectivo, tituloCurto, UtilService.ClassesEventos.Falta, "")
                 faltas.Add(e)
