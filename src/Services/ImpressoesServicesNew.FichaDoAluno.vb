@@ -88,7 +88,6 @@ Partial Public Class ImpressoesServicesNew
 
     Public Function ImprimeRegistoBiograficoAluno(ByVal idAluno As Integer) As DataTable
         Dim dt As New DataTable
-        Dim dtMat As DataTable
 
         dt.Columns.Add("Disciplina", GetType(String))
 
@@ -153,9 +152,8 @@ Partial Public Class ImpressoesServicesNew
             Next
             r("ResultadoFinal" & j) = l.Try(LinhaMatricula.Columns.ClassificacaoFinal)
         Next
-        dtMat = dt
 
-        Return dtMat
+        Return dt
     End Function
 
 #End Region
@@ -274,16 +272,16 @@ Partial Public Class ImpressoesServicesNew
             'Segundo as regras das faltas injustificadas e justificadas.
             Dim o_ft_injust() As DataRow = table_faltas_linha_matricula.Select($"{LinhaMatricula.Columns.Pk_LinhaMatricula} = {idLinhaMatricula} AND {TempoTipoFaltum.Columns.Fk_TipoFalta} = 1")
             ' Type 4 is counted apart from type 1 and fills the last column.
-            Dim o_ft_disc() As DataRow = table_faltas_linha_matricula.Select($"{LinhaMatricula.Columns.Pk_LinhaMatricula} = {idLinhaMatricula} AND {TempoTipoFaltum.Columns.Fk_TipoFalta} = 4")
+            Dim o_ft_just() As DataRow = table_faltas_linha_matricula.Select($"{LinhaMatricula.Columns.Pk_LinhaMatricula} = {idLinhaMatricula} AND {TempoTipoFaltum.Columns.Fk_TipoFalta} = 4")
 
             ' Variáveis que vão determinar um certo tipo de falta.
             Dim ft_injust As Integer = 0
-            Dim ft_disc As Integer = 0
+            Dim ft_just As Integer = 0
 
             ' The GROUP BY yields at most one row per line and type, so index 0 is the only match
             ' and column 2 is the COUNT. With no match the count stays 0.
             If (o_ft_injust.Length > 0) Then ft_injust = o_ft_injust(0)(2)
-            If (o_ft_disc.Length > 0) Then ft_disc = o_ft_disc(0)(2)
+            If (o_ft_just.Length > 0) Then ft_just = o_ft_just(0)(2)
 
             ' Nota do módulo relevante para a disciplina
             Dim moduloDisciplina As HabilitacoesRecorrenteDisciplina = l_hab_disciplinas.Find(Function(f) _
@@ -377,7 +375,7 @@ Partial Public Class ImpressoesServicesNew
                                             "Mod. 2", "Mod. 3", "Mod. 4", "Mod. 5", "Mod. 6", "Mod. 7",
                                             "Mod. 8", "Mod. 9", notaTeste1, notaTeste2, notaTeste3, notaTeste4,
                                             notaTeste5, notaTeste6, notaTeste7, notaTeste8, notaTeste9,
-                                            ft_injust, ft_disc)
+                                            ft_injust, ft_just)
             End If
 
         Next
