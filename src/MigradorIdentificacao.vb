@@ -89,8 +89,8 @@ Public Class MigradorIdentificacao
 
     Dim allToSaveIdentidade As New Dictionary(Of Integer, Integer)
     Dim allToSaveRecorrente As New Dictionary(Of Integer, Integer)
-    Dim pToSaveIdentidade As New Dictionary(Of Integer, Integer)
-    Dim pToSaveRecorrente As New Dictionary(Of Integer, Integer)
+    Dim profissaoPai As New Dictionary(Of Integer, Integer)
+    Dim profissaoMae As New Dictionary(Of Integer, Integer)
 
     Dim pais As DataTable
     Dim aP As New List(Of Profissao_Misi)
@@ -134,13 +134,12 @@ Public Class MigradorIdentificacao
             p2.Classe_Id = r1.Classe_Id
             p2.Save()
             aP.Add(p2)
-            ' pToSaveIdentidade collects the father's profession and pToSaveRecorrente the
-            ' mother's, whatever their names suggest.
-            pToSaveIdentidade(id) = p2.Pk_ProfissaoMISI
+            ' profissaoPai collects the father's profession and profissaoMae the mother's.
+            profissaoPai(id) = p2.Pk_ProfissaoMISI
           Else
             ' When the keys already agree, the stored value is left alone.
             If r1.Pk_ProfissaoMISI <> p1.Pk_ProfissaoMISI Then
-              pToSaveIdentidade(id) = p1.Pk_ProfissaoMISI
+              profissaoPai(id) = p1.Pk_ProfissaoMISI
             End If
           End If
         End If
@@ -153,10 +152,10 @@ Public Class MigradorIdentificacao
             p2.Classe_Id = r2.Classe_Id
             p2.Save()
             aP.Add(p2)
-            pToSaveRecorrente(id) = p2.Pk_ProfissaoMISI
+            profissaoMae(id) = p2.Pk_ProfissaoMISI
           Else
             If r2.Pk_ProfissaoMISI <> p1.Pk_ProfissaoMISI Then
-              pToSaveRecorrente(id) = p1.Pk_ProfissaoMISI
+              profissaoMae(id) = p1.Pk_ProfissaoMISI
             End If
           End If
         End If
@@ -165,17 +164,17 @@ Public Class MigradorIdentificacao
     Next
 
     ' All updates go in one batch per column, joined with "; ".
-    Dim ss1 As String = String.Join("; ", pToSaveIdentidade.Select(Function(x) "update I_IdentAluno set Codigo_Socio_Pai = " & x.Value & " where PK_IdentAluno = " & x.Key))
-    Dim ss2 As String = String.Join("; ", pToSaveRecorrente.Select(Function(x) "update I_IdentAluno set Codigo_Socio_Mae = " & x.Value & " where PK_IdentAluno = " & x.Key))
+    Dim updatesPai As String = String.Join("; ", profissaoPai.Select(Function(x) "update I_IdentAluno set Codigo_Socio_Pai = " & x.Value & " where PK_IdentAluno = " & x.Key))
+    Dim updatesMae As String = String.Join("; ", profissaoMae.Select(Function(x) "update I_IdentAluno set Codigo_Socio_Mae = " & x.Value & " where PK_IdentAluno = " & x.Key))
 
-    If pToSaveIdentidade.Any Then SQL.Q(BdItem.DBIdentidade, ss1)
-    If pToSaveRecorrente.Any Then SQL.Q(BdItem.DBIdentidade, ss2)
+    If profissaoPai.Any Then SQL.Q(BdItem.DBIdentidade, updatesPai)
+    If profissaoMae.Any Then SQL.Q(BdItem.DBIdentidade, updatesMae)
   End Sub
 
   Public Sub RunPostais()
 
     Dim pToSaveIdentidade As New Dictionary(Of Integer, Integer)
-    Dim pToSaveRecorrente As New Dictionary(Of Integer, Integer)
+    Dim codigoPostalAluno As New Dictionary(Of Integer, Integer)
 
     Dim pais As DataTable
     Dim aP = SQL.Q(BdItem.DBMisi, "select * from t_codigos_postais").ToTypedList(Of CP)()
@@ -215,10 +214,10 @@ Public Class MigradorIdentificacao
             p2.Localidade = cpRec.Localidade
             p2.Save()
             aP.Add(New CP With {.ID = p2.Id, .Codigo = p2.Codigo, .CP3 = p2.CP3, .Localidade = p2.Localidade})
-            pToSaveRecorrente(id) = p2.Id
+            codigoPostalAluno(id) = p2.Id
           Else
             If cpRec.ID <> r1.ID Then
-              pToSaveRecorrente(id) = r1.ID
+              codigoPostalAluno(id) = r1.ID
             End If
           End If
         End If
@@ -226,7 +225,7 @@ Public Class MigradorIdentificacao
 
     Next
 
-    Dim ss1 = From x In pToSaveRecorrente Select "update I_IdentAluno set ID_Codigo_Postal = " & x.Value & " where PK_IdentAluno = " & x.Key
+    Dim ss1 = From x In codigoPostalAluno Select "update I_IdentAluno set ID_Codigo_Postal = " & x.Value & " where PK_IdentAluno = " & x.Key
 
     If ss1.Any Then
       ' Sends at most 200 updates per call. For example, 450 updates go as 200, 200 and 50.
