@@ -58,16 +58,16 @@ Public Class PautaR18Service
             ' may be entered.
             If dtHabs.Length = 0 And Not podeLancarNegativas Then Continue For
 
-            Dim i As DALIDENT.IdentAluno = l.Find(Function(x) x.Pk_IdentAluno = idAluno)
+            Dim aluno As DALIDENT.IdentAluno = l.Find(Function(x) x.Pk_IdentAluno = idAluno)
             ' The Num_Matricula column receives the class order number, not Pk_Matricula, so
             ' sorting by nOrdem sorts on this value.
             lc.Add(nOrdem2)
-            lc.Add(i.Nome)
+            lc.Add(aluno.Nome)
             Dim possiveisaverbamentos As Boolean = False
             ' 1900-01-01 stands for no date here and in the grade and situation reads below.
             Dim dataDesvinculacao As New DateTime(1900, 1, 1)
             For Each dm As RecorrenteService.DALDTOs.DTODisciplinasDaTurma In lDisc
-                Dim fkDisc As Integer = dm.FK_Disciplina, fkGo As Integer = dm.FK_GrupoOpcaoDisciplinar, linhaCenas As String = ""
+                Dim fkDisc As Integer = dm.FK_Disciplina, fkGo As Integer = dm.FK_GrupoOpcaoDisciplinar, nota As String = ""
                 Dim moduloLinhaNotas As Integer = 0
                 Dim lLinhas As IEnumerable(Of DataRow) = dtlinhaM.Where(Function(x) x.Try(DAL.MatrizCurricular.Columns.Fk_Disciplina, 0) = fkDisc And x.Try(DAL.MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, 0) = fkGo)
 
@@ -128,8 +128,8 @@ Public Class PautaR18Service
                 Dim d1 As DateTime = New DateTime(1900, 1, 1)
                 ' The enrolment-module grade is read only when negatives may be entered. The
                 ' habilitation grade and its date replace it whenever it is still empty or "0".
-                If podeLancarNegativas AndAlso lhPeriodo.Count > 0 Then linhaCenas = lhPeriodo.First.Try(Of Integer)(DAL.LinhaMatriculaModulo.Columns.Nota, 0)
-                If lhPeriodo2.Count > 0 And linhaCenas.IsIn("", "0") Then linhaCenas = lhPeriodo2.First.Try(Of Integer)(DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Nota, 0) : d1 = lhPeriodo2.First.Try(Of DateTime)(DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.DataNota, New DateTime(1900, 1, 1))
+                If podeLancarNegativas AndAlso lhPeriodo.Count > 0 Then nota = lhPeriodo.First.Try(Of Integer)(DAL.LinhaMatriculaModulo.Columns.Nota, 0)
+                If lhPeriodo2.Count > 0 And nota.IsIn("", "0") Then nota = lhPeriodo2.First.Try(Of Integer)(DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Nota, 0) : d1 = lhPeriodo2.First.Try(Of DateTime)(DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.DataNota, New DateTime(1900, 1, 1))
                 ' 1900-01-01 means no habilitation date was read. A habilitation grade dated
                 ' before the report start blanks the whole subject.
                 If d1 <> New DateTime(1900, 1, 1) AndAlso d1 < inicio Then lc.AddRange({"--", "--", "--"}) : Continue For
@@ -137,16 +137,16 @@ Public Class PautaR18Service
                     Dim ah As New With {.fkalinea = lhPeriodo2.First.Try(Of Integer)(DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Alinea, 0)}
                     ' A zero grade carrying an alinea is shown as the alinea's code, and that
                     ' alinea is collected for the legend.
-                    If linhaCenas = "0" And ah.fkalinea <> 0 Then
+                    If nota = "0" And ah.fkalinea <> 0 Then
                         Dim aa As DAL.Alinea = lAlineas.Find(Function(x) x.Pk_Alineas = ah.fkalinea)
-                        linhaCenas = aa.Sigla
+                        nota = aa.Sigla
                         lalineasAuxNota.Add(aa)
                     End If
                 End If
 
-                Dim aType As Integer = 0
+                Dim idLinhaMatricula As Integer = 0
                 If lLinhas.Count > 0 Then
-                    aType = lLinhas.First.Try(DAL.LinhaMatricula.Columns.Pk_LinhaMatricula, 0)
+                    idLinhaMatricula = lLinhas.First.Try(DAL.LinhaMatricula.Columns.Pk_LinhaMatricula, 0)
                     Dim tipoalteracao As Integer = lLinhas.First.Try(DAL.LinhaMatricula.Columns.Fk_SituacaoMatricula, 0)
                     ' Situations 2, 3 and 4 overwrite any grade with AM, TR or EF. They also
                     ' record the date the note uses; a later subject overwrites an earlier one.
@@ -155,16 +155,16 @@ Public Class PautaR18Service
                     End If
 
                     Select Case tipoalteracao
-                        Case 2 : linhaCenas = "AM"
-                        Case 3 : linhaCenas = "TR" : possiveisaverbamentos = True
-                        Case 4 : linhaCenas = "EF"
+                        Case 2 : nota = "AM"
+                        Case 3 : nota = "TR" : possiveisaverbamentos = True
+                        Case 4 : nota = "EF"
                     End Select
                 End If
                 ' Type 1 counts go to FI and type 4 counts go to FJ. Column 2 is the COUNT that
-                ' Faltas returns per enrolment line and type. aType stays 0 only when no line
-                ' exists, which matches no row.
-                Dim fis As DataRow() = dtFaltas.Select(DAL.LinhaMatricula.Columns.Pk_LinhaMatricula & " = " & aType & " AND " & DAL.TempoTipoFaltum.Columns.Fk_TipoFalta & " = 1")
-                Dim fjs As DataRow() = dtFaltas.Select(DAL.LinhaMatricula.Columns.Pk_LinhaMatricula & " = " & aType & " AND " & DAL.TempoTipoFaltum.Columns.Fk_TipoFalta & " = 4")
+                ' Faltas returns per enrolment line and type. idLinhaMatricula stays 0 only when no
+                ' line exists, which matches no row.
+                Dim fis As DataRow() = dtFaltas.Select(DAL.LinhaMatricula.Columns.Pk_LinhaMatricula & " = " & idLinhaMatricula & " AND " & DAL.TempoTipoFaltum.Columns.Fk_TipoFalta & " = 1")
+                Dim fjs As DataRow() = dtFaltas.Select(DAL.LinhaMatricula.Columns.Pk_LinhaMatricula & " = " & idLinhaMatricula & " AND " & DAL.TempoTipoFaltum.Columns.Fk_TipoFalta & " = 4")
 
                 Dim fi As Integer = 0, fj As Integer = 0
                 If fis.Length > 0 Then fi = fis(0)(2)
@@ -176,41 +176,41 @@ Public Class PautaR18Service
                 If soPresenciais And lLinhas.Count > 0 Then
                     If lhPeriodo2.Count > 0 Then fkSitHab = lhPeriodo2.First.Try(Of Integer)(DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Situacao)
                     If fkSitHab = 7 Then lc.Add("NP") : Continue For
-                    If IsNumeric(linhaCenas) Then lc.Add(us.IfZeroReturnVal(linhaCenas, "--")) : Continue For
-                    lc.Add(linhaCenas) : Continue For
+                    If IsNumeric(nota) Then lc.Add(us.IfZeroReturnVal(nota, "--")) : Continue For
+                    lc.Add(nota) : Continue For
                 End If
 
-                If IsNumeric(linhaCenas) Then lc.Add(us.IfZeroReturnVal(linhaCenas, "--")) : Continue For
-                lc.Add(linhaCenas)
+                If IsNumeric(nota) Then lc.Add(us.IfZeroReturnVal(nota, "--")) : Continue For
+                lc.Add(nota)
             Next
             ' Each of these runs its own query per enrolment. Each is true only when every line of
             ' the enrolment has situation 4, 2 or 10 respectively. A transfer note instead needs
             ' just one subject in situation 3.
-            Dim aa2 As Boolean = EExcluidoPorFaltasAverbamento(idM)
-            Dim aa3 As Boolean = EAnulacaoAverbamento(idM)
-            Dim aa4 As Boolean = EMTAverbamento(idM)
+            Dim excluidoFaltas As Boolean = EExcluidoPorFaltasAverbamento(idM)
+            Dim anulou As Boolean = EAnulacaoAverbamento(idM)
+            Dim mudouTurma As Boolean = EMTAverbamento(idM)
 
             Dim dataAverbamento As String = New UtilService().IfDefaultDataReturnVal(dataDesvinculacao, "")
             Dim aux As String = If(dataAverbamento <> "", " - " & dataAverbamento, "")
-            Dim situacao As String = dtlinhaM.First.Try(Of DateTime)(DAL.LinhaMatricula.Columns.DataSituacao, New DateTime(1900, 1, 1)).To_ddmmyyyy_ZeroPadded
+            Dim dataSituacao As String = dtlinhaM.First.Try(Of DateTime)(DAL.LinhaMatricula.Columns.DataSituacao, New DateTime(1900, 1, 1)).To_ddmmyyyy_ZeroPadded
             ' Only one note is written, in the order transfer, annulment, exclusion, class change.
             ' The cutoff always uses the first row's situation date. The date shown prefers the
             ' last AM/TR/EF line date found among the subjects.
-            If possiveisaverbamentos AndAlso CDate(situacao) <= dataFimPeriodo Then
+            If possiveisaverbamentos AndAlso CDate(dataSituacao) <= dataFimPeriodo Then
 
-                If aux = "" Then aux = " - " & situacao
+                If aux = "" Then aux = " - " & dataSituacao
                 lc.Add("Transferido " & aux)
             Else
-                If aa3 AndAlso CDate(situacao) <= dataFimPeriodo Then
-                    If aux = "" Then aux = " - " & situacao
+                If anulou AndAlso CDate(dataSituacao) <= dataFimPeriodo Then
+                    If aux = "" Then aux = " - " & dataSituacao
                     lc.Add("Anulou Matricula " & aux)
                 Else
-                    If aa2 AndAlso CDate(situacao) <= dataFimPeriodo Then
-                        If aux = "" Then aux = " - " & situacao
+                    If excluidoFaltas AndAlso CDate(dataSituacao) <= dataFimPeriodo Then
+                        If aux = "" Then aux = " - " & dataSituacao
                         lc.Add("Excluido Por Faltas " & aux)
                     Else
-                        If aa4 AndAlso CDate(situacao) <= dataFimPeriodo Then 'Essa parte foi adicionada para funcionar essa pauta nos mudou de turma
-                            If aux = "" Then aux = " - " & situacao
+                        If mudouTurma AndAlso CDate(dataSituacao) <= dataFimPeriodo Then 'Essa parte foi adicionada para funcionar essa pauta nos mudou de turma
+                            If aux = "" Then aux = " - " & dataSituacao
                             lc.Add("Mudou de Turma " & aux)
                         Else
                             lc.Add("")
@@ -218,7 +218,7 @@ Public Class PautaR18Service
                     End If
                 End If
             End If
-            lc.Add(CStr(i.NumeroProcesso))
+            lc.Add(CStr(aluno.NumeroProcesso))
             DAT.Rows.Add(lc.ToArray)
         Next
 
