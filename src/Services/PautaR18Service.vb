@@ -273,14 +273,14 @@ Public Class PautaR18Service
     Private Function EExcluidoPorFaltasAverbamento(idMatricula As Integer) As Boolean
         Dim lltemp As New DAL.LinhaMatriculaCollection()
         Dim lMatriculaMaster As List(Of DAL.LinhaMatricula) = lltemp.Where(DAL.LinhaMatricula.Columns.Fk_Matricula, idMatricula).Load().GetList()
-        Dim lall As List(Of DAL.LinhaMatricula) = lMatriculaMaster.FindAll(Function(x) x.Fk_SituacaoMatricula = 4)
+        Dim lall As List(Of DAL.LinhaMatricula) = lMatriculaMaster.FindAll(Function(x) x.Fk_SituacaoMatricula = InovarServices.Utils.EnumsNS.EstadosMatricula.Excluido)
 
         Return lMatriculaMaster.Count = lall.Count
     End Function
     Private Function EAnulacaoAverbamento(idMatricula As Integer) As Boolean
         Dim lltemp As New DAL.LinhaMatriculaCollection()
         Dim lMatriculaMaster As List(Of DAL.LinhaMatricula) = lltemp.Where(DAL.LinhaMatricula.Columns.Fk_Matricula, idMatricula).Load().GetList()
-        Dim lall As List(Of DAL.LinhaMatricula) = lMatriculaMaster.FindAll(Function(x) x.Fk_SituacaoMatricula = 2)
+        Dim lall As List(Of DAL.LinhaMatricula) = lMatriculaMaster.FindAll(Function(x) x.Fk_SituacaoMatricula = InovarServices.Utils.EnumsNS.EstadosMatricula.Anulado)
 
         Return lMatriculaMaster.Count = lall.Count
     End Function
