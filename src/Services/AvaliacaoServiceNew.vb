@@ -98,7 +98,7 @@ Namespace Services
             ' compiler.
             Dim pklist As IEnumerable(Of Integer) = lista.Distinct("Fk_HabDisciplina")
 
-            Dim ctx As New HabilitacoesRecorrenteDisciplinasModuloCollection
+            Dim modulosHab As New HabilitacoesRecorrenteDisciplinasModuloCollection
             Dim cmod As New LinhaMatriculaModuloCollection
             For Each item As DALDTOs.DTOAvaliacaoNew In lista
                 Dim hab As New HabilitacoesRecorrenteDisciplinasModulo(item.Pk_HabilitacaoModulo)
@@ -110,7 +110,7 @@ Namespace Services
                     If Not item.DataNota = New Date(1900, 1, 1) Then hab.DataNota = item.DataNota
                 End If
                 If Not item.Fk_Alinea = hab.Fk_Alinea Then hab.Fk_Alinea = item.Fk_Alinea
-                ctx.Add(hab)
+                modulosHab.Add(hab)
 
                 ' Unlike the plan grade, the enrolment grade and date are always overwritten, even
                 ' with a lower grade or the placeholder date.
@@ -120,7 +120,7 @@ Namespace Services
                 cmod.Add(linSubMat)
             Next
 
-            ctx.BatchSave(utilizador)
+            modulosHab.BatchSave(utilizador)
             cmod.BatchSave(utilizador)
             cmod.BatchSave()
 
@@ -133,13 +133,13 @@ Namespace Services
                 ' A final mark is set only when every module of the plan subject has a non-zero
                 ' grade. Otherwise the existing final mark is left as it is.
                 If lmhs.Count = countcomp Then
-                    Dim mean As Double = lmhs.Sum(Function(x) x.Nota)
+                    Dim soma As Double = lmhs.Sum(Function(x) x.Nota)
                     ' Rounds halves away from zero. Grades 12 and 13 average 12.5 and give 13,
                     ' where banker's rounding would give 12.
-                    Dim calfinal As Double = Math.Round(mean / lmhs.Count, 0, MidpointRounding.AwayFromZero)
-                    Dim chf As New HabilitacoesRecorrenteDisciplina(disc)
-                    chf.ClassificacaoFinal = calfinal
-                    hdisc.Add(chf)
+                    Dim calfinal As Double = Math.Round(soma / lmhs.Count, 0, MidpointRounding.AwayFromZero)
+                    Dim habDisciplina As New HabilitacoesRecorrenteDisciplina(disc)
+                    habDisciplina.ClassificacaoFinal = calfinal
+                    hdisc.Add(habDisciplina)
                 End If
             Next
             hdisc.BatchSave(utilizador)
