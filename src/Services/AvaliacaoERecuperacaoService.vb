@@ -49,14 +49,14 @@ Public Class AvaliacaoERecuperacaoService
         End If
         Dim dtAlunos As DataTable = DAL.DB.Select().From(DAL.InscricaoExame.Schema).Where(DAL.InscricaoExame.Columns.Fk_ExameRecuperacao).IsEqualTo(exameRecuperacao.Pk_ExameRecuperacao).ExecuteDataSet.Tables(0)
         ' Distinct student ids let every name be fetched in one query instead of one per row.
-        Dim schemaNames As List(Of Integer) = dtAlunos.Distinct(DAL.InscricaoExame.Columns.Fk_Aluno)
-        Dim alunos As List(Of DALIDENT.IdentAluno) = DALIDENT.DB.Select().From(DALIDENT.IdentAluno.Schema).Where(DALIDENT.IdentAluno.Columns.Pk_IdentAluno).In(schemaNames).ExecuteAsCollection(Of DALIDENT.IdentAlunoCollection).GetList
-        For Each dt As DataRow In dtAlunos.Rows
-            Dim alunoActual As Integer = dt(DAL.InscricaoExame.Columns.Fk_Aluno)
+        Dim idsAlunos As List(Of Integer) = dtAlunos.Distinct(DAL.InscricaoExame.Columns.Fk_Aluno)
+        Dim alunos As List(Of DALIDENT.IdentAluno) = DALIDENT.DB.Select().From(DALIDENT.IdentAluno.Schema).Where(DALIDENT.IdentAluno.Columns.Pk_IdentAluno).In(idsAlunos).ExecuteAsCollection(Of DALIDENT.IdentAlunoCollection).GetList
+        For Each linha As DataRow In dtAlunos.Rows
+            Dim alunoActual As Integer = linha(DAL.InscricaoExame.Columns.Fk_Aluno)
             Dim aluno As DALIDENT.IdentAluno = alunos.Find(Function(x) x.Pk_IdentAluno = alunoActual)
             ' A missing date shows as 1900-01-01. Grades are shown with a comma as decimal
             ' separator. SujeitoExameOral comes from the exam, not from the enrolment.
-            listaAlunos.Add(New DTOAvaliacaoInscricoesERecuperacao(aluno.NumeroProcesso, aluno.Nome, dt.Try(Of DateTime)("DataAvaliacao", New DateTime(1900, 1, 1)), dt.Try("Faltou", False), dt.Try("Nota", "").Replace(".", ","), dt.Try("NotaEscrita", "").Replace(".", ","), dt.Try("NotaOral", "").Replace(".", ","), dt.Try("AdmitidoExameOral", False), exameRecuperacao.SujeitoExameOral, dt.Try("FaltouOral", False)))
+            listaAlunos.Add(New DTOAvaliacaoInscricoesERecuperacao(aluno.NumeroProcesso, aluno.Nome, linha.Try(Of DateTime)("DataAvaliacao", New DateTime(1900, 1, 1)), linha.Try("Faltou", False), linha.Try("Nota", "").Replace(".", ","), linha.Try("NotaEscrita", "").Replace(".", ","), linha.Try("NotaOral", "").Replace(".", ","), linha.Try("AdmitidoExameOral", False), exameRecuperacao.SujeitoExameOral, linha.Try("FaltouOral", False)))
         Next
         Return listaAlunos
     End Function
