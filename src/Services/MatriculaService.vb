@@ -26,10 +26,10 @@ Public Class MatriculaService
         Dim uts As New UtilService
         Dim idTurma As Integer = turma.PK_Turma
         Dim idCurso As Integer = 0
-        Dim pkCursoOficial As New CursoServiceNew
+        Dim cursoService As New CursoServiceNew
         ' Qualifications are keyed by the official course found through CodigoInterno. If none is
         ' found, idCurso stays 0 and the qualifications query below looks for course 0.
-        Dim oCurso As Curso = pkCursoOficial.DaCursoOficial(turma.CodigoInterno)
+        Dim oCurso As Curso = cursoService.DaCursoOficial(turma.CodigoInterno)
         If oCurso IsNot Nothing Then idCurso = oCurso.Pk_Curso
 
         ' Returns one row per enrolment line, so an enrolment appears once per subject.
@@ -747,18 +747,18 @@ Public Class MatriculaService
         ' A blank input returns Nothing without a query. eProcesso picks the process number;
         ' otherwise NArquivoMorto is used.
         If Trim(txtProcesso) = "" Then Return Nothing
-        Dim idAluno As IdentAluno
+        Dim aluno As IdentAluno
 
         If eProcesso Then
-            idAluno = New IdentAluno(IdentAluno.Columns.NumeroProcesso, txtProcesso)
+            aluno = New IdentAluno(IdentAluno.Columns.NumeroProcesso, txtProcesso)
         Else
-            idAluno = New IdentAluno(IdentAluno.Columns.NArquivoMorto, txtProcesso)
+            aluno = New IdentAluno(IdentAluno.Columns.NArquivoMorto, txtProcesso)
         End If
 
-        If idAluno Is Nothing OrElse idAluno.IsNew Then
+        If aluno Is Nothing OrElse aluno.IsNew Then
             Return Nothing
         Else
-            Return idAluno
+            Return aluno
         End If
 
     End Function
