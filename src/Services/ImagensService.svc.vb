@@ -19,24 +19,24 @@ Namespace Services
         End Function
 
         Public Function DaListaDocumentosSumario(ByVal IDSumario As Integer) As List(Of DTODocumentosSumario)
-            Dim Dr As DataSet
+            Dim ds As DataSet
 
-            Dr = DALIMAGENS.DB.Select() _
+            ds = DALIMAGENS.DB.Select() _
             .From(DALIMAGENS.DocumentosSumariosRecorrente.Schema) _
             .Where(DALIMAGENS.DocumentosSumariosRecorrente.Columns.Fk_Sumario).IsEqualTo(IDSumario) _
                         .OrderAsc(DALIMAGENS.DocumentosSumariosRecorrente.Columns.NomeFicheiro).ExecuteDataSet()
 
-            Dim ds As New List(Of DTODocumentosSumario)
+            Dim documentos As New List(Of DTODocumentosSumario)
 
-            For Each row As DataRow In Dr.Tables(0).Rows
-                ds.Add(New DTODocumentosSumario(CInt(row("Pk_DocumentoSumarioProfissional")), _
+            For Each row As DataRow In ds.Tables(0).Rows
+                documentos.Add(New DTODocumentosSumario(CInt(row("Pk_DocumentoSumarioProfissional")), _
                                               CInt(row("FK_Sumario")), _
                                               CStr(row("NomeFicheiro")), _
                                               CStr(row("Descricao")), _
                                               CType(row("Documento"), Byte())))
             Next
 
-            Return ds
+            Return documentos
         End Function
 
         Public Function DaDadosDocumentoSumario(ByVal IDDocumentoSumario As Integer) As DTODocumentosSumario
