@@ -51,24 +51,24 @@ Public Class Entidade
     ''' fixed.
     ''' </summary>
     Public Function DaPKAlunoPeloProcesso(ByVal NumeroProcesso As Integer, ByVal IDEscola As Integer) As Integer
-        Dim iDataView As DataSet
-        iDataView = DB.Select(IdentAluno.Columns.Pk_IdentAluno).From(IdentAluno.Schema).Where(IdentAluno.Columns.NumeroProcesso).IsEqualTo(NumeroProcesso).And(IdentAluno.Columns.Fk_Escola).IsEqualTo(IDEscola).ExecuteDataSet
-        If iDataView.Tables(0).Rows.Count <> 0 Then
-            Return iDataView.Tables(0).Rows(0)(0)
+        Dim iDataSet As DataSet
+        iDataSet = DB.Select(IdentAluno.Columns.Pk_IdentAluno).From(IdentAluno.Schema).Where(IdentAluno.Columns.NumeroProcesso).IsEqualTo(NumeroProcesso).And(IdentAluno.Columns.Fk_Escola).IsEqualTo(IDEscola).ExecuteDataSet
+        If iDataSet.Tables(0).Rows.Count <> 0 Then
+            Return iDataSet.Tables(0).Rows(0)(0)
         Else
             Return 0
         End If
     End Function
 
     Public Sub LoadAluno(ByVal PK_Aluno As Integer) Implements IEntidade.LoadAluno
-        Dim iDataView As DataSet
+        Dim iDataSet As DataSet
         ' Reset before the query so that a key with no row reports not-found. No other field is
         ' cleared here.
         _Existe = False
-        iDataView = DB.Select(IdentAluno.Columns.Pk_IdentAluno, IdentAluno.Columns.NumeroProcesso, IdentAluno.Columns.Nome, IdentAluno.Columns.Nascimento, IdentAluno.Columns.Pai, IdentAluno.Columns.Mae, IdentAluno.Columns.N_Benef, IdentAluno.Columns.Cedula, IdentAluno.Columns.Passaporte, IdentAluno.Columns.Nib, IdentAluno.Columns.Bi, IdentAluno.Columns.NFiscal, IdentAluno.Columns.NFiscalMAE, IdentAluno.Columns.NFiscalPAI).From(IdentAluno.Schema).Where(IdentAluno.Columns.Pk_IdentAluno).IsEqualTo(PK_Aluno).ExecuteDataSet
+        iDataSet = DB.Select(IdentAluno.Columns.Pk_IdentAluno, IdentAluno.Columns.NumeroProcesso, IdentAluno.Columns.Nome, IdentAluno.Columns.Nascimento, IdentAluno.Columns.Pai, IdentAluno.Columns.Mae, IdentAluno.Columns.N_Benef, IdentAluno.Columns.Cedula, IdentAluno.Columns.Passaporte, IdentAluno.Columns.Nib, IdentAluno.Columns.Bi, IdentAluno.Columns.NFiscal, IdentAluno.Columns.NFiscalMAE, IdentAluno.Columns.NFiscalPAI).From(IdentAluno.Schema).Where(IdentAluno.Columns.Pk_IdentAluno).IsEqualTo(PK_Aluno).ExecuteDataSet
         ' Filtering on the primary key gives at most one row. If more came back, the last one read
         ' would win.
-        For Each iDataRow As System.Data.DataRow In iDataView.Tables(0).Rows
+        For Each iDataRow As System.Data.DataRow In iDataSet.Tables(0).Rows
             _Existe = True
             ' These two columns are read with no DBNull check, so they must be non-null in the
             ' table.
@@ -156,37 +156,37 @@ Public Class Entidade
         Next
     End Sub
     Public Function DaListaPKAlunosFiltroNome(ByVal Letra As String) As List(Of Integer)
-        Dim iDataView As DataSet
+        Dim iDataSet As DataSet
         Dim iLista As New List(Of Integer)
         ' Letra is passed to LIKE as given, with no wildcard added. To list names starting with a
         ' letter, pass the pattern, e.g. "A%".
-        iDataView = DB.Select(IdentAluno.Columns.Pk_IdentAluno).From(IdentAluno.Schema).Where(IdentAluno.Columns.Nome).Like(Letra).ExecuteDataSet
-        For Each iDataRow As System.Data.DataRow In iDataView.Tables(0).Rows
+        iDataSet = DB.Select(IdentAluno.Columns.Pk_IdentAluno).From(IdentAluno.Schema).Where(IdentAluno.Columns.Nome).Like(Letra).ExecuteDataSet
+        For Each iDataRow As System.Data.DataRow In iDataSet.Tables(0).Rows
             iLista.Add(iDataRow("Pk_IdentAluno"))
         Next
         Return iLista
     End Function
     Public Function DaListaAlunosFiltroNome(ByVal Letra As String) As System.Data.DataSet
-        Dim iDataView As DataSet
+        Dim iDataSet As DataSet
         ' Grouping by all three columns returns distinct rows whose columns are named PK_Aluno,
         ' Processo and Nome.
-        iDataView = DB.Select(New [Aggregate](IdentAluno.Pk_IdentAlunoColumn, "PK_Aluno", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NumeroProcessoColumn, "Processo", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NomeColumn, "Nome", AggregateFunction.GroupBy)).From(IdentAluno.Schema).Where(IdentAluno.Columns.Nome).Like(Letra).ExecuteDataSet
-        Return iDataView
+        iDataSet = DB.Select(New [Aggregate](IdentAluno.Pk_IdentAlunoColumn, "PK_Aluno", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NumeroProcessoColumn, "Processo", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NomeColumn, "Nome", AggregateFunction.GroupBy)).From(IdentAluno.Schema).Where(IdentAluno.Columns.Nome).Like(Letra).ExecuteDataSet
+        Return iDataSet
     End Function
     Public Function DaListaAlunosFiltroNome(ByVal Letra As String, ByVal numeroPagina As Integer, ByVal tamanhoPagina As Integer) As System.Data.DataSet
-        Dim iDataView As DataSet
+        Dim iDataSet As DataSet
         ' Same result as the overload above, cut into pages by SubSonic's Paged with the given
         ' page number and size.
-        iDataView = DB.Select(New [Aggregate](IdentAluno.Pk_IdentAlunoColumn, "PK_Aluno", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NumeroProcessoColumn, "Processo", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NomeColumn, "Nome", AggregateFunction.GroupBy)).From(IdentAluno.Schema).Where(IdentAluno.Columns.Nome).Like(Letra).Paged(numeroPagina, tamanhoPagina).ExecuteDataSet
-        Return iDataView
+        iDataSet = DB.Select(New [Aggregate](IdentAluno.Pk_IdentAlunoColumn, "PK_Aluno", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NumeroProcessoColumn, "Processo", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NomeColumn, "Nome", AggregateFunction.GroupBy)).From(IdentAluno.Schema).Where(IdentAluno.Columns.Nome).Like(Letra).Paged(numeroPagina, tamanhoPagina).ExecuteDataSet
+        Return iDataSet
     End Function
     Public Function DaListaAlunosFiltroNomeCaractEstranhos() As System.Data.DataSet
-        Dim iDataView As DataSet
+        Dim iDataSet As DataSet
         ' Lists names whose first character is not A to Z. Whether accented or lower-case initials
         ' match these patterns depends on the column collation. NULL names never match NOT LIKE,
         ' so they are left out.
-        iDataView = DB.Select(New [Aggregate](IdentAluno.Pk_IdentAlunoColumn, "PK_Aluno", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NumeroProcessoColumn, "Processo", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NomeColumn, "Nome", AggregateFunction.GroupBy)).From(IdentAluno.Schema).Where(IdentAluno.Columns.Nome).NotLike("A%").And(IdentAluno.Columns.Nome).NotLike("B%").And(IdentAluno.Columns.Nome).NotLike("C%").And(IdentAluno.Columns.Nome).NotLike("D%").And(IdentAluno.Columns.Nome).NotLike("E%").And(IdentAluno.Columns.Nome).NotLike("F%").And(IdentAluno.Columns.Nome).NotLike("G%").And(IdentAluno.Columns.Nome).NotLike("H%").And(IdentAluno.Columns.Nome).NotLike("I%").And(IdentAluno.Columns.Nome).NotLike("J%").And(IdentAluno.Columns.Nome).NotLike("K%").And(IdentAluno.Columns.Nome).NotLike("L%").And(IdentAluno.Columns.Nome).NotLike("M%").And(IdentAluno.Columns.Nome).NotLike("N%").And(IdentAluno.Columns.Nome).NotLike("O%").And(IdentAluno.Columns.Nome).NotLike("P%").And(IdentAluno.Columns.Nome).NotLike("Q%").And(IdentAluno.Columns.Nome).NotLike("R%").And(IdentAluno.Columns.Nome).NotLike("S%").And(IdentAluno.Columns.Nome).NotLike("T%").And(IdentAluno.Columns.Nome).NotLike("U%").And(IdentAluno.Columns.Nome).NotLike("V%").And(IdentAluno.Columns.Nome).NotLike("W%").And(IdentAluno.Columns.Nome).NotLike("X%").And(IdentAluno.Columns.Nome).NotLike("Y%").And(IdentAluno.Columns.Nome).NotLike("Z%").ExecuteDataSet
-        Return iDataView
+        iDataSet = DB.Select(New [Aggregate](IdentAluno.Pk_IdentAlunoColumn, "PK_Aluno", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NumeroProcessoColumn, "Processo", AggregateFunction.GroupBy), New [Aggregate](IdentAluno.NomeColumn, "Nome", AggregateFunction.GroupBy)).From(IdentAluno.Schema).Where(IdentAluno.Columns.Nome).NotLike("A%").And(IdentAluno.Columns.Nome).NotLike("B%").And(IdentAluno.Columns.Nome).NotLike("C%").And(IdentAluno.Columns.Nome).NotLike("D%").And(IdentAluno.Columns.Nome).NotLike("E%").And(IdentAluno.Columns.Nome).NotLike("F%").And(IdentAluno.Columns.Nome).NotLike("G%").And(IdentAluno.Columns.Nome).NotLike("H%").And(IdentAluno.Columns.Nome).NotLike("I%").And(IdentAluno.Columns.Nome).NotLike("J%").And(IdentAluno.Columns.Nome).NotLike("K%").And(IdentAluno.Columns.Nome).NotLike("L%").And(IdentAluno.Columns.Nome).NotLike("M%").And(IdentAluno.Columns.Nome).NotLike("N%").And(IdentAluno.Columns.Nome).NotLike("O%").And(IdentAluno.Columns.Nome).NotLike("P%").And(IdentAluno.Columns.Nome).NotLike("Q%").And(IdentAluno.Columns.Nome).NotLike("R%").And(IdentAluno.Columns.Nome).NotLike("S%").And(IdentAluno.Columns.Nome).NotLike("T%").And(IdentAluno.Columns.Nome).NotLike("U%").And(IdentAluno.Columns.Nome).NotLike("V%").And(IdentAluno.Columns.Nome).NotLike("W%").And(IdentAluno.Columns.Nome).NotLike("X%").And(IdentAluno.Columns.Nome).NotLike("Y%").And(IdentAluno.Columns.Nome).NotLike("Z%").ExecuteDataSet
+        Return iDataSet
     End Function
 
     ''' <summary>
@@ -266,7 +266,7 @@ Public Class Entidade
 
     Public Function DaDataSetListaPK_AlunosFiltroTexto(ByVal Procura As String, ByVal IDEscola As Integer) As DataSet
         Dim iQuery As QueryCommand
-        Dim iDataView As DataSet
+        Dim iDataSet As DataSet
         Dim iUtilService As New Services.UtilService
         Dim iNomeBD As String = iUtilService.DaNomeBaseDados("SubSonicProviderIdentificacao")
         Dim iArray() As String
@@ -301,10 +301,10 @@ Public Class Entidade
         Str_Query = Str_Query & "GROUP BY [" & iNomeBD & "].[dbo]." & DALIDENT.Tables.IdentAluno & "." & IdentAluno.Columns.Pk_IdentAluno & " "
 
         iQuery = New QueryCommand(Str_Query, "SubSonicProviderIdentificacao")
-        iQuery.AddParameter("@Procura", CStr(Str_Like), System.Data.DbType.String)
-        iDataView = DataService.GetDataSet(iQuery)
+        iQuery.AddParameter("@Procura", Str_Like, System.Data.DbType.String)
+        iDataSet = DataService.GetDataSet(iQuery)
 
-        Return iDataView
+        Return iDataSet
 
     End Function
 
@@ -314,7 +314,7 @@ Public Class Entidade
     ''' </summary>
     Public Function DaDataSetListaPK_AlunosFiltroNumero(ByVal Procura As Integer, ByVal IDEscola As Integer) As DataSet
         Dim iQuery As QueryCommand
-        Dim iDataView As DataSet
+        Dim iDataSet As DataSet
         Dim iUtilService As New Services.UtilService
         Dim iNomeBD As String = iUtilService.DaNomeBaseDados("SubSonicProviderIdentificacao")
         Dim Str_Query As String
@@ -330,9 +330,9 @@ Public Class Entidade
         Str_Query = Str_Query & "GROUP BY [" & iNomeBD & "].[dbo]." & DALIDENT.Tables.IdentAluno & "." & IdentAluno.Columns.Pk_IdentAluno & " "
 
         iQuery = New QueryCommand(Str_Query, "SubSonicProviderIdentificacao")
-        iDataView = DataService.GetDataSet(iQuery)
+        iDataSet = DataService.GetDataSet(iQuery)
 
-        Return iDataView
+        Return iDataSet
 
     End Function
 
