@@ -518,9 +518,9 @@ Public Class AuxilioService
         Dim lDiscN As List(Of HabilitacoesRecorrenteDisciplina)
         Dim lDModN As List(Of HabilitacoesRecorrenteDisciplinasModulo)
 
-        For Each idAl As DataRow In tAux.Rows
+        For Each rowAluno As DataRow In tAux.Rows
 
-            Dim oida = CType(idAl(Matricula.Columns.Fk_Aluno), Integer)
+            Dim oida = CType(rowAluno(Matricula.Columns.Fk_Aluno), Integer)
             Dim oHb = lHabRec.FindAll(Function(x) x.Fk_Aluno = oida).FirstOrDefault()
 
             If oHb Is Nothing Then
