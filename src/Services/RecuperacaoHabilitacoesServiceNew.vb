@@ -279,9 +279,9 @@ Namespace Services
                 Dim curObj = DaHabilitacao(idAluno, idCurso)
 
                 ' curObj is Nothing if no record exists even after creation. Then this line fails.
-                Dim r2asH As DTOHabilitacaoDoAluno = srvH.DaHabilitacaoDoAluno(curObj.Pk_HabilitacoesRecorrente)
+                Dim habilitacaoAluno As DTOHabilitacaoDoAluno = srvH.DaHabilitacaoDoAluno(curObj.Pk_HabilitacoesRecorrente)
 
-                For Each dis As DTOHabilitacaoDisciplina In r2asH.ListaDisciplinasHabilitacao
+                For Each dis As DTOHabilitacaoDisciplina In habilitacaoAluno.ListaDisciplinasHabilitacao
                     ' linha da matricula, tem mais do que uma cadeira no mesmo turma/curso.
 
                     Dim lista As List(Of DataRow) = RowsDisAvulso.Where(Function(x) x.Try(Disciplina.Columns.Pk_Disciplina, 0) = dis.FK_Disciplina And x.Try(MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, 0) = dis.FK_GrupoOpcaoDisciplinar).ToList
@@ -313,7 +313,7 @@ Namespace Services
                 Next
 
                 ' Grava as disciplinas
-                srvH.GuardaDisciplinas(r2asH.ListaDisciplinasHabilitacao, user)
+                srvH.GuardaDisciplinas(habilitacaoAluno.ListaDisciplinasHabilitacao, user)
 
             Next
 
