@@ -182,13 +182,13 @@ Public Class ENESService
             Dim Matricula As New InovarRecorrenteDAL.DAL.Matricula(IDMatricula)
 
             Dim escalaoAse As String = Matricula.EscalaoAse
-            Dim ascEscKOs As String = "N"
+            Dim letraEscalao As String = "N"
             ' Only these exact, case-sensitive values map to A or B. Anything else, including an
             ' empty or missing level, exports "N".
-            If {"A", "POPHA", "POPH A"}.Contains(escalaoAse) Then ascEscKOs = "A"
-            If {"B", "POPHB", "POPH B"}.Contains(escalaoAse) Then ascEscKOs = "B"
+            If {"A", "POPHA", "POPH A"}.Contains(escalaoAse) Then letraEscalao = "A"
+            If {"B", "POPHB", "POPH B"}.Contains(escalaoAse) Then letraEscalao = "B"
 
-            Dim escalao As String = Left(ascEscKOs, 1).PadRight(1, " ")
+            Dim escalao As String = Left(letraEscalao, 1).PadRight(1, " ")
 
             'Gerar o Registo!
             csv.Add(outDocIdent & outTipoDocIdent & tipoDocIdent & nomeCompleto & dT_Nasc & sexo &
