@@ -71,8 +71,8 @@ Namespace Services
             'Listagem de Alunos na turma de uma determinada disciplina do professor
 
             Dim q As New SqlQuery
-            Dim aest As DAL.Turma
-            Dim aest2 As Entidade
+            Dim objTurma As DAL.Turma
+            Dim aluno As Entidade
             Dim IDGrupoOpcaoDisciplinar As Integer
             Dim IDSituacao As Integer
             Dim Resultados As DataSet
@@ -121,22 +121,22 @@ Namespace Services
 
             ' The class is loaded once, and its Fk_Ano is used for every student's situation
             ' lookup.
-            aest = New DAL.Turma(IDTurma)
+            objTurma = New DAL.Turma(IDTurma)
 
             Resultados = q.ExecuteDataSet()
 
             For Each row As DataRow In Resultados.Tables(0).Rows
                 ' Each student row loads its own Entidade to supply name, age and process number.
-                aest2 = New Entidade
+                aluno = New Entidade
 
-                aest2.LoadAluno(CInt(row("IDAluno")))
+                aluno.LoadAluno(CInt(row("IDAluno")))
 
                 ' 0 is the fallback when the row has no option group.
                 IDGrupoOpcaoDisciplinar = row.Try(DAL.MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, 0)
 
                 ' A nonzero module situation overrides the enrolment line's abbreviation. 0 keeps
                 ' the abbreviation from the query.
-                IDSituacao = SituacaoModuloService.GetSitacao(CInt(row("IDAluno")), IDDisciplina, IDGrupoOpcaoDisciplinar, aest.Fk_Ano, periodo)
+                IDSituacao = SituacaoModuloService.GetSitacao(CInt(row("IDAluno")), IDDisciplina, IDGrupoOpcaoDisciplinar, objTurma.Fk_Ano, periodo)
 
                 SituacaoAbreviatura = CStr(row("Situacao"))
 
@@ -145,7 +145,7 @@ Namespace Services
                 End If
 
                 AlunosComActividadeProfessor.Add(New DTOAlunosDaDisciplinaDoProfessor(CInt(row("NumeroOrdem")), CInt(row("IDAluno")), _
-                                                                         aest2.Nome, aest2.Idade, SituacaoAbreviatura, aest2.Processo, CInt(row("IDMatricula")), CInt(row("IDLinhaMatricula")), CInt(row("NumeroTurno"))))
+                                                                         aluno.Nome, aluno.Idade, SituacaoAbreviatura, aluno.Processo, CInt(row("IDMatricula")), CInt(row("IDLinhaMatricula")), CInt(row("NumeroTurno"))))
             Next
 
             Return AlunosComActividadeProfessor
