@@ -76,15 +76,15 @@ Partial Public Class ImpressoesServicesNew
                 Dim fkano = drs.First().Try(Of Integer)(Turma.Columns.Fk_Ano, 0)
                 ' Testar se no periodo em exame tinha módulos
 
-                Dim modstaring = SituacaoModuloService.GetSitacao(alunoadm.Key, discip.Pk_Disciplina, grupodisciplinar, fkano, periodo)
+                Dim idSituacaoModulo = SituacaoModuloService.GetSitacao(alunoadm.Key, discip.Pk_Disciplina, grupodisciplinar, fkano, periodo)
                 ' A nonzero result from GetSitacao replaces the enrolment line's status in the
                 ' printed text. Only a zero result falls back to the Fk_SituacaoMatricula of the
                 ' enrolment row.
-                If modstaring = 0 Then
+                If idSituacaoModulo = 0 Then
                     Dim fksituacao = drs(0).Try(Of Integer)(LinhaMatricula.Columns.Fk_SituacaoMatricula, 0)
                     turmaTexto = String.Concat(drs(0).Try(Of String)("Designacao", ""), "##", sitmat.Find(Function(x) x.Pk_SituacaoMatricula = fksituacao).Descricao)
                 Else
-                    turmaTexto = String.Concat(drs(0).Try(Of String)("Designacao", ""), "##", sitmat.Find(Function(x) x.Pk_SituacaoMatricula = modstaring).Descricao)
+                    turmaTexto = String.Concat(drs(0).Try(Of String)("Designacao", ""), "##", sitmat.Find(Function(x) x.Pk_SituacaoMatricula = idSituacaoModulo).Descricao)
                 End If
             End If
 
