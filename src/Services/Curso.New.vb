@@ -47,18 +47,18 @@ Public Class CursoServiceNew
         ' at it.
         cursoNP.Save()
         Dim BatchDistCurric As DistribuicaoCurricularCollection = New DistribuicaoCurricularCollection()
-        Dim BatchMdulloDisc As ModuloDisciplinaCollection = New ModuloDisciplinaCollection()
-        For Each mataO In lMatrizOf
-            Dim idMatrizTemp As Integer = mataO.Pk_MatrizCurricular
+        Dim BatchModuloDisc As ModuloDisciplinaCollection = New ModuloDisciplinaCollection()
+        For Each matrizOf In lMatrizOf
+            Dim idMatrizTemp As Integer = matrizOf.Pk_MatrizCurricular
 
             Dim MatrizNP As MatrizCurricular = New MatrizCurricular()
-            MatrizNP.CargaHorariaTotal = mataO.CargaHorariaTotal
+            MatrizNP.CargaHorariaTotal = matrizOf.CargaHorariaTotal
             MatrizNP.Fk_Curso = cursoNP.Pk_Curso
-            MatrizNP.Fk_Disciplina = mataO.Fk_Disciplina
-            MatrizNP.Fk_GrupoOpcaoDisciplinar = mataO.Fk_GrupoOpcaoDisciplinar
-            MatrizNP.Fk_TipoAvaliacao = mataO.Fk_TipoAvaliacao
-            MatrizNP.Ordem = mataO.Ordem
-            MatrizNP.TemAvaliacaoExterna = mataO.TemAvaliacaoExterna
+            MatrizNP.Fk_Disciplina = matrizOf.Fk_Disciplina
+            MatrizNP.Fk_GrupoOpcaoDisciplinar = matrizOf.Fk_GrupoOpcaoDisciplinar
+            MatrizNP.Fk_TipoAvaliacao = matrizOf.Fk_TipoAvaliacao
+            MatrizNP.Ordem = matrizOf.Ordem
+            MatrizNP.TemAvaliacaoExterna = matrizOf.TemAvaliacaoExterna
             ' Must stay True, because DaListaCursos only returns matrices whose MatrizOficial is
             ' non-zero.
             MatrizNP.MatrizOficial = True
@@ -82,15 +82,15 @@ Public Class CursoServiceNew
             ' Every copied matrix is linked to module ids 1 through 9, the same set that
             ' GuardaNovasDisciplinasCurso and CriaCursoNP use.
             For modInt As Integer = 1 To 9 Step 1
-                Dim mdullo As ModuloDisciplina = New ModuloDisciplina()
-                mdullo.Fk_MatrizCurricular = MatrizNP.Pk_MatrizCurricular
-                mdullo.Fk_ModuloCurricular = modInt
-                BatchMdulloDisc.Add(mdullo)
+                Dim modulo As ModuloDisciplina = New ModuloDisciplina()
+                modulo.Fk_MatrizCurricular = MatrizNP.Pk_MatrizCurricular
+                modulo.Fk_ModuloCurricular = modInt
+                BatchModuloDisc.Add(modulo)
             Next
 
         Next
         BatchDistCurric.BatchSave()
-        BatchMdulloDisc.BatchSave()
+        BatchModuloDisc.BatchSave()
 
         Return cursoNP
     End Function
@@ -278,10 +278,10 @@ Public Class CursoServiceNew
             Next
 
             For modInt As Integer = 1 To 9 Step 1
-                Dim mdullo As ModuloDisciplina = New ModuloDisciplina()
-                mdullo.Fk_MatrizCurricular = matriz.Pk_MatrizCurricular
-                mdullo.Fk_ModuloCurricular = modInt
-                mdullo.Save()
+                Dim modulo As ModuloDisciplina = New ModuloDisciplina()
+                modulo.Fk_MatrizCurricular = matriz.Pk_MatrizCurricular
+                modulo.Fk_ModuloCurricular = modInt
+                modulo.Save()
             Next
         Next
 
@@ -302,8 +302,7 @@ Public Class CursoServiceNew
     ''' the class has no offer.
     ''' </summary>
     Public Function DaCursoDaTurma(idTurma As Integer) As Curso
-        Dim vRet As Curso = DB.Select().From(Curso.Schema).InnerJoin(MatrizCurricular.Fk_CursoColumn, Curso.Pk_CursoColumn).InnerJoin(OfertaCurricular.Fk_MatrizCurricularColumn, MatrizCurricular.Pk_MatrizCurricularColumn).Where(OfertaCurricular.Columns.Fk_Turma).IsEqualTo(idTurma).ExecuteAsCollection(Of CursoCollection)().FirstOrDefault()
-        Return vRet
+        Return DB.Select().From(Curso.Schema).InnerJoin(MatrizCurricular.Fk_CursoColumn, Curso.Pk_CursoColumn).InnerJoin(OfertaCurricular.Fk_MatrizCurricularColumn, MatrizCurricular.Pk_MatrizCurricularColumn).Where(OfertaCurricular.Columns.Fk_Turma).IsEqualTo(idTurma).ExecuteAsCollection(Of CursoCollection)().FirstOrDefault()
     End Function
 
     ''' <summary>
@@ -355,7 +354,7 @@ Public Class CursoServiceNew
 
         cursoNP.Save()
         Dim BatchDistCurric As DistribuicaoCurricularCollection = New DistribuicaoCurricularCollection()
-        Dim BatchMdulloDisc As ModuloDisciplinaCollection = New ModuloDisciplinaCollection()
+        Dim BatchModuloDisc As ModuloDisciplinaCollection = New ModuloDisciplinaCollection()
         For Each discip In listaDisciplinas
             Dim MatrizNP As MatrizCurricular = New MatrizCurricular()
             MatrizNP.CargaHorariaTotal = 3
@@ -380,16 +379,16 @@ Public Class CursoServiceNew
             Next
 
             For modInt As Integer = 1 To 9 Step 1
-                Dim mdullo As ModuloDisciplina = New ModuloDisciplina()
-                mdullo.Fk_MatrizCurricular = MatrizNP.Pk_MatrizCurricular
-                mdullo.Fk_ModuloCurricular = modInt
-                BatchMdulloDisc.Add(mdullo)
+                Dim modulo As ModuloDisciplina = New ModuloDisciplina()
+                modulo.Fk_MatrizCurricular = MatrizNP.Pk_MatrizCurricular
+                modulo.Fk_ModuloCurricular = modInt
+                BatchModuloDisc.Add(modulo)
             Next
 
         Next
 
         BatchDistCurric.BatchSave()
-        BatchMdulloDisc.BatchSave()
+        BatchModuloDisc.BatchSave()
         Return cursoNP
     End Function
 
