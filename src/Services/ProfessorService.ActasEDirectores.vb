@@ -117,13 +117,13 @@ Namespace Services
                 acto.OrdemTrabalhos = ot.Descricao
                 acto.Save()
             Next
-            Dim esto As EquipaPedagogicaActasOutrosElemento
-            For Each estot As DALDTOs.DTOActasOutrosElementos In ListaOutros
-                esto = New EquipaPedagogicaActasOutrosElemento(estot.PK_EquipaPedagogicaActasOutrosElementos)
-                esto.Fk_EquipaPedagogicaActas = act.Pk_EquipaPedagogicaActas
-                esto.Disciplina = estot.Disciplina
-                esto.Professor = estot.Professor
-                esto.Save()
+            Dim outroElemento As EquipaPedagogicaActasOutrosElemento
+            For Each dtoOutro As DALDTOs.DTOActasOutrosElementos In ListaOutros
+                outroElemento = New EquipaPedagogicaActasOutrosElemento(dtoOutro.PK_EquipaPedagogicaActasOutrosElementos)
+                outroElemento.Fk_EquipaPedagogicaActas = act.Pk_EquipaPedagogicaActas
+                outroElemento.Disciplina = dtoOutro.Disciplina
+                outroElemento.Professor = dtoOutro.Professor
+                outroElemento.Save()
             Next
 
         End Sub
