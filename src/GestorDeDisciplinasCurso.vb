@@ -24,31 +24,30 @@ Public Class GestorDeDisciplinasCurso
 
             If i.MatrizOficial = False Then Continue For
 
-            Dim i2 = i
-            Dim i3 = ldiscOferta.Find(Function(x) x.Pk_Disciplina = i2.Fk_Disciplina)
-            Dim dfoc = lDistCurDetail.FindAll(Function(x) x.Fk_MatrizCurricular = i2.Pk_MatrizCurricular)
+            Dim disciplina = ldiscOferta.Find(Function(x) x.Pk_Disciplina = i.Fk_Disciplina)
+            Dim distribuicoes = lDistCurDetail.FindAll(Function(x) x.Fk_MatrizCurricular = i.Pk_MatrizCurricular)
 
             ' "--" means no load, either because there is no row for that year or because its
             ' maximum is 0. For example, rows Ano 1 = 4 and Ano 3 = 0 give "4", "--", "--".
-            Dim ano10 = "--"
-            Dim ano11 = "--"
-            Dim ano12 = "--"
+            Dim carga10 = "--"
+            Dim carga11 = "--"
+            Dim carga12 = "--"
 
-            For Each dl As DistribuicaoCurricular In dfoc
+            For Each dl As DistribuicaoCurricular In distribuicoes
 
                 ' Ano values 1, 2 and 3 fill carga10, carga11 and carga12, and any other value is
                 ' ignored. If two rows share a year, the later one wins.
                 Select Case dl.Ano
                     Case 1
-                        ano10 = If(dl.CargaHorariaMaxima = 0, "--", dl.CargaHorariaMaxima.ToString)
+                        carga10 = If(dl.CargaHorariaMaxima = 0, "--", dl.CargaHorariaMaxima.ToString)
                     Case 2
-                        ano11 = If(dl.CargaHorariaMaxima = 0, "--", dl.CargaHorariaMaxima.ToString)
+                        carga11 = If(dl.CargaHorariaMaxima = 0, "--", dl.CargaHorariaMaxima.ToString)
                     Case 3
-                        ano12 = If(dl.CargaHorariaMaxima = 0, "--", dl.CargaHorariaMaxima.ToString)
+                        carga12 = If(dl.CargaHorariaMaxima = 0, "--", dl.CargaHorariaMaxima.ToString)
                 End Select
 
             Next
-            saida.Add(New DisciplinaCurso With {.idMatriz = i.Pk_MatrizCurricular, .idDisciplina = i.Fk_Disciplina, .idGrupo = i.Fk_GrupoOpcaoDisciplinar, .disciplina = i3.NomeExtenso, .ativa = i.Ativo, .ordem = i.Ordem, .carga10 = ano10, .carga11 = ano11, .carga12 = ano12})
+            saida.Add(New DisciplinaCurso With {.idMatriz = i.Pk_MatrizCurricular, .idDisciplina = i.Fk_Disciplina, .idGrupo = i.Fk_GrupoOpcaoDisciplinar, .disciplina = disciplina.NomeExtenso, .ativa = i.Ativo, .ordem = i.Ordem, .carga10 = carga10, .carga11 = carga11, .carga12 = carga12})
         Next
         Return saida
     End Function
