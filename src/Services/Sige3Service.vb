@@ -492,8 +492,8 @@ Public Class Sige3Service
             End If
 
         Next
-        For Each Smy As WSRegimeEnsino In ws.GetAllRegimeEnsino
-            mysistema = Smy
+        For Each regime As WSRegimeEnsino In ws.GetAllRegimeEnsino
+            mysistema = regime
             Exit For
         Next
         Return mysistema
@@ -521,20 +521,20 @@ Public Class Sige3Service
         End If
         Select Case UCase(Trim(Escalao))
             Case "A", "B", "C", "POPHA", "POPHB", "POPH A", "POPH B"
-                Dim varel_esc As String
+                Dim nomeEscalaoSige As String
                 For Each EscS As WSEscalao In Me.EscaloesSige
                     ' Remote names are compared with "Escalão"/"Escalao" removed and trimmed, so
                     ' "Escalão A" becomes "A" and matches a local "A".
-                    varel_esc = Trim(Replace(Replace(EscS.Nome, "Escalão", ""), "Escalao", ""))
-                    If UCase(varel_esc) = UCase(Trim(Escalao)) Then
+                    nomeEscalaoSige = Trim(Replace(Replace(EscS.Nome, "Escalão", ""), "Escalao", ""))
+                    If UCase(nomeEscalaoSige) = UCase(Trim(Escalao)) Then
                         Return EscS
                     End If
                 Next
             Case Else
-                Dim varel_esc As String
+                Dim nomeEscalaoSige As String
                 For Each EscS As WSEscalao In Me.EscaloesSige
-                    varel_esc = Trim(Replace(Replace(EscS.Nome, "Escalão", ""), "Escalao", ""))
-                    If (UCase(varel_esc) = "NORMAL" Or UCase(varel_esc) = "ORDINÁRIO" Or UCase(varel_esc) = "ORDINARIO") And EscS.ID = IDEscalaoNormalSIGE3 Then
+                    nomeEscalaoSige = Trim(Replace(Replace(EscS.Nome, "Escalão", ""), "Escalao", ""))
+                    If (UCase(nomeEscalaoSige) = "NORMAL" Or UCase(nomeEscalaoSige) = "ORDINÁRIO" Or UCase(nomeEscalaoSige) = "ORDINARIO") And EscS.ID = IDEscalaoNormalSIGE3 Then
                         Return EscS
                     End If
                 Next
