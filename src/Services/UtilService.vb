@@ -1188,9 +1188,9 @@ Public Class UtilService
         Dim hora_Temp = Trim(hora_)
 
         Dim separador As String = ":"
-        Dim tests = Trim(hora_Temp).Where(Function(x) Not IsNumeric(x))
-        If tests.Count > 0 Then
-            Dim separadorInvalido As Char = tests(0)
+        Dim naoDigitos = Trim(hora_Temp).Where(Function(x) Not IsNumeric(x))
+        If naoDigitos.Count > 0 Then
+            Dim separadorInvalido As Char = naoDigitos(0)
             separador = separadorInvalido.ToString
         End If
         Dim horas = Split(hora_Temp, separador)
