@@ -311,26 +311,26 @@ Namespace Services
         End Function
 
         Public Sub GravaVacinas(ByVal Lista As List(Of DTOAlunoVacinas), ByVal PKAluno As Integer)
-            For Each Dr As DTOAlunoVacinas In Lista
-                Dim Ent As New BoletimVacina(Dr.PK_BoletimVacinas)
-                Ent.Id_Aluno = PKAluno
-                Ent.Id_Vacina = Dr.FK_Vacina
+            For Each vacina As DTOAlunoVacinas In Lista
+                Dim boletim As New BoletimVacina(vacina.PK_BoletimVacinas)
+                boletim.Id_Aluno = PKAluno
+                boletim.Id_Vacina = vacina.FK_Vacina
                 ' "  -  -" is what an empty masked date field sends. Both that and blank text
                 ' clear the stored date instead of parsing.
-                If Dr.DataTexto = "  -  -" Or Trim(Dr.DataTexto) = "" Then
-                    Ent.Ultima_DoseHasValue = False
+                If vacina.DataTexto = "  -  -" Or Trim(vacina.DataTexto) = "" Then
+                    boletim.Ultima_DoseHasValue = False
                 Else
-                    Ent.Ultima_Dose = UtilService.CDateMinha(Dr.DataTexto)
+                    boletim.Ultima_Dose = UtilService.CDateMinha(vacina.DataTexto)
                 End If
-                If Dr.ProximaDoseTexto = "  -  -" Or Trim(Dr.ProximaDoseTexto) = "" Then
-                    Ent.Proxima_DoseHasValue = False
+                If vacina.ProximaDoseTexto = "  -  -" Or Trim(vacina.ProximaDoseTexto) = "" Then
+                    boletim.Proxima_DoseHasValue = False
                 Else
-                    Ent.Proxima_Dose = UtilService.CDateMinha(Dr.ProximaDoseTexto)
+                    boletim.Proxima_Dose = UtilService.CDateMinha(vacina.ProximaDoseTexto)
                 End If
 
                 ' Each row is saved on its own. If an exception occurs partway through, the
                 ' earlier rows stay saved.
-                Ent.Save()
+                boletim.Save()
             Next
         End Sub
 #End Region
