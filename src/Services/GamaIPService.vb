@@ -51,8 +51,8 @@ Public Class GamaIPService
         Dim Lista As List(Of DTOGamaIP) = DaListaGamasIP(IDEscola)
         For Each GAMA As DTOGamaIP In Lista
             If Not PrefixoCorresponde(Convert.ToString(GAMA.Endereco_ParteI_II_III), Octetos) Then Continue For
-            Dim De As Integer = CInt(GAMA.Endereco_De)
-            Dim Ate As Integer = CInt(GAMA.Endereco_Ate)
+            Dim De As Integer = GAMA.Endereco_De
+            Dim Ate As Integer = GAMA.Endereco_Ate
             ' A range with De greater than Ate can never match.
             If Octetos(3) >= De AndAlso Octetos(3) <= Ate Then
                 VerificaIPDentroDaGamaPrevista = True

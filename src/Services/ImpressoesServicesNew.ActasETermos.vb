@@ -238,9 +238,9 @@ Namespace Services
                 (New HabilitacoesRecorrenteDisciplinaCollection).Where(HabilitacoesRecorrenteDisciplina.Columns.Fk_HabilitacoesRecorrente,
                     idHab).Load.GetList).ToList
             Dim disciplinasId = (From d In disciplinaLista
-                              Select CInt(d.Fk_Disciplina)).Distinct()
+                              Select d.Fk_Disciplina).Distinct()
             Dim hrdIds = (From d In disciplinaLista
-                        Select CInt(d.Pk_HabilitacoesRecorrenteDisciplinas)).Distinct()
+                        Select d.Pk_HabilitacoesRecorrenteDisciplinas).Distinct()
             ' Rows follow the curricular order of the qualification's course. A discipline absent
             ' from that course's matrix produces no terms.
             Dim disciplinasDados = (DB.Select(Disciplina.Columns.Pk_Disciplina,
@@ -281,7 +281,7 @@ Namespace Services
                     ' Every module row repeats the discipline's final grade, term number and
                     ' module count, so the printed sheet can group rows by term. With comEq every
                     ' module grade gets " (Equi.)" appended.
-                    dtTermos.Rows.Add(aluno.Nome, aluno.NumeroProcesso, nomeDisciplina, "Módulo " & hrdm.Fk_Modulo, us.IfZeroReturnVal(CInt(hrdm.Nota), "--") & If(comEq, " (Equi.)", ""), us.IfZeroReturnVal(CInt(hrd.ClassificacaoFinal), "--"), us.IfDefaultDataReturnVal(hrdm.DataNota, ""), termCount, hrdms.Count)
+                    dtTermos.Rows.Add(aluno.Nome, aluno.NumeroProcesso, nomeDisciplina, "Módulo " & hrdm.Fk_Modulo, us.IfZeroReturnVal(hrdm.Nota, "--") & If(comEq, " (Equi.)", ""), us.IfZeroReturnVal(hrd.ClassificacaoFinal, "--"), us.IfDefaultDataReturnVal(hrdm.DataNota, ""), termCount, hrdms.Count)
                 Next
                 termCount += 1
             Next

@@ -40,7 +40,7 @@ Namespace Services
 
                 For Each notificacoesCorpoRow As NotificacaoProfessor In notificacoesCorpoTemp
                     Dim listaAnexos As DALIMAGENS.AnexosNotificacoesProfessoreCollection = (New DALIMAGENS.AnexosNotificacoesProfessoreCollection).Where(DALIMAGENS.AnexosNotificacoesProfessore.Columns.Fk_NotificacaoProfessor, notificacoesCorpoRow.Pk_NotificacaoProfessor).Load
-                    lstTemp.Add(New DTONotificacoes(notificacoesCorpoRow.Pk_NotificacaoProfessor, CType(notificacoesCorpoRow.Fk_ProfessorAlunos, Integer), CType(notificacoesCorpoRow.Fk_ProfessorProfissional, Integer), notificacoesCorpoRow.Data, "R", listaAnexos.Count > 0, notificacoesCorpoRow.Assunto, notificacoesCorpoRow.Notificacao, notificacoesCorpoRow.Hora))
+                    lstTemp.Add(New DTONotificacoes(notificacoesCorpoRow.Pk_NotificacaoProfessor, notificacoesCorpoRow.Fk_ProfessorAlunos, notificacoesCorpoRow.Fk_ProfessorProfissional, notificacoesCorpoRow.Data, "R", listaAnexos.Count > 0, notificacoesCorpoRow.Assunto, notificacoesCorpoRow.Notificacao, notificacoesCorpoRow.Hora))
                 Next
 
                 retVal.Add(New DTONotificacaoProfessor(idProfessor, idProfessorProfissional, data, "R", lstTemp))
