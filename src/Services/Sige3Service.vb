@@ -33,7 +33,7 @@ Public Class Sige3Service
         Return InStr(Versao, ".35.", CompareMethod.Text) = 0
     End Function
 
-    Private Shared Sub FechaWs(ByVal ws As SIGE3WebServiceSoapClient)
+    Friend Shared Sub FechaWs(ByVal ws As SIGE3WebServiceSoapClient)
         If ws.State = System.ServiceModel.CommunicationState.Faulted Then
             ws.Abort()
         Else

@@ -34,18 +34,6 @@ Namespace Services
         Dim TurmasSige As List(Of WSTurma)
         Dim EscaloesSige As List(Of WSEscalao)
 
-        Private Sub FechaCliente(ByVal ws As SIGE3WebServiceSoapClient)
-            Try
-                If ws.State = CommunicationState.Faulted Then
-                    ws.Abort()
-                Else
-                    ws.Close()
-                End If
-            Catch ex As Exception
-                ws.Abort()
-            End Try
-        End Sub
-
         ''' <summary>
         ''' Any error while updating the key is swallowed so one student does not stop the run.
         ''' </summary>
@@ -319,7 +307,7 @@ Namespace Services
                 Return False
             End If
             Finally
-                FechaCliente(ws)
+                Sige3Service.FechaWs(ws)
             End Try
 
         End Function
@@ -451,7 +439,7 @@ Namespace Services
 
             Return nrcreatedusers
             Finally
-                FechaCliente(ws)
+                Sige3Service.FechaWs(ws)
             End Try
 
         End Function
@@ -658,7 +646,7 @@ Namespace Services
 
             Return i
             Finally
-                FechaCliente(ws)
+                Sige3Service.FechaWs(ws)
             End Try
 
         End Function
@@ -684,7 +672,7 @@ Namespace Services
             Catch ex As Exception
                 Return False
             Finally
-                FechaCliente(ws)
+                Sige3Service.FechaWs(ws)
             End Try
 
         End Function
