@@ -13,7 +13,6 @@ Imports InovarMais.Core.Extensions.Collections
 Imports RecorrenteService.Services.Classes
 Imports InovarServices.Utils
 Imports System.Transactions
-Imports System.Globalization
 Imports RecorrenteService.Services.Utils.RelatoriosNew
 Imports InovarMais.Core.Extensions.Strings
 Imports InovarRecorrenteDAL.ItemsDAL
@@ -238,7 +237,7 @@ Partial Public Class ImpressoesServicesNew
             .InnerJoin(LinhaMatriculaFaltum.Fk_LinhaMatriculaColumn, LinhaMatricula.Pk_LinhaMatriculaColumn) _
             .InnerJoin(TempoTipoFaltum.Fk_LinhaMatriculaFaltaColumn, LinhaMatriculaFaltum.Pk_LinhaMatriculaFaltaColumn).BuildSqlStatement() _
          & $" Where {LinhaMatricula.Columns.Fk_Matricula} IN {UtilService.BuildIN(DistinctMatriculas, "")}" _
-         & $" AND {LinhaMatriculaFaltum.Columns.DataFalta} >= CONVERT(DATETIME, '{inicio.ToString("dd-MM-yyyy", CultureInfo.InvariantCulture)}', 105) AND {LinhaMatriculaFaltum.Columns.DataFalta} <= CONVERT(DATETIME, '{fim.ToString("dd-MM-yyyy", CultureInfo.InvariantCulture)}', 105) AND {TempoTipoFaltum.Columns.Fk_TipoFalta} IN (1, 4)" _
+         & $" AND {LinhaMatriculaFaltum.Columns.DataFalta} >= CONVERT(DATETIME, '{inicio.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture)}', 105) AND {LinhaMatriculaFaltum.Columns.DataFalta} <= CONVERT(DATETIME, '{fim.ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture)}', 105) AND {TempoTipoFaltum.Columns.Fk_TipoFalta} IN (1, 4)" _
          & $" GROUP BY {LinhaMatricula.Columns.Pk_LinhaMatricula}, {TempoTipoFaltum.Columns.Fk_TipoFalta}"
 
         ' Obtem as faltas da grelha de matricula
