@@ -283,7 +283,9 @@ Public Class UtilizadoresService
     End Sub
 
     Public Function checkUtilizadorInovar(ByVal Login As String, ByVal Passw As String) As Boolean
-        If (UCase(Login) = "INOVAR" And UCase(Passw) = "PASSWORD_PLACEHOLDER") Then
+        ' The support account's password is the setting PasswordSuporteInovar, compared as typed; with no setting, no password matches.
+        Dim passSuporte As String = System.Configuration.ConfigurationManager.AppSettings("PasswordSuporteInovar")
+        If (UCase(Login) = "INOVAR" And Not String.IsNullOrEmpty(passSuporte) And Passw = passSuporte) Then
             Return True
         Else
             Return False

@@ -22,17 +22,18 @@ Public Class UtilizadoresTests
     Public Sub J88_ImportsIdentityTeachersAsUsersWithTheirBasicSchoolLogin()
         Database.Exec("INSERT INTO UtilizadoresMaisPermissoes.Utilizador (PK_Utilizador, Login, Password, Email) VALUES (808801, 'U8-ana.l', 'U8-segredo', 'x@u8.pt')")
         Database.Exec("INSERT INTO D_Professor (PK_Professor, Nome, NomeReduzido, NumeroContribuinte, Email, NumID, Apagado) VALUES (808801, 'U8-Ana d''Lopes', 'U8-Ana', '808800001', 'ana@u8.pt', '8801', 0), " &
-                      "(808802, 'U8-Eva', 'U8-E', '808800002', '', '8802', 0), (808803, 'U8-Rui', 'U8-R', '808800003', '', '8803', 0), (808804, 'U8-Apagado', 'U8-A', '808800004', '', '8804', 1)")
+                      "(808802, 'U8-Eva', 'U8-E', '808800002', '', '8802', 0), (808803, 'U8-Rui', 'U8-R', '808800003', '', '8803', 0), (808804, 'U8-Apagado', 'U8-A', '808800004', '', '8804', 1), (808805, 'U8-Zita', 'U8-Z', '808800002', '', '8805', 0)")
         Database.Exec("INSERT INTO D_LigacaoUtilizadorProfessor (FK_Professor, FK_Utilizador) VALUES (808801, 808801)")
         Database.Exec("INSERT INTO P_Professor (Nome, NumeroContribuinte) VALUES ('U8-Rui', '808800003')")
 
         Assert.EndsWith("#", New ImpProfessores().ImportDocentesAlunosParaProfissional("808800002"))
         Dim u = Database.Query("SELECT u.Login, u.Password, u.Email, u.NomeUtilizador, e.FK_Perfil FROM P_Professor p JOIN RM_Utilizador u ON u.FK_Professor = p.PK_Professor " &
                                "LEFT JOIN RM_UtilizadorEmPerfil e ON e.FK_Utilizador = u.PK_Utilizador WHERE p.NumeroContribuinte LIKE '8088%' ORDER BY p.Nome")
-        ' Ana keeps her basic-school login; Eva, whose tax number is the school's, gets her ID and tax numbers; Rui was there; the deleted one is left.
+        ' Ana keeps her basic-school login; Eva and Zita, whose tax number is the school's, get their ID and tax numbers; Rui was there; the deleted one is left.
         Assert.Equal({"U8-ana.l", "U8-segredo", "ana@u8.pt", "U8-Ana d Lopes", "2"}, u.Rows(0).ItemArray.Select(Function(v) CStr(v)))
         Assert.Equal({"8802", "808800002", "no.email@nowhere.com", "U8-Eva", "2"}, u.Rows(1).ItemArray.Select(Function(v) CStr(v)))
-        Assert.Equal(2, u.Rows.Count)
+        Assert.Equal({"8805", "808800002", "no.email@nowhere.com", "U8-Zita", "2"}, u.Rows(2).ItemArray.Select(Function(v) CStr(v)))
+        Assert.Equal(3, u.Rows.Count)
     End Sub
 
     <Fact>
@@ -118,7 +119,9 @@ Public Class UtilizadoresTests
 
     <Fact>
     Public Sub J86_SupportLoginCheck()
-        Assert.True(New UtilizadoresService().checkUtilizadorInovar("inovar", "password_placeholder"))
+        ' The password is the setting PasswordSuporteInovar, case and all.
+        Assert.True(New UtilizadoresService().checkUtilizadorInovar("inovar", "PASSWORD_PLACEHOLDER"))
+        Assert.False(New UtilizadoresService().checkUtilizadorInovar("INOVAR", "password_placeholder"))
         Assert.False(New UtilizadoresService().checkUtilizadorInovar("U8-inovar", "PASSWORD_PLACEHOLDER"))
         Assert.False(New UtilizadoresService().checkUtilizadorInovar("INOVAR", "outra"))
         ' The Membership-era class compares a SHA-256 hash with a redacted constant: no password matches it.
