@@ -143,7 +143,7 @@ Namespace Services
 
                     ' With ActaDireccaoTurma the key pairs discipline and teacher name, so a
                     ' teacher is listed once per discipline. Otherwise the key is the name alone,
-                    ' and a teacher is listed once, under the discipline of their first row in
+                    ' and a teacher is listed once, under the discipline of their first active row in
                     ' Ordem order.
                     If ActaDireccaoTurma Then
                         ProfKey = CStr(dataRowP("IDDisciplina")) & "#" & prof.Nome
@@ -155,10 +155,9 @@ Namespace Services
                         If CBool(dataRowP("ProfessorActivo")) Then
                             dt.Rows.Add(dataRowP("Nome"), prof.Nome, "")
                             dt.AcceptChanges()
+                            ProfJaInseridos.Add(ProfKey)
                         End If
                     End If
-
-                    ProfJaInseridos.Add(ProfKey)
                 Next
 
                 ' Other members are appended after the teachers, sorted by their Disciplina

@@ -505,12 +505,14 @@ Public Class ImpressoesTests
     Public Sub ActaDeCursoListaProfessoresDoCursoUmaVez()
         Actas()
         DadosImpressoes.Turma(606061, 2604, "I6-K") : DadosImpressoes.Oferta(606063, 606061, 606060) : DadosImpressoes.ProfessorTurno(606064, 606063, 606062)
+        ' Rui's first row (I6-J's Biologia) is inactive; his active row in I6-K's Biologia still lists him.
+        DadosImpressoes.Oferta(606064, 606061, 606061, 60, 3) : DadosImpressoes.ProfessorTurno(606065, 606064, 606061)
         Database.Exec("INSERT INTO M_ActasDireccaoCurso (PK_ActaDireccaoCurso, FK_Curso, Acta) VALUES (606060, 606060, 'I6-Acta do curso')")
         DadosImpressoes.Novo("M_ActasDireccaoCursoOrdemTrabalhos (PK_ActaDireccaoCursoOrdemTrabalhos, FK_ActaDireccaoCurso, OrdemTrabalhos)", 606060, "I6-Ponto C")
 
         Dim presentes = imp.ImprimirActas(606060, 606060, False, False, False)
 
-        Assert.Equal({"I6-Artes|I6-Prof Ana|I6-Acta do curso", "I6-Artes|I6-Prof Eva|I6-Acta do curso"}, Linhas(presentes, "Disciplina", "Docente", "AssuntosDeliberacoes").OrderBy(Function(x) x).ToArray())
+        Assert.Equal({"I6-Artes|I6-Prof Ana|I6-Acta do curso", "I6-Artes|I6-Prof Eva|I6-Acta do curso", "I6-Biologia|I6-Prof Rui|I6-Acta do curso"}, Linhas(presentes, "Disciplina", "Docente", "AssuntosDeliberacoes").OrderBy(Function(x) x).ToArray())
         Assert.Equal({"|I6-Ponto C"}, Linhas(imp.ImprimirActas(606060, 0, True, False, False), "NumeroPonto", "DescricaoPonto"))
     End Sub
 
