@@ -278,7 +278,7 @@ Public Class MatriculaService
                 cod = Mid(codFreguesia, 1, 4)
                 dist = Mid(codFreguesia, 1, 2)
                 novoEE.Fk_Concelho = uts.DaIDConcelho(cod)
-                novoEE.Fk_Distrito = uts.DaIDFreguesia(codFreguesia)
+                novoEE.Fk_Distrito = uts.DaIDDistrito(dist)
             End If
 
             ' These defaults (0 and the student's Id_Naturalidade) differ from the ones in
@@ -489,7 +489,7 @@ Public Class MatriculaService
                     cod = Mid(codFreguesia, 1, 4)
                     dist = Mid(codFreguesia, 1, 2)
                     novoEE.Fk_Concelho = utsFreguesia.DaIDConcelho(cod)
-                    novoEE.Fk_Distrito = utsFreguesia.DaIDFreguesia(codFreguesia)
+                    novoEE.Fk_Distrito = utsFreguesia.DaIDDistrito(dist)
                 End If
                 novoEE.Fk_FormacaoProfissional = 13
                 novoEE.Fk_Freguesia = aluno.Id_Freguesia_Residencia

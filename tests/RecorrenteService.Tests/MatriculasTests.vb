@@ -69,6 +69,15 @@ Friend Class CenarioMatricula
                                      nome, processo, nome & " Mãe", nome & " Pai"))
     End Function
 
+    ''' <summary>Gives the student the parish Q40102 (municipality Q401, district Q4); returns the district's key.</summary>
+    Public Shared Function Freguesia(aluno As Integer) As Integer
+        Database.Exec("INSERT IGNORE INTO D_DistritosMISI (PK_DistritosMISI, CodDist) VALUES (404902, 'Q4')")
+        Database.Exec("INSERT IGNORE INTO D_ConcelhosMISI (PK_ConcelhosMISI, CodConc, Concelho) VALUES (404903, 'Q401', 'M4-Concelho')")
+        Database.Exec("INSERT IGNORE INTO D_FreguesiasMISI (PK_FreguesiasMISI, CodFreg, Freguesia) VALUES (404901, 'Q40102', 'M4-Freguesia')")
+        Database.Exec("UPDATE I_IdentAluno SET ID_Freguesia_Residencia = 404901 WHERE PK_IdentAluno = @p0", aluno)
+        Return 404902
+    End Function
+
     ''' <summary>Enrols the student in every subject of the class (situation 6), as the enrolment screen does.</summary>
     Public Function Matricula(aluno As Integer) As DTOMatriculaNew
         Dim srv As New MatriculaService
@@ -222,8 +231,11 @@ Public Class MatriculasTests
     Public Sub J48_DadosComplementaresDaMatricula()
         Dim c As New CenarioMatricula()
         Dim srv As New MatriculaService
+        Dim distrito = CenarioMatricula.Freguesia(c.AlunoA)
         Dim a = c.Matricula(c.AlunoA)
         Dim ee = CInt(CenarioMatricula.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", a.PK_Matricula))
+        ' The guardian made from the student's data takes the district and municipality of the student's parish.
+        Assert.Equal({distrito, 404903}, Database.Query("SELECT FK_Distrito, FK_Concelho FROM D_EncarregadoEducacao WHERE PK_EncarregadoEducacao = @p0", ee).Rows(0).ItemArray.Select(Function(v) CInt(v)).ToArray())
 
         srv.GravaDadosMatriculaEncEdu(a.PK_Matricula, 2, "M4-Maria", "M4-Rua 1", 0, "210000000", "910000000", "", "maria@m4.pt", 123456789, 620, 620, 0, 0, 0, 13, 9998, 8)
         Assert.Equal(ee, CenarioMatricula.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", a.PK_Matricula))
@@ -517,14 +529,15 @@ Public Class MatriculasTests
         Database.Exec("UPDATE D_EncarregadoEducacao e JOIN M_Matricula m ON m.EncarregadoEducacao = e.PK_EncarregadoEducacao SET e.Nome = 'M4-Pai' WHERE m.PK_Matricula = @p0", a.PK_Matricula)
         Dim srv As New MatriculaService
         Dim nomes As New List(Of String)
+        Dim distrito = CenarioMatricula.Freguesia(c.AlunoB)
         For Each aluno As Integer In {antes.AlunoA, c.AlunoB}
             Dim m = CInt(Database.Exec("INSERT INTO M_Matricula (FK_Aluno, EncarregadoEducacao) VALUES (@p0, 0)", aluno))
             Database.Exec("INSERT INTO M_LinhaMatricula (FK_Matricula, FK_OfertaTurno) VALUES (@p0, @p1)", m, c.Turno1(0))
             Dim ee = srv.TentaCriarEE(m, c.Ano)
             Assert.Equal(ee, CenarioMatricula.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", m))
-            nomes.Add(CenarioMatricula.Valor("SELECT CONCAT(Nome, ':', Tipo) FROM D_EncarregadoEducacao WHERE PK_EncarregadoEducacao = @p0", ee).ToString)
+            nomes.Add(CenarioMatricula.Valor("SELECT CONCAT(Nome, ':', Tipo, ':', IFNULL(FK_Distrito, 0)) FROM D_EncarregadoEducacao WHERE PK_EncarregadoEducacao = @p0", ee).ToString)
         Next
-        Assert.Equal({"M4-Pai:9", "M4-Alberto:9"}, nomes.ToArray())
+        Assert.Equal({"M4-Pai:9:0", "M4-Alberto:9:" & distrito}, nomes.ToArray())
     End Sub
 
     ''' <summary>J44 rules: an enrolment whose student is gone from the identification database is left out; the record's grade wins over the line's.</summary>
@@ -552,9 +565,14 @@ Public Class MatriculasTests
             Database.Exec("INSERT INTO M_LinhaMatricula (FK_Matricula, FK_OfertaTurno) VALUES (@p0, @p1)", m, c.Turno1(ms.Count Mod 2))
             ms.Add(m)
         Next
+        ' A student missing from the identification database gets no guardian of either kind.
+        Dim semIdent = CInt(Database.Exec("INSERT INTO M_Matricula (FK_Aluno, EncarregadoEducacao) VALUES (404998, 0)"))
+        Database.Exec("INSERT INTO M_LinhaMatricula (FK_Matricula, FK_OfertaTurno) VALUES (@p0, @p1)", semIdent, c.Turno1(0))
         Call New CriaEE().Run(c.Ano, CriaEE.TipoEE.pai)
+        Assert.Equal(0, CenarioMatricula.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", semIdent))
         Database.Exec("UPDATE M_Matricula SET EncarregadoEducacao = 0 WHERE PK_Matricula = @p0", ms(2))
         Call New CriaEE().Run(c.Ano, CriaEE.TipoEE.proprio)
+        Assert.Equal(0, CenarioMatricula.Valor("SELECT EncarregadoEducacao FROM M_Matricula WHERE PK_Matricula = @p0", semIdent))
 
         Dim ee0 = Database.Query("SELECT e.Nome, e.Tipo FROM M_Matricula m JOIN D_EncarregadoEducacao e ON e.PK_EncarregadoEducacao = m.EncarregadoEducacao WHERE m.PK_Matricula IN (@p0, @p1) ORDER BY m.PK_Matricula", ms(0), ms(2)).Rows
         Assert.Equal({"M4-Beatriz Pai:1", "M4-Alberto:9"}, ee0.Cast(Of DataRow).Select(Function(r) r("Nome") & ":" & r("Tipo")).ToArray())
