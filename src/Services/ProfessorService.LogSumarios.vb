@@ -84,7 +84,9 @@ Partial Public Class ProfessorService
         sql += "WHERE (" + InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_OfertaTurno + " = " + CStr(IDOfertaTurno) + ") AND ("
         sql += InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Disciplina + " = " + CStr(IDDisciplina) + ") AND ("
         sql += InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Turma + " = " + CStr(IDTurma) + ") AND ("
-        sql += InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Professor + " = " + CStr(IDProfessor) + ") "
+        sql += InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_Professor + " = " + CStr(IDProfessor) + ") AND ("
+        ' A summary with no module distribution counts as distribution 0.
+        sql += "ISNULL(" + InovarRecorrenteDAL.DAL.ProfessorSumario.Columns.Fk_DistribuicaoModulo + ", 0) = " + CStr(IDDistribuicaoModulo) + ") "
 
         ' Descending order puts the highest-numbered summary in the first row, which is the one
         ' read below.

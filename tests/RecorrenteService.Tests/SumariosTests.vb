@@ -153,6 +153,9 @@ Public Class SumariosTests
         Assert.Equal({"Sumário Nº : 7", "Sumário Nº : 1", "Sumário Nº : 2"}, ps.DaListaSumariosWeb(#9/1/2023#, #10/31/2023#, New List(Of Integer) From {t.Ot1, t.Ot2}, t.Disc, t.Id, 0, False).Select(Function(x) Split(x.Datas, vbCrLf)(2)).ToArray())
         Assert.Empty(ps.DaListaSumariosWeb(#9/1/2023#, #10/31/2023#, New List(Of Integer) From {t.Ot1}, t.Disc, t.Id, t.Prof2, False))
         Assert.Equal({"S3-fora", "S3-Limites", ""}, {ps.RecuperaTextoUltimoSumario(t.Prof, t.Ot1, t.Id, t.Disc, 0), ps.RecuperaTextoUltimoSumario(t.Prof, t.Ot2, t.Id, t.Disc, 0), ps.RecuperaTextoUltimoSumario(t.Prof2, t.Ot1, t.Id, t.Disc, 0)})
+        ' The last summary of the module distribution asked for, not another module's.
+        ps.AlteraDistribuicaoModuloDoSumario(s1, 303600)
+        Assert.Equal({"S3-Equacoes", "S3-fora"}, {ps.RecuperaTextoUltimoSumario(t.Prof, t.Ot1, t.Id, t.Disc, 303600), ps.RecuperaTextoUltimoSumario(t.Prof, t.Ot1, t.Id, t.Disc, 0)})
     End Sub
 
     <Fact>
