@@ -67,6 +67,7 @@ Public Class CriaEE
     Private Sub CriaEEProprio(ByVal IDMatricula As Integer, ByVal IDAluno As Integer)
 
         Dim Ident As InovarRecorrenteDAL.DALIDENT.IdentAluno = ServicoAluno.LerIdentificacao(IDAluno)
+        If Ident.IsNew Then Exit Sub
         Dim NovoEE As New InovarRecorrenteDAL.DAL.EncarregadoEducacao
         NovoEE.Tipo = 9
         NovoEE.Nome = Ident.Nome
@@ -106,6 +107,8 @@ Public Class CriaEE
         sql &= "WHERE (PK_IdentAluno = " & IDAluno & ")"
 
         Dim t As DataTable = InovarMais.Core.SQL.Q(InovarMais.Core.Shared.BdItem.GALMELIO_RECORRENTE, sql)
+        ' With no identity row there is no parent to copy: the enrolment keeps no guardian.
+        If t.Rows.Count = 0 Then Exit Sub
         Dim Parentesco As Integer = 2
         Dim Nome As String = ""
         Dim Residencia As String = ""
@@ -241,9 +244,8 @@ Public Class CriaEE
         sql &= "VALUES (" & Parentesco & ", '" & Replace(Nome, "'", " ") & "', '" & Residencia & "', " & id_residencia & ", '" & Telefone & "', '" & Replace(Telemovel, "'", "''") & "', '" & Fax & "', '" & Replace(EMAIL, "'", "''") & "', " & CC & ", " & ID_Nacionalidade & ", " & ID_Naturalidade & ", " & ID_Distrito & " "
         sql &= ", " & ID_Concelho & ", " & ID_Freguesia & ", " & ID_FormacaoProfissional & ", " & ID_Profissao & ", " & ID_SituacaoProfissional & ")"
 
-        InovarMais.Core.SQL.X(InovarMais.Core.Shared.BdItem.GALMELIO_MAIS, sql)
-
-        sql = "SELECT MAX(PK_EncarregadoEducacao) AS Ultimo FROM D_EncarregadoEducacao"
+        ' The new key is read in the insert's own batch, so another session's insert can't be taken for it.
+        sql &= "; SELECT SCOPE_IDENTITY() AS Ultimo"
 
         Dim TabelaUltimo As DataTable = InovarMais.Core.SQL.Q(InovarMais.Core.Shared.BdItem.GALMELIO_MAIS, sql)
 

@@ -159,6 +159,8 @@ Namespace Global.SqlServerStandIn
         Private ReadOnly GetDateRx As New Regex("\bgetdate\s*\(\s*\)", Opts)
         ' @@LANGUAGE -> 'us_english', the login language of a server installed in English (UtilService.DaFormatoDataCorrecto).
         Private ReadOnly LanguageRx As New Regex("@@LANGUAGE\b", Opts)
+        ' SCOPE_IDENTITY() -> LAST_INSERT_ID(): the key of the batch's own insert (CriaEE.vb, ImpProfessores.vb).
+        Private ReadOnly ScopeIdentityRx As New Regex("\bSCOPE_IDENTITY\s*\(\s*\)", Opts)
         ' ISNULL(a, b) -> IFNULL(a, b): T-SQL's ISNULL always takes two arguments (MatriculaService.vb:194...).
         Private ReadOnly IsNullRx As New Regex("\bISNULL\s*\(", Opts)
         ' CONVERT(DATETIME, x, 105|103) -> STR_TO_DATE: x is dd-MM-yyyy or, by the pt-PT culture's ToShortDateString
@@ -194,6 +196,7 @@ Namespace Global.SqlServerStandIn
             s = GetDateRx.Replace(s, "NOW()")
             s = LanguageRx.Replace(s, "'us_english'")
             s = IsNullRx.Replace(s, "IFNULL(")
+            s = ScopeIdentityRx.Replace(s, "LAST_INSERT_ID()")
             s = ConvertDateRx.Replace(s, "STR_TO_DATE(REPLACE($1, '/', '-'), '%d-%m-%Y %H:%i:%s')")
             s = CastVarcharRx.Replace(s, "$1CHAR")
             s = PlusAfterLiteralRx.Replace(s, "$1 ||")
