@@ -100,9 +100,9 @@ Public Class ImpProfessores
         Dim strSql As String = "INSERT INTO P_Professor ( Nome, NomeReduzido, NumeroContribuinte, Email, Apagado, FK_Escola, CreatedOn, CreatedBy, ModifiedOn, ModifiedBy, Telefone, NumBI, ProfessorExterno) "
         strSql = strSql & "VALUES ('" & EscapaSql(Nome) & "', '" & EscapaSql(NomeR) & "', '" & EscapaSql(NIF) & "', '" & EscapaSql(Email) & "', 0, 1, CONVERT(DATETIME,'" & Date.Now & "', 105), 'GALMELIO-TRUNCATURA', CONVERT(DATETIME,'" & Date.Now & "', 105), 'GALMELIO-TRUNCATURA', '" & EscapaSql(Telefone) & "', '" & EscapaSql(BI) & "', 0)"
 
-        SQL.X(connectionStringFinal, strSql)
-
-        Dim dt As DataTable = SQL.Q(connectionStringFinal, "SELECT PK_professor FROM P_Professor WHERE (NumeroContribuinte = '" & EscapaSql(NIF) & "') GROUP BY PK_Professor")
+        ' The new key is read in the insert's own batch: teachers may share the school's tax number.
+        strSql = strSql & "; SELECT SCOPE_IDENTITY() AS PK_professor"
+        Dim dt As DataTable = SQL.Q(connectionStringFinal, strSql)
 
         If dt.Rows.Count = 0 Then Exit Sub
         If dt.Rows(0)(0) Is DBNull.Value Then Exit Sub
